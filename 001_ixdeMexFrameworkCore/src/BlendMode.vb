@@ -1,0 +1,9 @@
+''' <summary>
+''' Default is the zero value, so an unset field means Default.
+''' </summary>
+Public Enum BlendMode
+
+    [Default]
+    Additive
+
+End Enum

@@ -1,0 +1,7 @@
+Namespace Charting
+Public Interface ISeriesRelativeMode
+
+    Property RelativeMode() As SeriesRelativeModeAxis
+
+End Interface
+End Namespace

@@ -1,0 +1,26 @@
+Imports System.Collections.Generic
+Imports System.Threading.Tasks
+
+Namespace MVVM
+Public Class DeleteContext(Of T As IName)
+    Inherits DeleteContext
+
+
+    ''' <summary>
+    ''' DirectCast throws InvalidCastException if the base sequence is not an IEnumerable(Of T).
+    ''' </summary>
+    Public Overloads ReadOnly Property Items As IEnumerable(Of T)
+        Get
+            Return DirectCast(MyBase.Items, IEnumerable(Of T))
+        End Get
+    End Property
+
+    Public Overloads ReadOnly Property TaskFactory As Func(Of T, Task)
+        Get
+            ' The base factory is read on each call to the returned function, not when this
+            ' property is read.
+            Return Function(x) MyBase.TaskFactory(x)
+        End Get
+    End Property
+End Class
+End Namespace

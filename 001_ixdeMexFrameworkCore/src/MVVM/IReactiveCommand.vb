@@ -1,0 +1,21 @@
+Namespace MVVM
+
+    ''' <summary>
+    ''' A simple command Interface for viewmodels
+    ''' </summary>
+    ''' <remarks></remarks>
+    Public Interface IReactiveCommand(Of TParam, TResult)
+        Inherits IObservableCommand(Of TResult)
+
+    End Interface
+
+    ''' <summary>
+    ''' Parameterless form, returned by ReactiveCommand.Create.
+    ''' </summary>
+    Public Interface IReactiveCommand
+        Inherits IReactiveCommand(Of Reactive.Unit, Reactive.Unit)
+
+    End Interface
+
+
+End Namespace

@@ -1,0 +1,16 @@
+Imports System.Reactive
+
+Namespace MVVM
+''' <summary>
+''' Command that takes no parameter (Unit) and produces a T.
+''' </summary>
+Public Interface IReactiveCommand(Of Out T)
+    Inherits IReactiveCommand(Of Unit, T)
+End Interface
+
+Public Class ReactiveCommand(Of TResult)
+    Inherits ReactiveCommand(Of Unit, TResult)
+    Implements IReactiveCommand(Of TResult)
+
+End Class
+End Namespace

@@ -1,0 +1,12 @@
+Namespace ixdeMex.Launcher.Services
+
+  Public Interface ILauncherService
+
+    ''' <summary>
+    ''' Takes an executable path such as one from IVersionService.GetVersionExecutablePathAsync.
+    ''' </summary>
+    Sub Launch(exePath As String, username As String, passwordHash As String, server As Server, version As String)
+
+  End Interface
+
+End Namespace

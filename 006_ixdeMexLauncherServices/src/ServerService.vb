@@ -1,0 +1,85 @@
+Imports System.Reactive.Linq
+Imports DynamicData
+Imports NHibernate.Linq
+Imports ixdeMex.GeoServer.Launcher.Comms
+Imports ixdeMex.Framework.Comms
+
+Namespace ixdeMex.Launcher.Services
+Public Class ServerService
+    Implements IServerService
+
+    ''' <summary>
+    ''' Filled on the first GetServersAsync call and kept for the life of the service. It is keyed
+    ''' by server ID.
+    ''' </summary>
+    Private _Servers As SourceCache(Of Server, Long)
+    Private ReadOnly _SessionFactory As ILegacySettingsSessionFactory
+
+    Public Sub New(sessionFactory As ILegacySettingsSessionFactory)
+        If sessionFactory Is Nothing Then
+            Throw New ArgumentNullException(NameOf(sessionFactory))
+        End If
+        _SessionFactory = sessionFactory
+    End Sub
+
+    Public Async Function GetServerAsync(id As Long) As Task(Of Server) Implements IServerService.GetServerAsync
+        Using session = _SessionFactory.Create
+            Return Await session.GetAsync(Of Server)(id)
+        End Using
+    End Function
+
+    Public Async Function GetServersAsync(source As ApplicationSource) As Task(Of IObservableCache(Of Server, Long)) Implements IServerService.GetServersAsync
+        If _Servers Is Nothing Then
+            ' Keyed by ID, so AddOrUpdate replaces a server already held instead of adding a
+            ' second copy.
+            _Servers = New SourceCache(Of Server, Long)(Function(x) x.ID)
+            Using session = _SessionFactory.Create
+                Dim serversToCache = Await session.Query(Of Server)().Where(Function(x) x.Application = source).ToListAsync
+                _Servers.AddOrUpdate(serversToCache)
+            End Using
+        End If
+        ' Callers get a read-only view; only this service adds or removes entries.
+        Return _Servers.AsObservableCache
+    End Function
+
+    Public Async Function SaveServerAsync(server As Server) As Task Implements IServerService.SaveServerAsync
+        Using session = _SessionFactory.Create
+            Using trans = session.BeginTransaction()
+                Await session.SaveAsync(server)
+                Await trans.CommitAsync
+            End Using
+            Await session.FlushAsync
+        End Using
+    End Function
+
+    Public Async Function DeleteServerAsync(id As Long) As Task Implements IServerService.DeleteServerAsync
+        Using session = _SessionFactory.Create
+            Dim server = Await session.GetAsync(Of Server)(id)
+            Await session.DeleteAsync(server)
+            Await session.FlushAsync
+            ' Null-conditional because the cache exists only after GetServersAsync has run.
+            ' Removal comes after the flush, so the cache follows the database.
+            _Servers?.RemoveKey(id)
+        End Using
+    End Function
+
+    Public Async Function SetDefaultAsync(id As Long) As Task Implements IServerService.SetDefaultAsync
+        Using session = _SessionFactory.Create
+            Dim newDefault = Await session.GetAsync(Of Server)(id)
+            Using trans = session.BeginTransaction
+
+                Dim oldDefault = Await session.GetAsync(Of Server)(newDefault.ID)
+
+                oldDefault.IsDefault = False
+                newDefault.IsDefault = True
+
+                Await session.SaveAsync(oldDefault)
+                Await session.SaveAsync(newDefault)
+
+                Await trans.CommitAsync
+            End Using
+            Await session.FlushAsync()
+        End Using
+    End Function
+End Class
+End Namespace

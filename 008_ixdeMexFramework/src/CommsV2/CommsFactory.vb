@@ -1,0 +1,5 @@
+Namespace CommsV2
+Public Class CommsFactory
+
+End Class
+End Namespace

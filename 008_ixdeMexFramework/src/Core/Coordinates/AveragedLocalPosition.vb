@@ -1,0 +1,42 @@
+Namespace Core.Coordinates
+    ''' <summary>
+    ''' This object represents the results of taking an average of several coordinates.  This object is returned by cPE's NGSAV function, and is used in reports.  Returning a object of this type instead of just a GeoPosition makes for a cleaner, self-describing API.
+    ''' </summary>
+    ''' <remarks></remarks>
+    Public Class AveragedLocalPosition
+        Inherits LocalPosition
+
+        ''' <summary>
+        ''' Neither constructor sets these three standard deviations, so they stay zero until the
+        ''' caller assigns them.
+        ''' </summary>
+        Public Property StDev_Northing As Double
+        Public Property StDev_Easting As Double
+        Public Property StDev_Elevation As Double
+
+        ''' <summary>
+        ''' Default constructor that builds something with all zeroes (northing zero, easting zero, elevation zero, epoch = Date.MinValue) 
+        ''' </summary>
+        ''' <remarks>Epoch in this case will be 1/1/0001 12:00:00 AM</remarks>
+        Sub New()
+            MyBase.New()
+        End Sub
+
+        ''' <summary>
+        ''' Generic constructor.  
+        ''' </summary>
+        ''' <param name="InputLocalPosition">Normal LocalPosition obect to convert</param>
+        ''' <remarks></remarks>
+        Sub New(ByVal InputLocalPosition As LocalPosition)
+            ' Copies only Epoch, Northing, Easting and Elevation from the input. The new object
+            ' keeps no link to it, and later changes to the input do not show here.
+            MyBase.New()
+            Epoch = InputLocalPosition.Epoch
+            Northing = InputLocalPosition.Northing
+            Easting = InputLocalPosition.Easting
+            Elevation = InputLocalPosition.Elevation
+        End Sub
+    End Class
+
+
+End Namespace

@@ -1,0 +1,5 @@
+Namespace Core
+Public Class ixdeMexReflection
+
+End Class
+End Namespace

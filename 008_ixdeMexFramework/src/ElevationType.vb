@@ -1,0 +1,5 @@
+Public Enum ElevationType
+  Unknown = 0
+  Ellipsoidal = 1
+  Orthometric = 2
+End Enum

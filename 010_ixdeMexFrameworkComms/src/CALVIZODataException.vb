@@ -1,0 +1,10 @@
+Imports System
+
+Public Class CALVIZODataException
+  Inherits Exception
+
+  Public Sub New(ByVal Message As String)
+    MyBase.New(Message)
+  End Sub
+
+End Class

@@ -1,0 +1,14 @@
+Public Class DebugRequestLogger
+    Implements IRequestLogger
+
+    ''' <summary>
+    ''' Both methods discard their input, so this behaves like NullRequestLogger.
+    ''' </summary>
+    Public Sub LogAction(request As IRequest) Implements IRequestLogger.LogAction
+
+    End Sub
+
+    Public Sub LogException(request As IRequest, ex As Exception) Implements IRequestLogger.LogException
+
+    End Sub
+End Class

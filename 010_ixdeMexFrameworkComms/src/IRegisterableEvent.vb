@@ -1,0 +1,9 @@
+''' <summary>
+''' Being an IServerEvent, it can also be passed to IEventSender.SendEvent.
+''' </summary>
+Public Interface IRegisterableEvent
+	Inherits IServerEvent
+
+	Sub SetRegistration(registration As IEventRegistration)
+
+End Interface
