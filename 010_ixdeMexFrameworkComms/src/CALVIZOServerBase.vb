@@ -63,13 +63,13 @@ Public MustInherit Class CALVIZOServerBase
 
 			Dim responseData = _messageRouter.Route (newPacket.PacketType, deserializedPayload.MethodName, deserializedPayload.Parameters, connection)
 			If (responseData IsNot Nothing) Then
-				Dim bytesToSend = formatter.FormatPayload (_payloadTypes, _payloadSerializer, new RpcContext(deserializedPayload.MethodName, responseData))
+				Dim bytesToSend = formatter.FormatPayload (_payloadTypes, _payloadSerializer, new RpcContext(deserializedPayload.MethodName, New Object() {responseData}))
 				Dim packetToSend = (New CALVIZOPacket (MessageType.FunctionReply_ServerToClient, newPacket.PayloadFormat, newPacket.TransactionID) With {.PayloadBytes = bytesToSend}).ToBytes()
 				connection.Send(packetToSend)
 			End If
 		Catch ex as Exception
 			Dim exceptionResponseObj = new CALVIZOException With {.Message = ex.Message}
-			Dim bytesToSend = formatter.FormatPayload (_payloadTypes, _payloadSerializer, new RpcContext (deserializedPayload.MethodName, exceptionResponseObj))
+			Dim bytesToSend = formatter.FormatPayload (_payloadTypes, _payloadSerializer, new RpcContext (deserializedPayload.MethodName, New Object() {exceptionResponseObj}))
 			Dim packetToSend = (New CALVIZOPacket (MessageType.FunctionReply_ServerToClient, newPacket.PayloadFormat, newPacket.TransactionID) With {.PayloadBytes = bytesToSend}).ToBytes
 			connection.Send (packetToSend)
 		End Try

@@ -11,3 +11,7 @@ Public Interface IAPIKeyClientSessionService(Of T As IAPIKeyClientSession)
     Function GetSession(sessionID As String) As T
 
 End Interface
+
+Public Interface IAPIKeyClientSessionService
+	Inherits IAPIKeyClientSessionService(Of IAPIKeyClientSession)
+End Interface

@@ -7,3 +7,10 @@ Public Interface IRegisterableEvent
 	Sub SetRegistration(registration As IEventRegistration)
 
 End Interface
+
+Public Interface IRegisterableEvent(Of TRegistration As IEventRegistration)
+	Inherits IRegisterableEvent
+
+	Property Registration As TRegistration
+
+End Interface

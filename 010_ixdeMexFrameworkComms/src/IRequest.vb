@@ -6,3 +6,10 @@ Public Interface IRequest
 	Function GetResponseType() As Type
 
 End Interface
+
+''' <summary>
+''' Ties a request to its response type, so GetResponse(request) infers TResponse.
+''' </summary>
+Public Interface IRequest(Of TResponse As IResponse)
+	Inherits IRequest
+End Interface

@@ -1,4 +1,10 @@
 ''' <summary>
+''' Marker for every handler a factory creates; invokers decide how to call it.
+''' </summary>
+Public Interface IRequestHandler
+End Interface
+
+''' <summary>
 ''' Interface for a request handler object that will handle the specified request and response.
 ''' </summary>
 ''' <typeparam name="TRequest"></typeparam>

@@ -29,7 +29,7 @@ Public MustInherit Class LoggedRequestHandler(Of TRequest As IRequest(Of [Respon
     ''' </summary>
     ''' <param name="request"></param>
     ''' <returns></returns>
-    Private Function Handle(request As IRequest) As IResponse Implements IRequestHandler.Handle
+    Private Function Handle(request As IRequest) As IResponse
         ' Untyped entry point. A request that is not a TRequest throws InvalidCastException before
         ' anything is logged.
         Return Me.Handle(CType(request, TRequest))
@@ -88,7 +88,7 @@ Public MustInherit Class LoggedRequestHandler(Of TRequest As IRequest(Of TRespon
     ''' </summary>
     ''' <param name="request"></param>
     ''' <returns></returns>
-    Private Function Handle(request As IRequest) As IResponse Implements IRequestHandler.Handle
+    Private Function Handle(request As IRequest) As IResponse
         ' Untyped entry point. A request of another type throws InvalidCastException before
         ' CreateResponse runs.
         Return CType(Me.Handle(CType(request, TRequest)), IResponse)

@@ -4,7 +4,7 @@
 Public Structure RpcContext
     Public ReadOnly MethodName As String
     Public ReadOnly Parameters() As Object
-    Public Sub New(methodName As String, parameters() As Object)
+    Public Sub New(methodName As String, ParamArray parameters() As Object)
         Me.MethodName = methodName
         Me.Parameters = parameters
     End Sub

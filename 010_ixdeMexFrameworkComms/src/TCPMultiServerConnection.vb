@@ -175,6 +175,6 @@ Public Class TCPMultiServerConnection
     End Sub
 
     Private Function ParseSimpleSentence(LocalBuffer As List(Of Byte)) As BufferSearchReturnData
-        Return FindByteSentencesInBuffer(LocalBuffer, MessageDelimiters.StartBytes, MessageDelimiters.EndBytes, MessageDelimiters.NumOfCharsAfterEndToRetrieve)
+        Return CustomParsing.FindByteSentencesInBuffer(LocalBuffer, MessageDelimiters.StartBytes, MessageDelimiters.EndBytes, MessageDelimiters.NumOfCharsAfterEndToRetrieve)
     End Function
 End Class

@@ -1,0 +1,6 @@
+Public Interface IItemUpdatedEvent
+	Inherits IServerEvent
+
+	Property Action As ItemUpdatedAction
+
+End Interface

@@ -1,0 +1,3 @@
+Public Interface IRequestResponseClient
+	Inherits IGetResponseClient, IGetResponseAsyncClient
+End Interface

@@ -1,0 +1,3 @@
+Public Interface IRequestResponseServer
+	Inherits IStartShutdown, IEventServer, IRegisterableEventServer
+End Interface

@@ -1,0 +1,2 @@
+Public Interface IRpcServerBuilder
+End Interface
