@@ -55,7 +55,7 @@ Namespace CALVIZO
                 If SentenceComponents.Count > 2 Then
                     ReDim Args(0 To (SentenceComponents.Count - 3))
                     For Index As Integer = 2 To SentenceComponents.Count - 1
-                        If SentenceComponents.Item(Index) <> "" Then
+                        If SentenceComponents(Index) <> "" Then
                             Dim FullTypeComponents() As String = Split(SentenceComponents(Index), "|$$|")
                             Dim ParamType As Type = Type.GetType(FullTypeComponents(0))
                             If ParamType Is Nothing Then

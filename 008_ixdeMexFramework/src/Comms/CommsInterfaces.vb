@@ -37,7 +37,7 @@ Namespace Comms
     Property Tag As Object
   End Interface
 
-  Public Interface Parsing
+  Public NotInheritable Class Parsing
     Delegate Function CustomSencenceSearch(ByVal ByteBuffer As List(Of Byte)) As BufferSearchReturnData
-  End Interface
+  End Class
 End Namespace

@@ -30,8 +30,8 @@ Namespace CommsV2
     UDP_Active
   End Enum
 
-  Public Interface Parsing
+  Public NotInheritable Class Parsing
     Delegate Function CustomSencenceSearch(ByVal ByteBuffer As List(Of Byte)) As BufferSearchReturnData
-  End Interface
+  End Class
 
 End Namespace

@@ -282,8 +282,8 @@ Public Class UDPServer : Implements ixdeMex.Framework.CommsV2.IConnection
                     ' end marker.
                     If Datas IsNot Nothing Then
                         'Post each found string to the new data event
-                        For Each data In Datas.FoundStrings
-                            RaiseEvent NewDataReceived(Me, data)
+                        For Each foundData In Datas.FoundStrings
+                            RaiseEvent NewDataReceived(Me, foundData)
                         Next
 
                         'Store any bytes unused beyond the end of the frame in the new buffer
@@ -294,8 +294,8 @@ Public Class UDPServer : Implements ixdeMex.Framework.CommsV2.IConnection
                 'We have no special message delimiters defined, just draw everything that is buffered and send it. all of it. always.
                 Dim Datas = ActiveCustomSentenceSearch.Invoke(UnusedBuffer)
                 If Datas IsNot Nothing Then
-                    For Each data In Datas.FoundStrings
-                        RaiseEvent NewDataReceived(Me, data)
+                    For Each foundData In Datas.FoundStrings
+                        RaiseEvent NewDataReceived(Me, foundData)
                     Next
 
                     'Finally, store any unused bytes in the unused buffer

@@ -219,7 +219,7 @@ Public Class SerialClient
 
     End Sub
 
-    Private Sub DataReceivedHandler(sender As Object, e As Ports.SerialDataReceivedEventArgs)
+    Private Sub DataReceivedHandler(sender As Object, e As SerialDataReceivedEventArgs)
         'If we made it here, we got NEW data...
 
         Dim incomingSerialPort As SerialPort = DirectCast(sender, SerialPort)
@@ -341,7 +341,7 @@ Public Class SerialClient
         End If
     End Sub
 
-    Private Sub ErrorReceivedHandler(sender As Object, e As Ports.SerialErrorReceivedEventArgs)
+    Private Sub ErrorReceivedHandler(sender As Object, e As SerialErrorReceivedEventArgs)
     End Sub
 
     ''' <summary>

@@ -16,7 +16,7 @@ Public Class TCPMiniClient
     Public Event NewDataReceived(ByVal sender As ixdeMex.Framework.CommsV2.IConnection, ByVal Data() As Byte) Implements ixdeMex.Framework.CommsV2.IConnection.NewDataReceived
     Public Event RawDataReceived(ByVal sender As ixdeMex.Framework.CommsV2.IConnection, ByVal Data() As Byte) Implements ixdeMex.Framework.CommsV2.IConnection.RawDataReceived
 
-    Public Property ActiveCustomSentenceSearch As ixdeMex.Framework.Parsing.CustomSencenceSearch Implements ixdeMex.Framework.CommsV2.IConnection.ActiveCustomSentenceSearch
+    Public Property ActiveCustomSentenceSearch As ixdeMex.Framework.CommsV2.Parsing.CustomSencenceSearch Implements ixdeMex.Framework.CommsV2.IConnection.ActiveCustomSentenceSearch
 
     ' Defines the start and end characters / bytes of the incoming serial data
     Public Property MessageDelimiters As ComDelimiters Implements IConnection.MessageDelimiters

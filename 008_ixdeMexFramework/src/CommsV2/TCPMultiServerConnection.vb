@@ -1,4 +1,4 @@
-Imports ixdeMex.Framework.Parsing
+Imports ixdeMex.Framework.CommsV2.Parsing
 
 Namespace CommsV2
     Public Class TCPMultiServerConnection
