@@ -5,7 +5,7 @@ Namespace ixdeMex.Launcher.Services
     ''' <summary>
     ''' Takes an executable path such as one from IVersionService.GetVersionExecutablePathAsync.
     ''' </summary>
-    Sub Launch(exePath As String, username As String, passwordHash As String, server As Server, version As String)
+    Sub Launch(exePath As String, username As String, passwordHash As String, server As Server, version As Version)
 
   End Interface
 

@@ -1,4 +1,3 @@
-Imports ixdeMex.Framework.Core
 Imports ixdeMex.Framework.Core.Data
 Imports System.Reactive.Linq
 
@@ -111,6 +110,10 @@ Implements ILiveProjectService
 
     Public Function TestLoginAsync(username As String, passwordHash As String) As Threading.Tasks.Task Implements ILiveProjectService.TestLoginAsync
         Return Task.Run(Sub() _Proxy.TestLogin(username, passwordHash))
+    End Function
+
+    Public Function ValidateCredentialsAsync(username As String, passwordHash As String, server As Server, version As Version) As Task Implements ILiveProjectService.ValidateCredentialsAsync
+        Return TestLoginAsync(username, passwordHash)
     End Function
 
     Public Function HasRequiredVersionAsync(version As String) As System.Threading.Tasks.Task(Of Boolean) Implements ILiveProjectService.HasRequiredVersionAsync

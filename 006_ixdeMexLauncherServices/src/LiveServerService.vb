@@ -21,7 +21,7 @@ Public Class LiveServerService
   ''' </summary>
   Function GetProjectsAsync(ByVal server As Server) As Task(Of IEnumerable(Of LauncherProjectSummaryDTO)) Implements ILiveServerService.GetProjectsAsync
     If server Is Nothing Then Throw New ArgumentNullException("server")
-    Return Task.Run(Function()
+    Return Task.Run(Of IEnumerable(Of LauncherProjectSummaryDTO))(Function()
                       _Proxy.Connect(server.Host, server.ProxyMode, server.ProxyHost, server.ProxyUsername, server.ProxyPassword, True)
                       ' Relay setup follows Connect and comes before GetProjects.
                       If server.ProxyMode = ProxyMode.Relay Then _Proxy.InitializeRelay(server.ProxyProjectGUID)
@@ -40,7 +40,7 @@ Public Class LiveServerService
 
   Function GetProjectsAsync(ByVal project As Project) As Task(Of IEnumerable(Of LauncherProjectSummaryDTO)) Implements ILiveServerService.GetProjectsAsync
     If project Is Nothing Then Throw New ArgumentNullException("project")
-    Return Task.Run(Function()
+    Return Task.Run(Of IEnumerable(Of LauncherProjectSummaryDTO))(Function()
                       _Proxy.Connect(project.Host, project.ProxyMode, project.ProxyHost, project.ProxyUsername, project.ProxyPassword, True)
                       If project.ProxyMode = ProxyMode.Relay Then _Proxy.InitializeRelay(project.ProxyProjectGUID)
                       Try

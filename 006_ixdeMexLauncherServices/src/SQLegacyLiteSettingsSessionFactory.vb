@@ -27,6 +27,7 @@ Public Class SQLegacyLiteSettingsSessionFactory
                                                   .ConnectionProvider(Of NHibernate.Connection.DriverConnectionProvider)()
                                                   .Dialect(Of NHibernate.Dialect.SQLiteDialect)()
                                                   .Driver(Of NHibernate.Driver.SQLite20Driver)()
+                                                  If MonoSqliteDriver.IsMono Then .Driver(Of MonoSqliteDriver)()
                                                   ' Quotes identifiers that clash with SQL keywords,
                                                   ' so mapped names such as Version still produce
                                                   ' valid DDL.

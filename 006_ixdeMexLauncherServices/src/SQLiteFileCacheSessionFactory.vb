@@ -30,6 +30,7 @@ Namespace ixdeMex.Launcher.Services
                                                   db.ConnectionProvider(Of DriverConnectionProvider)()
                                                   db.Dialect(Of SQLiteDialect)()
                                                   db.Driver(Of SQLite20Driver)()
+                                                  If MonoSqliteDriver.IsMono Then db.Driver(Of MonoSqliteDriver)()
                                                   db.KeywordsAutoImport = Hbm2DDLKeyWords.AutoQuote
                                                   db.IsolationLevel = System.Data.IsolationLevel.ReadCommitted
                                                   ' FailIfMissing=false lets the first connection
@@ -38,7 +39,7 @@ Namespace ixdeMex.Launcher.Services
                                               End Sub)
             Dim modelMapper = New ModelMapper()
 
-            modelMapper.AddMappings(New Type() {GetType(FileCacheMapping)})
+            modelMapper.AddMappings(New System.Type() {GetType(FileCacheMapping)})
 
             Dim hbmMapping As HbmMapping = modelMapper.CompileMappingForAllExplicitlyAddedEntities()
 

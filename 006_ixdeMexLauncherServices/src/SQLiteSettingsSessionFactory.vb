@@ -38,6 +38,7 @@ Namespace ixdeMex.Launcher.Services
                                             .ConnectionProvider(Of NHibernate.Connection.DriverConnectionProvider)()
                                             .Dialect(Of NHibernate.Dialect.SQLiteDialect)()
                                             .Driver(Of NHibernate.Driver.SQLite20Driver)()
+                                            If MonoSqliteDriver.IsMono Then .Driver(Of MonoSqliteDriver)()
                                             ' AutoQuote quotes table and column names that clash
                                             ' with SQL keywords.
                                             .KeywordsAutoImport = Hbm2DDLKeyWords.AutoQuote
@@ -51,7 +52,7 @@ Namespace ixdeMex.Launcher.Services
       Dim mapper As New ModelMapper()
 
       ' Only the entity types listed here get tables in this database.
-      mapper.AddMappings(New Type() {GetType(ProjectMapping), GetType(ProjectFolderMapping), GetType(DashboardMapping), GetType(DashboardSmartSearchMapping), GetType(DashboardTileMapping), GetType(ClientSessionMapping)})
+      mapper.AddMappings(New System.Type() {GetType(ProjectMapping), GetType(ProjectFolderMapping), GetType(DashboardMapping), GetType(DashboardSmartSearchMapping), GetType(DashboardTileMapping), GetType(ClientSessionMapping)})
 
       configuration.AddMapping(mapper.CompileMappingForAllExplicitlyAddedEntities())
 

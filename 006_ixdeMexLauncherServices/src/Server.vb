@@ -16,6 +16,7 @@ Public Class Server
   Public Overridable Property DefaultUsername As String
   Public Overridable Property DefaultPasswordHash As String
   Public Overridable Property ProjectID As Long
+  Public Overridable Property Authentication As GeoServer.GeoExplorerServerSelector.Types.CredentialsAuthenticationMode
 
   'Proxy settings
   Public Overridable Property ProxyMode As ProxyMode
@@ -112,6 +113,11 @@ Public Class ServerMapping
     [Property](Function(x) x.DefaultUsername)
     [Property](Function(x) x.DefaultPasswordHash)
     [Property](Function(x) x.ProjectID)
+    ' Not null with default 0 (Credentials), so rows written before this column existed read a mode.
+    [Property](Function(x) x.Authentication, Sub(m) m.Column(Sub(c)
+                                                               c.NotNullable(True)
+                                                               c.Default(0)
+                                                             End Sub))
     [Property](Function(x) x.ProxyMode)
     [Property](Function(x) x.ProxyHost)
     [Property](Function(x) x.ProxyPort)

@@ -45,11 +45,24 @@ Public Class ServerService
     Public Async Function SaveServerAsync(server As Server) As Task Implements IServerService.SaveServerAsync
         Using session = _SessionFactory.Create
             Using trans = session.BeginTransaction()
-                Await session.SaveAsync(server)
+                ' An edited server keeps its ID, so its row is updated; a new one (ID 0) is inserted.
+                Await session.SaveOrUpdateAsync(server)
                 Await trans.CommitAsync
             End Using
             Await session.FlushAsync
         End Using
+        ' The list watching the cache gets an Add for a new server and an Update for an edited one.
+        ' A server saved from its own cached instance (a rename) is already current there.
+        If _Servers IsNot Nothing AndAlso GetCachedServer(server.ID) IsNot server Then _Servers.AddOrUpdate(server)
+    End Function
+
+    ''' <summary>
+    ''' The cached instance of a server, or Nothing when the cache is not loaded or lacks it.
+    ''' </summary>
+    Private Function GetCachedServer(id As Long) As Server
+        If _Servers Is Nothing Then Return Nothing
+        Dim item = _Servers.Lookup(id)
+        Return If(item.HasValue, item.Value, Nothing)
     End Function
 
     Public Async Function DeleteServerAsync(id As Long) As Task Implements IServerService.DeleteServerAsync
@@ -68,15 +81,24 @@ Public Class ServerService
             Dim newDefault = Await session.GetAsync(Of Server)(id)
             Using trans = session.BeginTransaction
 
-                Dim oldDefault = Await session.GetAsync(Of Server)(newDefault.ID)
+                ' Every other default of the same application is cleared.
+                Dim oldDefaults = Await session.Query(Of Server)().Where(Function(x) x.Default AndAlso x.ID <> id AndAlso x.Application = newDefault.Application).ToListAsync
 
-                oldDefault.IsDefault = False
-                newDefault.IsDefault = True
+                For Each oldDefault In oldDefaults
+                    oldDefault.Default = False
+                    Await session.SaveAsync(oldDefault)
+                Next
+                newDefault.Default = True
 
-                Await session.SaveAsync(oldDefault)
                 Await session.SaveAsync(newDefault)
 
                 Await trans.CommitAsync
+
+                ' The cached servers follow, so a later save of one of them (a rename) keeps the flags.
+                For Each changed In oldDefaults.Append(newDefault)
+                    Dim cachedServer = GetCachedServer(changed.ID)
+                    If cachedServer IsNot Nothing Then cachedServer.Default = changed.Default
+                Next
             End Using
             Await session.FlushAsync()
         End Using

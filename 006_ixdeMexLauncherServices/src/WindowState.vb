@@ -1,13 +1,13 @@
 Namespace ixdeMex.Launcher.Services
 
   ''' <summary>
-  ''' Normal is zero, so it is the default of an unset WindowState.
+  ''' Restored is zero, so it is the default of an unset WindowState.
   ''' </summary>
   Public Enum WindowState
-    Normal = 0
+    Restored = 0
     Minimized = 1
     Maximized = 2
-    FullScreen = 3
+    Fullscreen = 3
   End Enum
 
 End Namespace
