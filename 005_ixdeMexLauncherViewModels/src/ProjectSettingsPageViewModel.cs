@@ -7,6 +7,8 @@ using ixdeMex.Launcher.Services;
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using DynamicData.Binding;
+using System.Reactive;
 using System.Reactive.Linq;
 using System.Threading.Tasks;
 
@@ -36,6 +38,32 @@ namespace ixdeMex.Launcher.ViewModels
 
         private IEnumerable<LiveProjectSummaryViewModel> _Projects;
         private LiveProjectSummaryViewModel _SelectedProject;
+
+        public ProjectSettingsPageViewModel(IProjectsService projectsService, ILiveServerService liveServerService)
+        {
+            _ProjectsService = projectsService ?? throw new ArgumentNullException(nameof(projectsService));
+            _LiveServerService = liveServerService ?? throw new ArgumentNullException(nameof(liveServerService));
+
+            this.ProxyConnectionMode = new OptionCollection<ProxyMode>(true);
+
+            this.BackCommand = this.CreateCommand(() => { this.CanSetProjects = false; }).DisposeWith(this);
+            this.ConnectCommand = this.CreateCommand(async () =>
+            {
+                await this.LoadProjects();
+                this.CanSetProjects = true;
+            }, this.WhenValueChanged(x => x.IsLoaded)).DisposeWith(this);
+
+            this.ProxyConnectionMode.WhenSelectedValueUpdated()
+                .Subscribe(x =>
+                {
+                    this.IsProxySocks5 = x == ProxyMode.Socks5;
+                    this.IsProxyRelay = x == ProxyMode.Relay;
+                })
+                .DisposeWith(this);
+
+            // LoadModel sets the placeholder before the stored hash, so loading keeps that hash.
+            this.WhenValueChanged(x => x.Password, false).Subscribe(_ => this.UpdateHashedPassword()).DisposeWith(this);
+        }
 
         #region [ Commands   ]
 
@@ -112,7 +140,7 @@ namespace ixdeMex.Launcher.ViewModels
         }
 
         /// <summary>
-        /// None needs nothing, Proxy needs host, username and password, Relay needs only the
+        /// Disabled needs nothing, Socks5 needs host, username and password, Relay needs only the
         /// project GUID, and any other mode is invalid.
         /// </summary>
         public bool IsProxyValid
@@ -121,8 +149,8 @@ namespace ixdeMex.Launcher.ViewModels
             {
                 switch (this.ProxyConnectionMode.SelectedValue)
                 {
-                    case ProxyMode.None: return true;
-                    case ProxyMode.Proxy: return !String.IsNullOrEmpty(this.ProxyHost)
+                    case ProxyMode.Disabled: return true;
+                    case ProxyMode.Socks5: return !String.IsNullOrEmpty(this.ProxyHost)
                             && !String.IsNullOrEmpty(this.ProxyUsername)
                             && !String.IsNullOrEmpty(this.ProxyPassword);
                     case ProxyMode.Relay: return !String.IsNullOrEmpty(this.ProxyProjectGUID);

@@ -3,6 +3,7 @@ using System.Linq;
 using System.Reactive;
 using System.Reactive.Linq;
 using System.Threading.Tasks;
+using ixdeMex.Framework.Core.Data;
 using ixdeMex.Framework.Core.MVVM;
 using ixdeMex.Framework.Core.Navigation;
 using ixdeMex.GeoServer.GeoExplorerServerSelector.Types;
@@ -202,10 +203,10 @@ namespace ixdeMex.Launcher.ViewModels
                 // Progress raises its callback on the context captured here, so the upgrade
                 // properties are set on the creating thread; IsUpgrading turns true only once the
                 // first progress value arrives.
-                var progress = new Progress<double>(x =>
+                var progress = new Progress<ProgressPercent>(x =>
                 {
                     this.IsUpgrading = true;
-                    this.UpgradePercent = x;
+                    this.UpgradePercent = x.Percent;
                 });
                 await liveProject.LaunchAsync(progress);
             }

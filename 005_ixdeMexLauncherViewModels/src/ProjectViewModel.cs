@@ -319,11 +319,11 @@ namespace ixdeMex.Launcher.ViewModels
         }
 
         /// <summary>
-        /// Credentials must be typed in only for Standalone or Server authentication without saved
+        /// Credentials must be typed in only for Credentials or ActiveDirectoryCredentials authentication without saved
         /// credentials. Active Directory never requires them.
         /// </summary>
-        public bool RequiresCredentials => (this._model.Authentication is CredentialsAuthenticationMode.Standalone
-            || this._model.Authentication is CredentialsAuthenticationMode.Server)
+        public bool RequiresCredentials => (this._model.Authentication is CredentialsAuthenticationMode.Credentials
+            || this._model.Authentication is CredentialsAuthenticationMode.ActiveDirectoryCredentials)
             && !this._model.SaveCredentials;
 
         public List<AlarmEventViewModel> AlarmEvents
@@ -381,8 +381,8 @@ namespace ixdeMex.Launcher.ViewModels
         private string GetUserName(Server model)
         {
             switch (model.Authentication) {
-                case CredentialsAuthenticationMode.Standalone:
-                case CredentialsAuthenticationMode.Server:
+                case CredentialsAuthenticationMode.Credentials:
+                case CredentialsAuthenticationMode.ActiveDirectoryCredentials:
                 {
                     if (!model.SaveCredentials) {
                         return null;
@@ -429,8 +429,8 @@ namespace ixdeMex.Launcher.ViewModels
         {
             if (this.IsConnected) {
                 switch (this._model.Authentication) {
-                    case CredentialsAuthenticationMode.Standalone:
-                    case CredentialsAuthenticationMode.Server:
+                    case CredentialsAuthenticationMode.Credentials:
+                    case CredentialsAuthenticationMode.ActiveDirectoryCredentials:
                     {
                         return !this.RequiresCredentials || (!string.IsNullOrEmpty(this.Username)
                                                              && !string.IsNullOrEmpty(this.Password));
@@ -468,16 +468,16 @@ namespace ixdeMex.Launcher.ViewModels
             // makes this constructor throw before any credentials are sent.
             var version = new Version(this.RequiredVersion);
             // Saved credentials use the stored default user name and password hash. Typed
-            // credentials are hashed for Standalone and encrypted for Server, matching what each
+            // credentials are hashed for Credentials and encrypted for ActiveDirectoryCredentials, matching what each
             // mode expects.
             var username = this.RequiresCredentials ? this.Username : this._model.DefaultUsername;
             var passwordHash = this._model.DefaultPasswordHash;
 
             if (this.RequiresCredentials) {
-                if (this._model.Authentication is CredentialsAuthenticationMode.Standalone) {
+                if (this._model.Authentication is CredentialsAuthenticationMode.Credentials) {
                     passwordHash = Hashing.HashPassword(this.Password);
                 }
-                else if (this._model.Authentication is CredentialsAuthenticationMode.Server) {
+                else if (this._model.Authentication is CredentialsAuthenticationMode.ActiveDirectoryCredentials) {
                     passwordHash = Encryption.Encrypt(this.Password);
                 }
             }

@@ -49,6 +49,42 @@ namespace ixdeMex.Launcher.ViewModels
         private IEnumerable<LiveProjectSummaryViewModel> _Projects;
         private LiveProjectSummaryViewModel _SelectedProject;
 
+        public ServerSettingsPageViewModel(IServerService serverService, ILiveServerService liveServerService)
+        {
+            _serverService = serverService ?? throw new ArgumentNullException(nameof(serverService));
+            _liveServerService = liveServerService ?? throw new ArgumentNullException(nameof(liveServerService));
+
+            Authentication = new OptionCollection<CredentialsAuthenticationMode>(true);
+            ProxyConnectionMode = new OptionCollection<ProxyMode>(true);
+            Credentials = new OptionCollection<bool> { { Labels.Required, false }, { "Saved", true } };
+
+            BackCommand = this.CreateCommand(Back).DisposeWith(this);
+            ConnectCommand = this.CreateCommand(ConnectAsync,
+                this.WhenValueChanged(x => x.IsLoaded).ToUnit().Select(CanExecuteWhenLoaded))
+                .DisposeWith(this);
+
+            // The connect step shows Cancel and Connect; once projects are loaded, Back, Cancel
+            // and Save.
+            var whenCanSetProjects = this.WhenValueChanged(x => x.CanSetProjects);
+            whenCanSetProjects.Where(x => !x).Select(GetConnectCommands).Subscribe(LoadConnectCommands).DisposeWith(this);
+            whenCanSetProjects.Where(x => x).Select(GetSaveCommands).Subscribe(LoadSaveCommands).DisposeWith(this);
+
+            // Username and password apply to every mode but Active Directory, which signs in as
+            // the current Windows user.
+            Authentication.WhenSelectedValueUpdated()
+                .Select(x => x != CredentialsAuthenticationMode.ActiveDirectory)
+                .Subscribe(UpdateShowCredentials)
+                .DisposeWith(this);
+            Credentials.WhenSelectedValueUpdated().Subscribe(UpdateHasCredentials).DisposeWith(this);
+
+            ProxyConnectionMode.WhenSelectedValueUpdated().Subscribe(UpdateIsProxySocks5).DisposeWith(this);
+            ProxyConnectionMode.WhenSelectedValueUpdated().Subscribe(UpdateIsProxyRelay).DisposeWith(this);
+
+            // A typed password replaces the stored hash; LoadModel sets the placeholder before the
+            // stored hash, so loading keeps it.
+            this.WhenValueChanged(x => x.Password, false).ToUnit().Subscribe(ResetHashedPassword).DisposeWith(this);
+        }
+
         public IObservableCommand BackCommand { get; private set; }
         public IObservableCommand ConnectCommand { get; private set; }
 
@@ -138,7 +174,7 @@ namespace ixdeMex.Launcher.ViewModels
             {
                 switch(ProxyConnectionMode.SelectedValue)
                 {
-                    case ProxyMode.None:
+                    case ProxyMode.Disabled:
                         return true;
                     case ProxyMode.Socks5:
                         // Socks5 needs host, username and password all non-empty; Relay needs only
@@ -257,11 +293,11 @@ namespace ixdeMex.Launcher.ViewModels
             string pass = null;
 
             // Any other mode saves no password at all, so DefaultPasswordHash ends up null.
-            if (Authentication.SelectedValue == CredentialsAuthenticationMode.Basic) //local/SQL
+            if (Authentication.SelectedValue == CredentialsAuthenticationMode.Credentials) //local/SQL
             {
                 pass = string.IsNullOrEmpty(HashedPassword) ? Hashing.HashPassword(Password) : HashedPassword; //High security since we are just sending hashes instead of password
             }
-            else if (Authentication.SelectedValue == CredentialsAuthenticationMode.Digest) //Windows
+            else if (Authentication.SelectedValue == CredentialsAuthenticationMode.ActiveDirectoryCredentials) //Windows
             {
                 //This encrypted password has to be reversable since the windows login uses the plain password
                 //High security since the encryption is thrown away in the fat app and only stored in memory in the launcher
@@ -281,8 +317,8 @@ namespace ixdeMex.Launcher.ViewModels
                 ProxyUsername = ProxyUsername,
                 ProxyPassword = ProxyPassword,
                 ProxyProjectGUID = ProxyProjectGUID,
-                Application = ApplicationSource.EnterpriseAccount,
-                Source = CreatedSource.Custom,
+                Application = ApplicationSource.Launcher,
+                Source = CreatedSource.User,
                 SaveCredentials = Credentials.SelectedValue,
                 Authentication = Authentication.SelectedValue,
                 Order = _model.Order
