@@ -9,8 +9,7 @@ namespace ixdeMex.Framework.WPF.Views
     {
         public NamePageView()
         {
-            // Builds the view from its XAML. The markup declares no content, so the control starts
-            // empty.
+            // Builds the view from its XAML.
             InitializeComponent();
         }
     }
