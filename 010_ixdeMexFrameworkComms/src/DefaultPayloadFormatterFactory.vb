@@ -3,7 +3,9 @@ Public Class DefaultPayloadFormatterFactory
 
     Public Function Create(format As PayloadFormat) As IPayloadFormatter Implements IPayloadFormatterFactory.Create
         Select Case format
-            Case PayloadFormat.UnEncrypted
+            Case PayloadFormat.UnEncrypted, PayloadFormat.CustomBinary
+                ' The CALVIZO payload is itself the binary layout: length-prefixed name, count and
+                ' typed values.
                 Return New CALVIZOPayloadFormatter()
 
             Case PayloadFormat.Encrypted

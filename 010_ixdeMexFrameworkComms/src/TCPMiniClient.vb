@@ -44,6 +44,10 @@ Public Class TCPMiniClient
 	''' </summary>
 	Public Property RemotePort As Integer
 	''' <summary>
+	''' When set, Start connects to this SOCKS5 proxy and has it open the connection to RemoteHost.
+	''' </summary>
+	Public Property ProxyServer As ProxyServerSettings
+	''' <summary>
 	''' Active connection socket. We will set it to nothing if the socket is disconnected to indicate to the rest of the
 	''' application if the socket needs to be recreated.
 	''' </summary>
@@ -97,7 +101,17 @@ Public Class TCPMiniClient
 		Dim ConnectedSocket As New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
 		' Connect blocks until it succeeds or throws. On failure no status is raised and
 		' ActiveSocket is left as it was.
-		ConnectedSocket.Connect(RemoteEndPoint)
+		If ProxyServer Is Nothing Then
+			ConnectedSocket.Connect(RemoteEndPoint)
+		Else
+			ConnectedSocket.Connect(ProxyEndPoint)
+			Try
+				NegotiateSOCKS5Proxy(ConnectedSocket)
+			Catch
+				ConnectedSocket.Close()
+				Throw
+			End Try
+		End If
 		' The status is raised before ActiveSocket is assigned, so a StatusChanged handler that
 		' calls Send here does not reach the new socket.
 		Status = ConnectionStatus.Connected
@@ -114,6 +128,7 @@ Public Class TCPMiniClient
 		Status = ConnectionStatus.Closed
 		' Forces a fresh DNS lookup on the next Start.
 		_RemoteEndPoint = Nothing
+		_ProxyEndPoint = Nothing
 	End Sub
 
 	Public Sub Send(BytesToSend() As Byte) Implements IConnection.Send
@@ -189,6 +204,75 @@ Public Class TCPMiniClient
 	''' </summary>
 	Private Function ParseSimpleSentence(LocalBuffer As List(Of Byte)) As BufferSearchReturnData
 		Return CustomParsing.FindByteSentencesInBuffer(LocalBuffer, MessageDelimiters.StartBytes, MessageDelimiters.EndBytes, MessageDelimiters.NumOfCharsAfterEndToRetrieve)
+	End Function
+#End Region
+
+#Region "SOCKS5 Proxy"
+	Private _ProxyEndPoint As IPEndPoint = Nothing
+	Private ReadOnly Property ProxyEndPoint As IPEndPoint
+		Get
+			If _ProxyEndPoint Is Nothing Then
+				Dim AllAddresses As System.Net.IPAddress() = System.Net.Dns.GetHostAddresses(ProxyServer.ProxyHost)
+				Dim IPV4Address = AllAddresses.FirstOrDefault(Function(i) i.AddressFamily = System.Net.Sockets.AddressFamily.InterNetwork)
+				_ProxyEndPoint = New IPEndPoint(IPV4Address, ProxyServer.ProxyPort)
+			End If
+			Return _ProxyEndPoint
+		End Get
+	End Property
+
+	''' <summary>
+	''' Runs the SOCKS5 handshake (RFC 1928, user/password per RFC 1929) on a socket connected to
+	''' the proxy, asking it to connect to RemoteEndPoint. Throws when the proxy refuses or does not
+	''' answer within 10 seconds.
+	''' </summary>
+	Private Sub NegotiateSOCKS5Proxy(ProxySocket As Socket)
+		If ProxyServer.ServerType <> ProxyServerType.SOCKS5 Then Throw New NotSupportedException("Only SOCKS5 proxies are supported.")
+		ProxySocket.ReceiveTimeout = 10000
+
+		' Version 5; no authentication is always offered, user/password only when both are given.
+		Dim UseLogin As Boolean = Not String.IsNullOrEmpty(ProxyServer.UserID) AndAlso Not String.IsNullOrEmpty(ProxyServer.Password)
+		ProxySocket.Send(If(UseLogin, New Byte() {&H5, &H2, &H0, &H2}, New Byte() {&H5, &H1, &H0}))
+		Dim MethodReply = ReceiveExactly(ProxySocket, 2)
+		If MethodReply(0) <> &H5 Then Throw New Exception("Proxy response error.")
+		If MethodReply(1) = &HFF Then Throw New Exception("No supported proxy authentication methods offered.")
+		If MethodReply(1) = &H2 Then
+			Dim Login As New List(Of Byte) From {&H1}
+			Login.Add(CByte(ProxyServer.UserID.Length))
+			Login.AddRange(Text.Encoding.ASCII.GetBytes(ProxyServer.UserID))
+			Login.Add(CByte(ProxyServer.Password.Length))
+			Login.AddRange(Text.Encoding.ASCII.GetBytes(ProxyServer.Password))
+			ProxySocket.Send(Login.ToArray())
+			If ReceiveExactly(ProxySocket, 2)(1) <> &H0 Then Throw New Exception("Proxy authentication failure.")
+		ElseIf MethodReply(1) <> &H0 Then
+			Throw New Exception("Proxy response error.")
+		End If
+
+		' CONNECT to the resolved IPv4 address; the port goes in network byte order.
+		Dim ConnectRequest As New List(Of Byte) From {&H5, &H1, &H0, &H1}
+		ConnectRequest.AddRange(RemoteEndPoint.Address.GetAddressBytes())
+		ConnectRequest.Add(CByte(RemoteEndPoint.Port >> 8))
+		ConnectRequest.Add(CByte(RemoteEndPoint.Port And &HFF))
+		ProxySocket.Send(ConnectRequest.ToArray())
+		Dim ConnectReply = ReceiveExactly(ProxySocket, 4)
+		If ConnectReply(1) <> &H0 Then Throw New Exception("SOCKS ERROR. CODE: " & ConnectReply(1).ToString())
+		' The reply ends with the proxy's bound address (by address type) and port, which are skipped.
+		Select Case ConnectReply(3)
+			Case &H1 : ReceiveExactly(ProxySocket, 4 + 2)
+			Case &H4 : ReceiveExactly(ProxySocket, 16 + 2)
+			Case Else : ReceiveExactly(ProxySocket, ReceiveExactly(ProxySocket, 1)(0) + 2)
+		End Select
+		ProxySocket.ReceiveTimeout = 0
+	End Sub
+
+	Private Function ReceiveExactly(ProxySocket As Socket, Count As Integer) As Byte()
+		Dim Buffer(Count - 1) As Byte
+		Dim Received As Integer = 0
+		While Received < Count
+			Dim Read = ProxySocket.Receive(Buffer, Received, Count - Received, SocketFlags.None)
+			If Read = 0 Then Throw New Exception("No reponse from proxy server.")
+			Received += Read
+		End While
+		Return Buffer
 	End Function
 #End Region
 
