@@ -74,10 +74,13 @@ Namespace CGCFv2
              Optional ByVal CALVIZOKeepAlive As Boolean = False
         )
 
-            ' Convert the interfaces to the type names loaded into the memory
-            InterfaceAssemblies.Add(System.Reflection.Assembly.Load("ixdeMex.Framework.FF"))
+            ' Convert the interfaces to the type names loaded into the memory: the given assemblies
+            ' plus this one, which holds the base types (CALVIZOResponseObject, CALVIZOException)
+            Dim PayloadAssemblies As New List(Of Assembly)
+            If InterfaceAssemblies IsNot Nothing Then PayloadAssemblies.AddRange(InterfaceAssemblies)
+            If Not PayloadAssemblies.Contains(GetType(CALVIZOClientBase).Assembly) Then PayloadAssemblies.Add(GetType(CALVIZOClientBase).Assembly)
 
-            For Each thisAssy As Assembly In InterfaceAssemblies
+            For Each thisAssy As Assembly In PayloadAssemblies
                 Dim thisAssyTypes As List(Of Type) = thisAssy.GetTypes.ToList
                 Dim trimmed As List(Of Type) = thisAssyTypes.Where(Function(x) x.FullName.Contains(".My.") = False).ToList
                 Me.InterfaceTypes.AddRange(

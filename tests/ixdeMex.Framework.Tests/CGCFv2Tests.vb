@@ -1,0 +1,65 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports ixdeMex.Framework.CGCFv2
+Imports ixdeMex.Framework.CommsV2
+Imports Xunit
+
+Public Class GreetingServer
+    Inherits CALVIZOServerBase
+
+    Public Function Greet(name As String) As CALVIZOResponseObject(Of String)
+        Return New CALVIZOResponseObject(Of String)("Hello " & name)
+    End Function
+
+    Public Function Refuse(name As String) As CALVIZOResponseObject(Of String)
+        Return New CALVIZOResponseObject(Of String)(New InvalidOperationException("No entry for " & name))
+    End Function
+End Class
+
+Public Class GreetingClient
+    Inherits CALVIZOClientBase
+
+    Public Overrides Property DefaultRPCTimeout As Integer = 5000
+
+    Public Function Ask(functionName As String, name As String) As String
+        Return GetResponse(Of String)(functionName, name)
+    End Function
+End Class
+
+Public Class CGCFv2Tests
+    Implements IDisposable
+
+    Private ReadOnly Server As New GreetingServer
+    Private ReadOnly Client As New GreetingClient
+
+    Public Sub New()
+        Dim probe As New TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
+
+        Server.Start(port, New List(Of Reflection.Assembly), New List(Of Type))
+        Client.Connect(New TCPClientSettings With {.RemoteHost = "127.0.0.1", .RemotePort = port, .ConnectSynchronously = True},
+                       New List(Of Reflection.Assembly) From {GetType(CGCFv2Tests).Assembly},
+                       PayloadFormat.UnEncryptedXML, New List(Of Type))
+    End Sub
+
+    <Fact>
+    Public Sub NamedCall_ReturnsTheServersReply()
+        Assert.Equal("Hello World", Client.Ask("Greet", "World"))
+    End Sub
+
+    <Fact>
+    Public Sub ServerErrors_AreThrownOnTheClient()
+        Dim refused = Assert.Throws(Of InvalidOperationException)(Sub() Client.Ask("Refuse", "Bob"))
+        Assert.Equal("No entry for Bob", refused.Message)
+
+        Dim unknown = Assert.Throws(Of CALVIZOConfigurationException)(Sub() Client.Ask("NoSuchMethod", "Bob"))
+        Assert.Contains("NoSuchMethod", unknown.Message)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Client.Disconnect()
+        Server.Shutdown()
+    End Sub
+End Class
