@@ -47,6 +47,8 @@ Public Class CGCFv2Tests
     <Fact>
     Public Sub NamedCall_ReturnsTheServersReply()
         Assert.Equal("Hello World", Client.Ask("Greet", "World"))
+        ' The keep-alive call is served by the server base itself
+        Assert.Null(Client.Ping().Ex)
     End Sub
 
     <Fact>

@@ -74,6 +74,7 @@ Public MustInherit Class CALVIZOServerBase
         AddHandler myMultiServer.NewDataReceived, AddressOf NewDataReceived
         AddHandler myMultiServer.ConnectionDropped, AddressOf ConnectionDropped
         AddHandler myMultiServer.SendBandwidthUsageUpdated, AddressOf SendBandwidthUsageUpdatedHandler
+        AddHandler myMultiServer.NewConnectionReceived, AddressOf NewConnectionReceivedHandler
         myMultiServer.Start(ListenPort)
     End Sub
 
@@ -653,6 +654,10 @@ Public MustInherit Class CALVIZOServerBase
 
 #End Region
 
+    Private Sub NewConnectionReceivedHandler(NewConnection As CommsV2.TCPMultiServerConnection)
+        RaiseEvent NewConnectionReceived(NewConnection)
+    End Sub
+
     Private Sub SendBandwidthUsageUpdatedHandler(sender As CommsV2.TCPMultiServer, NewBandwidth As Double)
         'Just pass it up the chain
         RaiseEvent SendBandwidthUsageUpdated(Me, NewBandwidth)
@@ -744,6 +749,10 @@ Public MustInherit Class CALVIZOServerBase
 #End Region
 
 #Region "Generic Return Methods"
+    Public Function Ping() As CALVIZOResponseObject(Of Object)
+        Return New CALVIZOResponseObject(Of Object)
+    End Function
+
     Public Function GetCriticalEventHash_CALVIZO_INCLUDE_CONNECTION(Connection As CommsV2.TCPMultiServerConnection) As CALVIZOResponseObject(Of Int64)
         Try
             Return New CALVIZOResponseObject(Of Int64)(Connection.EventCounter)

@@ -11,6 +11,7 @@ Namespace CommsV2
     Public Class TCPMultiServer
 
 #Region "Public Events"
+        Public Event NewConnectionReceived(NewConnection As TCPMultiServerConnection)
         Public Event NewDataReceived(Sender As TCPMultiServerConnection, NewData As Byte())
         Public Event ConnectionDropped(Sender As TCPMultiServer, DroppedConnection As TCPMultiServerConnection)
         ''' <summary>Raised once a second with the send rate of all connections, in kB/s.</summary>
@@ -95,6 +96,7 @@ Namespace CommsV2
             SyncLock ConnectionList
                 ConnectionList.Add(newConnection)
             End SyncLock
+            RaiseEvent NewConnectionReceived(newConnection)
 
             Try
                 newConnection.Start()
