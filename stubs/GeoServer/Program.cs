@@ -1,5 +1,5 @@
 // Stand-in for the GeoServer (another program, not in this repository): a console program that serves the
-// launcher's calls on 127.0.0.1 from Data/GeoServer.xml.
+// launcher's calls on the port given (clients on this machine use 127.0.0.1) from Data/GeoServer.xml.
 //   GeoServer.exe [port (default 13020)] [data file (default Data/GeoServer.xml beside the program)]
 using System;
 using System.IO;
@@ -23,7 +23,7 @@ namespace GeoServer
 
             var server = GeoServerStandIn.FromDataFile(dataFile, TimeSpan.FromSeconds(5));
             server.Start(port);
-            Console.WriteLine($"GeoServer stand-in listening on 127.0.0.1:{port} (data: {dataFile}); Ctrl+C stops it.");
+            Console.WriteLine($"GeoServer stand-in listening on port {port} (data: {dataFile}); Ctrl+C stops it.");
 
             var stop = new ManualResetEventSlim();
             Console.CancelKeyPress += (s, e) => { e.Cancel = true; stop.Set(); };
