@@ -172,8 +172,8 @@ namespace ixdeMex.Launcher.Desktop
                             string proxyPassword,
                             bool synchronous = false)
         {
-            // Connect does nothing unless the proxy is Ready or has never connected.
-            if (Status != ConnectionStatus.Ready && Status != ConnectionStatus.NeverConnected) return;
+            // Connect does nothing unless the proxy is closed, failed or has never connected.
+            if (Status != ConnectionStatus.Closed && Status != ConnectionStatus.OnError && Status != ConnectionStatus.NotStarted) return;
 
             TCPClientSettings settings = new TCPClientSettings()
             {
@@ -201,7 +201,7 @@ namespace ixdeMex.Launcher.Desktop
                                             .AddAssembly(typeof(GetLauncherSmartSearchResultsCountRequest).Assembly)
                                             .AddAssembly(typeof(LauncherUserDTO).Assembly);
 
-            base.Connect(settings, types, PayloadFormat.Binary, false);
+            base.Connect(settings, types, PayloadFormat.CustomBinary, false);
         }
 
         /// <summary>
@@ -262,18 +262,18 @@ namespace ixdeMex.Launcher.Desktop
         {
             switch (Status)
             {
-                case ConnectionStatus.NeverConnected:
-                    return LauncherConnectionStatus.NeverConnected;
-                case ConnectionStatus.Connected:
-                    return LauncherConnectionStatus.Connected;
+                case ConnectionStatus.Closed:
+                    return LauncherConnectionStatus.Closed;
+                case ConnectionStatus.OnError:
+                    return LauncherConnectionStatus.OnError;
+                case ConnectionStatus.Listening:
+                    return LauncherConnectionStatus.Listening;
                 case ConnectionStatus.Connecting:
                     return LauncherConnectionStatus.Connecting;
-                case ConnectionStatus.Disconnected:
-                    return LauncherConnectionStatus.Disconnected;
-                case ConnectionStatus.Ready:
-                    return LauncherConnectionStatus.Ready;
-                case ConnectionStatus.Reconnecting:
-                    return LauncherConnectionStatus.Reconnecting;
+                case ConnectionStatus.Connected:
+                    return LauncherConnectionStatus.Connected;
+                case ConnectionStatus.NotStarted:
+                    return LauncherConnectionStatus.NotStarted;
                 default:
                     // Any base status not listed here throws, so a new base status needs its own
                     // case.

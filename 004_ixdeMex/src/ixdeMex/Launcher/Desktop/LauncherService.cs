@@ -27,13 +27,13 @@ namespace ixdeMex.Launcher.Desktop
 
         public void Launch(string exePath, string username, string passwordHash, Server server, Version version)
         {
-            // Username and password hash are required only in Manual mode; ActiveThenManual passes
+            // Username and password hash are required only in Credentials mode; ActiveDirectoryCredentials passes
             // them as well but does not check them here.
             if (!File.Exists(exePath))
                 throw new ArgumentException($"{exePath} does not exist", nameof(exePath));
-            if (server.Authentication == GeoServer.GeoExplorerServerSelector.Types.CredentialsAuthenticationMode.Manual && string.IsNullOrEmpty(username))
+            if (server.Authentication == GeoServer.GeoExplorerServerSelector.Types.CredentialsAuthenticationMode.Credentials && string.IsNullOrEmpty(username))
                 throw new ArgumentException($"cannot be null or empty", nameof(username));
-            if (server.Authentication == GeoServer.GeoExplorerServerSelector.Types.CredentialsAuthenticationMode.Manual && string.IsNullOrEmpty(passwordHash))
+            if (server.Authentication == GeoServer.GeoExplorerServerSelector.Types.CredentialsAuthenticationMode.Credentials && string.IsNullOrEmpty(passwordHash))
                 throw new ArgumentException($"cannot be null or empty", nameof(passwordHash));
 
             // use dispatcher to switch to the UI thread
@@ -95,21 +95,21 @@ namespace ixdeMex.Launcher.Desktop
 
             switch (server.Authentication)
             {
-                case GeoServer.GeoExplorerServerSelector.Types.CredentialsAuthenticationMode.Manual:
+                case GeoServer.GeoExplorerServerSelector.Types.CredentialsAuthenticationMode.Credentials:
                     launchArguments += " -cu " + QuoteArgument(username) + " -cp " + QuoteArgument(passwordHash);
                     break;
-                case GeoServer.GeoExplorerServerSelector.Types.CredentialsAuthenticationMode.Active:
+                case GeoServer.GeoExplorerServerSelector.Types.CredentialsAuthenticationMode.ActiveDirectory:
                     launchArguments += " -ad";
                     break;
-                case GeoServer.GeoExplorerServerSelector.Types.CredentialsAuthenticationMode.ActiveThenManual:
+                case GeoServer.GeoExplorerServerSelector.Types.CredentialsAuthenticationMode.ActiveDirectoryCredentials:
                     launchArguments += " -adc -cu " + QuoteArgument(username) + " -cp " + QuoteArgument(passwordHash);
                     break;
             }
             
-            // In Automatic or any other proxy mode, no proxy switches are added.
-            if (server.ProxyMode == ProxyMode.Manual)
+            // In Disabled or any other proxy mode, no proxy switches are added.
+            if (server.ProxyMode == ProxyMode.Socks5)
                 launchArguments += $" -pm {server.ProxyMode} -ph {QuoteArgument(server.ProxyHost)} -pu {QuoteArgument(server.ProxyUsername)} -pp {QuoteArgument(server.ProxyPassword)}";
-            else if (server.ProxyMode == ProxyMode.Project)
+            else if (server.ProxyMode == ProxyMode.Relay)
                 launchArguments += $" -pm {server.ProxyMode} -pg {server.ProxyProjectGUID}";
             
             return launchArguments;
