@@ -15,7 +15,7 @@ namespace ixdeMex.Framework.WPF.Interactivity
     /// <summary>
     /// Class Export Data Grid C S V File Action
     /// </summary>
-    public class ExportDataGridCSVFileAction : Microsoft.Xaml.Behaviors.TriggerAction<FrameworkElement>
+    public class ExportDataGridCSVFileAction : System.Windows.Interactivity.TriggerAction<FrameworkElement>
     {
         /// <summary>
         /// The grid whose rows are exported; when it is null, Invoke does nothing.

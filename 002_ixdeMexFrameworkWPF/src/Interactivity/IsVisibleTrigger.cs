@@ -1,4 +1,4 @@
-using Microsoft.Xaml.Behaviors;
+using System.Windows.Interactivity;
 using System.Windows;
 
 namespace ixdeMex.Framework.WPF.Interactivity

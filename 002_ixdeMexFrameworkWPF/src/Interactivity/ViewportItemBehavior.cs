@@ -1,7 +1,7 @@
 using System.Reflection;
 using System.Windows;
 using System.Windows.Data;
-using Microsoft.Xaml.Behaviors;
+using System.Windows.Interactivity;
 
 namespace ixdeMex.Framework.WPF.Interactivity
 {
@@ -9,7 +9,7 @@ namespace ixdeMex.Framework.WPF.Interactivity
     /// Attaches a boolean DependencyProperty from the ViewportBehavior which will return whether the SourceObject is currently in the viewport.
     /// The TargetObject will then recieve that value through that TargetProperty
     /// </summary>
-    public class ViewportItemBehavior : Microsoft.Xaml.Behaviors.Behavior<FrameworkElement>
+    public class ViewportItemBehavior : System.Windows.Interactivity.Behavior<FrameworkElement>
     {
         #region "Dependency Properties"
 
