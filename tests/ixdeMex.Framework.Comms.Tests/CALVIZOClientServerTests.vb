@@ -182,4 +182,86 @@ Public Class CALVIZOClientServerTests
 		Assert.Equal("Connecting,OnError", String.Join(",", statuses))
 	End Sub
 
+	<Fact>
+	Public Sub ConnectsThroughASOCKS5ProxyWithLogin()
+		Using proxy As New Socks5TestProxy
+			Dim client As New TestClient With {.DefaultRPCTimeout = 5000}
+			Dim viaProxy = Settings(_Port)
+			viaProxy.ProxyServer = New ProxyServerSettings With {.ProxyHost = IPAddress.Loopback.ToString(), .ProxyPort = proxy.Port, .UserID = "surveyor", .Password = "secret"}
+
+			client.Connect(viaProxy, Types(), PayloadFormat.CustomBinary, False)
+
+			Assert.Equal("Hello Bo", client.Invoke(Of String)("Greet", "Bo", 1))
+			Assert.Equal("surveyor:secret", proxy.Login)
+			Assert.Equal(_Port, proxy.TargetPort)
+			client.Disconnect()
+		End Using
+	End Sub
+
+End Class
+
+''' <summary>
+''' A one-connection SOCKS5 proxy (user/password login, CONNECT to IPv4) that relays both ways.
+''' </summary>
+Public Class Socks5TestProxy
+	Implements IDisposable
+
+	Private ReadOnly _Listener As New TcpListener(IPAddress.Loopback, 0)
+	Public ReadOnly Property Port As Integer
+	Public Property Login As String
+	Public Property TargetPort As Integer
+
+	Public Sub New()
+		_Listener.Start()
+		Port = CType(_Listener.LocalEndpoint, IPEndPoint).Port
+		Dim worker As New Thread(AddressOf Serve) With {.IsBackground = True}
+		worker.Start()
+	End Sub
+
+	Private Sub Serve()
+		Try
+			Dim client = _Listener.AcceptTcpClient()
+			Dim stream = client.GetStream()
+			Dim greeting = Read(stream, 2)
+			Dim methods = Read(stream, greeting(1))
+			stream.Write({&H5, &H2}, 0, 2)
+			Read(stream, 1)
+			Dim user = Text.Encoding.ASCII.GetString(Read(stream, Read(stream, 1)(0)))
+			Dim password = Text.Encoding.ASCII.GetString(Read(stream, Read(stream, 1)(0)))
+			Login = user & ":" & password
+			stream.Write({&H1, &H0}, 0, 2)
+			Dim request = Read(stream, 10)
+			TargetPort = request(8) * 256 + request(9)
+			Dim target As New TcpClient
+			target.Connect(New IPAddress(request.Skip(4).Take(4).ToArray()), TargetPort)
+			stream.Write({&H5, &H0, &H0, &H1, 0, 0, 0, 0, 0, 0}, 0, 10)
+			Dim upstream = target.GetStream()
+			Dim back As New Thread(Sub() Pump(upstream, stream)) With {.IsBackground = True}
+			back.Start()
+			Pump(stream, upstream)
+		Catch ex As Exception
+		End Try
+	End Sub
+
+	Private Shared Sub Pump(source As NetworkStream, destination As NetworkStream)
+		Try
+			source.CopyTo(destination)
+		Catch ex As Exception
+		End Try
+	End Sub
+
+	Private Shared Function Read(stream As NetworkStream, count As Integer) As Byte()
+		Dim buffer(count - 1) As Byte
+		Dim offset = 0
+		While offset < count
+			Dim n = stream.Read(buffer, offset, count - offset)
+			If n = 0 Then Throw New IO.EndOfStreamException()
+			offset += n
+		End While
+		Return buffer
+	End Function
+
+	Public Sub Dispose() Implements IDisposable.Dispose
+		_Listener.Stop()
+	End Sub
 End Class
