@@ -35,7 +35,7 @@ Namespace Collections
     Friend _Scheduler As IScheduler
 
     ' ReSharper disable once InconsistentNaming
-    Friend _SignalReset As IObservable(Of Reactive.Unit)
+    Friend _SignalReset As IObservable(Of Global.System.Reactive.Unit)
     ' ReSharper restore FieldCanBeMadeReadOnly.Global
     ' ReSharper disable once InconsistentNaming
     Friend _DisposeSource As Boolean
@@ -133,7 +133,7 @@ Namespace Collections
     Public Sub SignalReset(Of T)(signalReset As IObservable(Of T)) Implements IDerivedCollectionBuilder(Of TSource, TValue).SignalReset
       ' Any signal type is projected to Unit, so only the timing of emissions matters, not their
       ' values.
-      _SignalReset = signalReset.Select(Function(x) Reactive.Unit.Default)
+      _SignalReset = signalReset.Select(Function(x) Global.System.Reactive.Unit.Default)
     End Sub
 
     Public Sub DisposeSourceCollection(value As Boolean) Implements IDerivedCollectionBuilder(Of TSource, TValue).DisposeSourceCollection

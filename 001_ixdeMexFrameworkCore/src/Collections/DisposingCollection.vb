@@ -48,7 +48,7 @@ Namespace Collections
 
       ClearItems()
 
-      For Each item In itemList
+      For Each item As T In itemList
         item.Dispose()
       Next
 

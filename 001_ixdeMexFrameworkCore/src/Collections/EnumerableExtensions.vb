@@ -560,7 +560,7 @@ Public Module EnumerableExtensions
         ' Add and Replace both count, so an item set through the indexer is reported as added;
         ' Move and Reset are not reported. SelectMany turns a multi-item add into one emission per
         ' item.
-        Return source.GetCollectionChangedObservable.Where(Function(x) (x.EventArgs.Action = NotifyCollectionChangedAction.Add OrElse x.EventArgs.Action = NotifyCollectionChangedAction.Replace) AndAlso x.EventArgs.NewItems.Count >= 1) _
+        Return source.WhenCollectionChanged().Where(Function(x) (x.EventArgs.Action = NotifyCollectionChangedAction.Add OrElse x.EventArgs.Action = NotifyCollectionChangedAction.Replace) AndAlso x.EventArgs.NewItems.Count >= 1) _
                                                     .SelectMany(Function(x) x.EventArgs.NewItems.Cast(Of T))
     End Function
 
@@ -577,7 +577,7 @@ Public Module EnumerableExtensions
         ' items, because it raises a reset without OldItems. A Replace reports the replaced item
         ' here and the new one through WhenItemAdded. Testing Action first means OldItems, which
         ' is Nothing for a reset, is never read.
-        Return source.GetCollectionChangedObservable.Where(Function(x) (x.EventArgs.Action = NotifyCollectionChangedAction.Remove OrElse x.EventArgs.Action = NotifyCollectionChangedAction.Replace) AndAlso x.EventArgs.OldItems.Count >= 1) _
+        Return source.WhenCollectionChanged().Where(Function(x) (x.EventArgs.Action = NotifyCollectionChangedAction.Remove OrElse x.EventArgs.Action = NotifyCollectionChangedAction.Replace) AndAlso x.EventArgs.OldItems.Count >= 1) _
                                                .SelectMany(Function(x) x.EventArgs.OldItems.Cast(Of T))
 
     End Function
@@ -591,7 +591,7 @@ Public Module EnumerableExtensions
     ''' <remarks>Based from http://reactivex.io/documentation/examples.html</remarks>
     <Runtime.CompilerServices.Extension()>
     Public Function WhenReset(Of T)(ByVal source As DynamicData.Binding.IObservableCollection(Of T)) As IObservable(Of Unit)
-        Return source.GetCollectionChangedObservable.Where(Function(x) x.EventArgs.Action = NotifyCollectionChangedAction.Reset).ToUnit()
+        Return source.WhenCollectionChanged().Where(Function(x) x.EventArgs.Action = NotifyCollectionChangedAction.Reset).ToUnit()
     End Function
 
     ''' <summary>

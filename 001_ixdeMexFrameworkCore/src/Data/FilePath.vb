@@ -14,7 +14,7 @@ Public Structure FilePath
 
     Public ReadOnly Property Exists As Boolean
         Get
-            Return IO.File.Exists(Location)
+            Return Global.System.IO.File.Exists(Location)
         End Get
     End Property
 

@@ -14,3 +14,13 @@ Namespace Data
     End Interface
 
 End Namespace
+
+Namespace Data
+
+    ''' <summary>
+    ''' A converter from text to some type; IStringTypeConverter(Of TOutput) names the type.
+    ''' </summary>
+    Public Interface IStringTypeConverter
+    End Interface
+
+End Namespace

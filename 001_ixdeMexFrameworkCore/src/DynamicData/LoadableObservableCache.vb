@@ -78,10 +78,14 @@ Public Class LoadableObservableCache(Of TObject, TKey)
     End Function
 
 
-    Public Function Connect(Optional predicate As Func(Of TObject, Boolean) = Nothing) As System.IObservable(Of IChangeSet(Of TObject, TKey)) Implements IConnectableCache(Of TObject, TKey).Connect
-        Return Me._Cache.Connect(predicate)
+    Public Function Connect(Optional predicate As Func(Of TObject, Boolean) = Nothing, Optional suppressEmptyChangeSets As Boolean = True) As System.IObservable(Of IChangeSet(Of TObject, TKey)) Implements IConnectableCache(Of TObject, TKey).Connect
+        Return Me._Cache.Connect(predicate, suppressEmptyChangeSets)
     End Function
 
+
+    Public Function Preview(Optional predicate As Func(Of TObject, Boolean) = Nothing) As System.IObservable(Of IChangeSet(Of TObject, TKey)) Implements IConnectableCache(Of TObject, TKey).Preview
+        Return Me._Cache.Preview(predicate)
+    End Function
 
     Public Function WhenStateChanged() As System.IObservable(Of LoadableState) Implements ILoadable.WhenStateChanged
         Throw New NotImplementedException()

@@ -16,14 +16,14 @@ Namespace MVVM
         ''' Strings are matched directly with DefaultTextFilter, and the typed text also becomes the
         ''' new entry through addNewItemFactory.
         ''' </summary>
-        Public Shared Function Create(resultsFactory As Func(Of Task(Of IEnumerable(Of String))), Optional canExecuteSource As IObservable(Of Boolean) = Nothing, Optional resetFilter As IObservable(Of Reactive.Unit) = Nothing, Optional addNewItemFactory As Func(Of String, String) = Nothing) As AutoCompleteViewModel(Of String)
+        Public Shared Function Create(resultsFactory As Func(Of Task(Of IEnumerable(Of String))), Optional canExecuteSource As IObservable(Of Boolean) = Nothing, Optional resetFilter As IObservable(Of Global.System.Reactive.Unit) = Nothing, Optional addNewItemFactory As Func(Of String, String) = Nothing) As AutoCompleteViewModel(Of String)
             Return New AutoCompleteViewModel(Of String)(resultsFactory, Function(result, searchText) DefaultTextFilter(result, searchText), canExecuteSource, resetFilter, addNewItemFactory)
         End Function
 
         ''' <summary>
         ''' The selector turns each item into text, which is then matched with DefaultTextFilter.
         ''' </summary>
-        Public Shared Function Create(Of T)(resultsFactory As Func(Of Task(Of IEnumerable(Of T))), resultsFilter As Func(Of T, String), Optional canExecuteSource As IObservable(Of Boolean) = Nothing, Optional resetFilter As IObservable(Of Reactive.Unit) = Nothing, Optional addNewItemFactory As Func(Of String, T) = Nothing) As AutoCompleteViewModel(Of T)
+        Public Shared Function Create(Of T)(resultsFactory As Func(Of Task(Of IEnumerable(Of T))), resultsFilter As Func(Of T, String), Optional canExecuteSource As IObservable(Of Boolean) = Nothing, Optional resetFilter As IObservable(Of Global.System.Reactive.Unit) = Nothing, Optional addNewItemFactory As Func(Of String, T) = Nothing) As AutoCompleteViewModel(Of T)
             Return New AutoCompleteViewModel(Of T)(resultsFactory, Function(result, searchText) DefaultTextFilter(resultsFilter(result), searchText), canExecuteSource, resetFilter, addNewItemFactory)
         End Function
 
@@ -31,7 +31,7 @@ Namespace MVVM
         ''' The predicate is used as given and receives each item together with the current
         ''' SearchText.
         ''' </summary>
-        Public Shared Function Create(Of T)(resultsFactory As Func(Of Task(Of IEnumerable(Of T))), resultsFilter As Func(Of T, String, Boolean), Optional canExecuteSource As IObservable(Of Boolean) = Nothing, Optional resetFilter As IObservable(Of Reactive.Unit) = Nothing, Optional addNewItemFactory As Func(Of String, T) = Nothing) As AutoCompleteViewModel(Of T)
+        Public Shared Function Create(Of T)(resultsFactory As Func(Of Task(Of IEnumerable(Of T))), resultsFilter As Func(Of T, String, Boolean), Optional canExecuteSource As IObservable(Of Boolean) = Nothing, Optional resetFilter As IObservable(Of Global.System.Reactive.Unit) = Nothing, Optional addNewItemFactory As Func(Of String, T) = Nothing) As AutoCompleteViewModel(Of T)
             Return New AutoCompleteViewModel(Of T)(resultsFactory, resultsFilter, canExecuteSource, resetFilter, addNewItemFactory)
         End Function
 
@@ -170,61 +170,6 @@ Namespace MVVM
             If String.IsNullOrEmpty(searchText) Then Return True
             If String.IsNullOrEmpty(resultText) Then Return False
             Return resultText.IndexOf(searchText, StringComparison.OrdinalIgnoreCase) >= 0
-        End Function
-
-    End Class
-
-    Partial Public MustInherit Class AutoCompleteViewModelBase(Of T)
-        Inherits AutoCompleteViewModel
-        Implements IAutoCompleteViewModel(Of T)
-
-        Protected Property AddNewItemFactory As Func(Of String, T)
-
-        Public Property AllItems As IEnumerable(Of T) Implements IAutoCompleteViewModel(Of T).AllItems
-            Get
-                Return _AllItems
-            End Get
-            Protected Set(value As IEnumerable(Of T))
-                Me.SetValue(_AllItems, value, Nothing, "AllItems", False)
-            End Set
-        End Property
-
-        Public Property AvailableItems As IEnumerable(Of T) Implements IAutoCompleteViewModel(Of T).AvailableItems
-            Get
-                Return _AvailableItems
-            End Get
-            Private Set(value As IEnumerable(Of T))
-                Me.SetValue(_AvailableItems, value, Nothing, "AvailableItems", False)
-            End Set
-        End Property
-
-        Public ReadOnly Property SelectedItems As DynamicData.Binding.ObservableCollectionExtended(Of T)
-
-        ''' <summary>
-        ''' Returns Nothing, not an empty list, when no items have been given.
-        ''' </summary>
-        Private Function GetFilteredItems(allItems As IEnumerable(Of T)) As IEnumerable(Of T)
-            If allItems Is Nothing Then Return Nothing
-
-            ' Items already in SelectedItems are never offered again. ToList makes the result a
-            ' list, so the new entry can be inserted at the front.
-            Dim filteredItems = allItems.Where(Function(x) Not SelectedItems.Contains(x) AndAlso _ResultsFilter.Invoke(x, SearchText)).ToList
-
-            ' if there is search text add new item at position 0
-            If (Not String.IsNullOrEmpty(SearchText)) AndAlso AddNewItemFactory IsNot Nothing Then
-                ' The factory may return Nothing to offer no new entry.
-                Dim newItem = AddNewItemFactory.Invoke(SearchText)
-
-                If Not newItem Is Nothing Then
-                    ' if item already exists return the filtered items unchanged
-                    If allItems.Any(Function(x) newItem.Equals(x)) Then Return filteredItems
-
-                    ' Position 0 puts the new entry ahead of every matching item.
-                    filteredItems.Insert(0, newItem)
-                End If
-            End If
-
-            Return filteredItems
         End Function
 
     End Class

@@ -12,6 +12,7 @@ Namespace MVVM
 	''' </summary>
 	Public MustInherit Class AutoCompleteViewModelBase(Of T)
 		Inherits AutoCompleteViewModel
+		Implements IAutoCompleteViewModel(Of T)
 
 		Private ReadOnly _ResultsFilter As Func(Of T, String, Boolean)
 		Private _AddNewItemFactory As Func(Of String, T)
@@ -31,7 +32,7 @@ Namespace MVVM
 			If resetFilter IsNot Nothing Then
 				' Reset only runs after a load. Clearing IsLoaded also clears AllItems, so the
 				' next Show loads the results again.
-				resetFilter.Where(Function() IsLoaded).
+				resetFilter.Where(Function(x) IsLoaded).
 							Subscribe(Sub() Reset()).
 							DisposeWith(Me)
 			End If
@@ -42,8 +43,8 @@ Namespace MVVM
 							ToUnit(),
 						Me.WhenPropertyChanged(Function(x) x.SearchText).
 							ToUnit().
-							Where(Function() IsLoaded)).
-				Select(Function() AllItems).
+							Where(Function(x) IsLoaded)).
+				Select(Function(x) AllItems).
 				Subscribe(Sub(x) AvailableItems = GetFilteredItems(x))
 			' Results load on demand the first time Show turns true. Nothing starts when results
 			' are already loaded or a load is running.
@@ -55,7 +56,7 @@ Namespace MVVM
 			' Unloading drops the cached items. Through the merge above, this also sets
 			' AvailableItems to Nothing.
 			Me.WhenPropertyChanged(Function(x) x.IsLoaded).
-				Where(Function() Not IsLoaded).
+				Where(Function(x) Not IsLoaded).
 				Subscribe(Sub() AllItems = Nothing)
 		End Sub
 
@@ -68,7 +69,7 @@ Namespace MVVM
 			End Set
 		End Property
 
-		Public Property AllItems As IEnumerable(Of T)
+		Public Property AllItems As IEnumerable(Of T) Implements IAutoCompleteViewModel(Of T).AllItems
 			Get
 				Return _AllItems
 			End Get
@@ -77,7 +78,7 @@ Namespace MVVM
 			End Set
 		End Property
 
-		Public Property AvailableItems As IEnumerable(Of T)
+		Public Property AvailableItems As IEnumerable(Of T) Implements IAutoCompleteViewModel(Of T).AvailableItems
 			Get
 				Return _AvailableItems
 			End Get
@@ -86,7 +87,7 @@ Namespace MVVM
 			End Set
 		End Property
 
-		Public ReadOnly Property SelectedItems As ObservableCollectionExtended(Of T)
+		Public ReadOnly Property SelectedItems As ObservableCollectionExtended(Of T) Implements IAutoCompleteViewModel(Of T).SelectedItems
 			Get
 				Return _SelectedItems
 			End Get
@@ -113,159 +114,6 @@ Namespace MVVM
 			End If
 
 			Return filteredItems
-		End Function
-
-	End Class
-
-	''' <summary>
-	''' Non-generic base that owns the load command and the loading, search and visibility state.
-	''' </summary>
-	Public MustInherit Class AutoCompleteViewModel
-		Inherits DisposableViewModel
-
-		Public Shared Function Create(
-					resultsFactory As Func(Of Task(Of IEnumerable(Of String))),
-					Optional canExecuteSource As IObservable(Of Boolean) = Nothing,
-					Optional resetFilter As IObservable(Of Unit) = Nothing,
-					Optional addNewItemFactory As Func(Of String, String) = Nothing) As AutoCompleteViewModel(Of String)
-			Return New AutoCompleteViewModel(Of String)(resultsFactory,
-														Function(result, searchText) DefaultTextFilter(result, searchText),
-														canExecuteSource,
-														resetFilter,
-														addNewItemFactory)
-		End Function
-
-		Public Shared Function Create(Of T)(
-					resultsFactory As Func(Of Task(Of IEnumerable(Of T))),
-					resultsFilter As Func(Of T, String),
-					Optional canExecuteSource As IObservable(Of Boolean) = Nothing,
-					Optional resetFilter As IObservable(Of Unit) = Nothing,
-					Optional addNewItemFactory As Func(Of String, T) = Nothing) As AutoCompleteViewModel(Of T)
-			' Each item is turned into its text on every filter pass and then matched with
-			' DefaultTextFilter.
-			Return New AutoCompleteViewModel(Of T)(resultsFactory,
-													Function(result, searchText) DefaultTextFilter(resultsFilter.Invoke(result), searchText),
-													canExecuteSource,
-													resetFilter,
-													addNewItemFactory)
-		End Function
-
-		Public Shared Function Create(Of T)(
-					resultsFactory As Func(Of Task(Of IEnumerable(Of T))),
-					resultsFilter As Func(Of T, String, Boolean),
-					Optional canExecuteSource As IObservable(Of Boolean) = Nothing,
-					Optional resetFilter As IObservable(Of Unit) = Nothing,
-					Optional addNewItemFactory As Func(Of String, T) = Nothing) As AutoCompleteViewModel(Of T)
-			Return New AutoCompleteViewModel(Of T)(resultsFactory,
-													resultsFilter,
-													canExecuteSource,
-													resetFilter,
-													addNewItemFactory)
-		End Function
-
-		Private _LoadResultsCommand As IObservableCommand
-
-		Public Sub New(canExecuteSource As IObservable(Of Boolean))
-			If canExecuteSource Is Nothing Then
-				' Without a source, loading is always allowed.
-				canExecuteSource = Observable.Return(True)
-			End If
-
-			_LoadResultsCommand = Me.CreateCommand(AddressOf LoadResultsInternalAsync, canExecuteSource).
-									DisposeWith(Me)
-
-			' Mirror the command's state so views bind to this model only.
-			LoadResultsCommand.WhenPropertyValueChanged(Function(x) x.IsEnabled).
-				Subscribe(Sub(x) IsEnabled = x)
-			LoadResultsCommand.WhenPropertyValueChanged(Function(x) x.IsExecuting).
-								Subscribe(Sub(x) IsLoading = x)
-		End Sub
-
-		Public ReadOnly Property LoadResultsCommand As IObservableCommand
-			Get
-				Return _LoadResultsCommand
-			End Get
-		End Property
-
-		Private _IsEnabled As Boolean
-
-		Public Property IsEnabled As Boolean
-			Get
-				Return _IsEnabled
-			End Get
-			Set(value As Boolean)
-				Me.SetValue(_IsEnabled, value, Nothing, "IsEnabled", False)
-			End Set
-		End Property
-
-		Private _IsLoading As Boolean
-
-		Public Property IsLoading As Boolean
-			Get
-				Return _IsLoading
-			End Get
-			Set(value As Boolean)
-				Me.SetValue(_IsLoading, value, Nothing, "IsLoading", False)
-			End Set
-		End Property
-
-		Private _IsLoaded As Boolean
-
-		Public Property IsLoaded As Boolean
-			Get
-				Return _IsLoaded
-			End Get
-			Private Set(value As Boolean)
-				Me.SetValue(_IsLoaded, value, Nothing, "IsLoaded", False)
-			End Set
-		End Property
-
-		Private _Show As Boolean
-
-		Public Property Show As Boolean
-			Get
-				Return _Show
-			End Get
-			Set(value As Boolean)
-				Me.SetValue(_Show, value, Nothing, "Show", False)
-			End Set
-		End Property
-
-		Private _SearchText As String
-
-		Public Property SearchText As String
-			Get
-				Return _SearchText
-			End Get
-			Set(value As String)
-				Me.SetValue(_SearchText, value, Nothing, "SearchText", False)
-			End Set
-		End Property
-
-		Protected Sub Reset()
-			IsLoaded = False
-		End Sub
-
-		Protected MustOverride Function LoadResultsAsync() As Task
-
-		Protected Async Function LoadResultsInternalAsync() As Task
-			Await LoadResultsAsync()
-			' Set only after LoadResultsAsync finishes without throwing. After a failure IsLoaded
-			' stays False, so the next Show tries again.
-			IsLoaded = True
-		End Function
-
-		Public Shared Function DefaultTextFilter(resultText As String, searchText As String) As Boolean
-			' Empty search text matches every result, even an empty one. Otherwise the match is a
-			' case-insensitive substring, so "AB" matches "crab".
-			If String.IsNullOrEmpty(searchText) Then
-				Return True
-			End If
-			If String.IsNullOrEmpty(resultText) Then
-				Return False
-			End If
-
-			Return resultText.IndexOf(searchText, StringComparison.OrdinalIgnoreCase) >= 0
 		End Function
 
 	End Class

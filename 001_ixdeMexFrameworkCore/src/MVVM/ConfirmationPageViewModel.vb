@@ -57,7 +57,7 @@ Namespace MVVM
         ''' through Confirm. Cancel or any other close yields False. Take(1) lets ToTask finish
         ''' without waiting for the close stream to end.
         ''' </summary>
-        Public Function GetResultAsync() As Task(Of Boolean)
+        Public Function GetResultAsync() As Task(Of Boolean) Implements INavigateTo(Of ConfirmationContext, Boolean).GetResultAsync
             Return WhenClosed _
                 .Select(Function(__) _Confirmed) _
                 .Take(1) _

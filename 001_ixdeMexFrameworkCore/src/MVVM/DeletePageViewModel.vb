@@ -16,9 +16,9 @@ Namespace MVVM
         Private _Context As DeleteContext
         Private _HasAttemptedDelete As Boolean
 
-        Public ReadOnly Property DeleteCommand As IObservableCommand
+        Public ReadOnly Property DeleteCommand As IObservableCommand = ExecuteCommand(AddressOf ExecuteDeleteAsync, WhenNotBusy)
 
-        Public ReadOnly Property DeleteCommandDescription As CommandViewModel
+        Public ReadOnly Property DeleteCommandDescription As CommandViewModel = New CommandViewModel(DeleteCommand, My.Resources.Labels.Delete, True)
 
         Public Property ItemTypeName As String
             Get
@@ -89,7 +89,7 @@ Namespace MVVM
             End Get
         End Property
 
-        Public ReadOnly Property Errors As ObservableCollectionExtended(Of String)
+        Public ReadOnly Property Errors As New ObservableCollectionExtended(Of String)
 
         Public Property ErrorMessageFormat As String
 
@@ -167,7 +167,7 @@ Namespace MVVM
             Return Task.CompletedTask
         End Function
 
-        Public Function GetResultAsync() As Task(Of Boolean)
+        Public Function GetResultAsync() As Task(Of Boolean) Implements INavigateTo(Of DeleteContext, Boolean).GetResultAsync
             Return WhenClosed.
                 Select(Function(__) _HasAttemptedDelete).
                 Take(1).

@@ -10,7 +10,7 @@ Public Module DeletePageViewModelExtensions
     ''' Helper Method for Navigating with a Context of Delete Items
     ''' </summary>
     <System.Runtime.CompilerServices.Extension()>
-    Public Sub NavigateDelete(Of T As IName)(nav As NavigationManager, context As NavigationContext, items As IEnumerable(Of T), deleteItemTaskFactory As Func(Of T, Task), Optional itemTypeName As String = "Item")
+    Public Sub NavigateDelete(Of T As IName)(nav As INavigationManager, context As NavigationContext, items As IEnumerable(Of T), deleteItemTaskFactory As Func(Of T, Task), Optional itemTypeName As String = "Item")
         ' The typed factory is wrapped to take Object. DirectCast succeeds because the page only
         ' passes back objects from Items, which are all T. An empty items sequence throws
         ' ArgumentException from DeleteContext. items is enumerated more than once, so a lazy
@@ -23,7 +23,7 @@ Public Module DeletePageViewModelExtensions
     ''' Helper Method for Navigating with a Context of Delete an Item
     ''' </summary>
     <System.Runtime.CompilerServices.Extension()>
-    Public Sub NavigateDelete(Of T As IName)(nav As NavigationManager, context As NavigationContext, item As T, deleteItemTaskFactory As Func(Of T, Task), Optional itemTypeName As String = "Item")
+    Public Sub NavigateDelete(Of T As IName)(nav As INavigationManager, context As NavigationContext, item As T, deleteItemTaskFactory As Func(Of T, Task), Optional itemTypeName As String = "Item")
         ' A single item is wrapped in one-element arrays, so Items has exactly one entry.
         Dim deleteCtx As New DeleteContext({item.Name}, {item}, Function(_item) deleteItemTaskFactory(DirectCast(_item, T)), itemTypeName)
         nav.Navigate(Of DeletePageViewModel, DeleteContext)(context, deleteCtx)
@@ -33,7 +33,7 @@ Public Module DeletePageViewModelExtensions
     ''' Helper Method for Navigating with a Context of Delete an Item with a specified ItemName
     ''' </summary>
     <System.Runtime.CompilerServices.Extension()>
-    Public Sub NavigateDelete(Of T)(nav As NavigationManager, context As NavigationContext, item As T, deleteItemTaskFactory As Func(Of T, Task), itemName As String, Optional itemTypeName As String = "Item")
+    Public Sub NavigateDelete(Of T)(nav As INavigationManager, context As NavigationContext, item As T, deleteItemTaskFactory As Func(Of T, Task), itemName As String, Optional itemTypeName As String = "Item")
         ' T has no IName constraint, so the caller supplies the name. The lambda ignores its
         ' argument and passes the captured item, which is the only entry in Items.
         Dim deleteCtx As New DeleteContext({itemName}, {item}, Function(_item) deleteItemTaskFactory(item), itemTypeName)
@@ -44,7 +44,7 @@ Public Module DeletePageViewModelExtensions
     ''' Helper Method for Navigating with a Context of Delete a collection of Items
     ''' </summary>
     <System.Runtime.CompilerServices.Extension()>
-    Public Sub NavigateDelete(nav As NavigationManager, context As NavigationContext, items As IEnumerable(Of IName), deleteAllItemsTaskFactory As Func(Of Task), Optional itemTypeName As String = "Item")
+    Public Sub NavigateDelete(nav As INavigationManager, context As NavigationContext, items As IEnumerable(Of IName), deleteAllItemsTaskFactory As Func(Of Task), Optional itemTypeName As String = "Item")
         ' Delete-all mode. The names are only for display, and items may be empty because this
         ' constructor does not check them.
         Dim deleteCtx As New DeleteContext(items.Select(Of String)(Function(x) x.Name), deleteAllItemsTaskFactory, itemTypeName)
@@ -55,7 +55,7 @@ Public Module DeletePageViewModelExtensions
     ''' Helper Method for Navigating with a Context of Delete a collection of Items
     ''' </summary>
     <System.Runtime.CompilerServices.Extension()>
-    Public Function NavigateDeleteAsync(nav As NavigationManager, context As NavigationContext, items As IEnumerable(Of IName), deleteAllItemsTaskFactory As Func(Of Task), Optional itemTypeName As String = "Item") As Task
+    Public Function NavigateDeleteAsync(nav As INavigationManager, context As NavigationContext, items As IEnumerable(Of IName), deleteAllItemsTaskFactory As Func(Of Task), Optional itemTypeName As String = "Item") As Task
         Dim deleteCtx As New DeleteContext(items.Select(Of String)(Function(x) x.Name), deleteAllItemsTaskFactory, itemTypeName)
         ' Unlike the other overloads, this goes through NavigateWithResultAsync with a Boolean
         ' result type. The caller gets a Task to await.

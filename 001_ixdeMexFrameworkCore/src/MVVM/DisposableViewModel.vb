@@ -1,3 +1,4 @@
+Imports System.Reactive
 Imports System.Reactive.Disposables
 
 Namespace MVVM
@@ -21,7 +22,7 @@ Public Class DisposableViewModel
    ''' Created on first access. Dispose clears the field, so reading this after disposal builds a
    ''' new container that is not disposed.
    ''' </summary>
-   Protected ReadOnly Property Disposables As CompositeDisposable
+   Protected ReadOnly Property Disposables As CompositeDisposable Implements ICompositeDisposable.Disposables
       Get
          If _Disposables Is Nothing Then
             _Disposables = New CompositeDisposable
@@ -48,6 +49,21 @@ Public Class DisposableViewModel
          _Disposables = Nothing
       End If
    End Sub
+
+   ''' <summary>
+   ''' A command without parameter that reports its errors on this view model and is disposed
+   ''' with it.
+   ''' </summary>
+   Protected Function ParamlessCommand(execute As Action, Optional canExecuteSource As IObservable(Of Boolean) = Nothing) As IObservableCommand
+      Return Me.CreateCommand(execute, canExecuteSource).DisposeWith(Disposables)
+   End Function
+
+   ''' <summary>
+   ''' As ParamlessCommand, for an asynchronous action.
+   ''' </summary>
+   Protected Function ExecuteCommand(execute As Func(Of Task), Optional canExecuteSource As IObservable(Of Boolean) = Nothing) As IObservableCommand
+      Return Me.CreateCommand(execute, canExecuteSource).DisposeWith(Disposables)
+   End Function
 
    Public Shared Widening Operator CType(viewModel As DisposableViewModel) As CompositeDisposable
       Return viewModel.Disposables

@@ -28,14 +28,14 @@ Namespace MVVM
 
         Public ReadOnly Property BackCommand As IObservableCommand Implements IHistoryNavigation.BackCommand
         Public ReadOnly Property ForwardCommand As IObservableCommand Implements IHistoryNavigation.ForwardCommand
-        Public ReadOnly Property ViewHistoryCommand As IObservableCommand Implements IHistoryNavigation.ViewHistoryCommand
+        Public ReadOnly Property ViewHistoryCommand As IObservableCommand
 
         ''' <summary>
         ''' Only this class can push navigation events. Subscribers get the events raised after they
         ''' subscribe, with no replay of earlier ones.
         ''' </summary>
         Private ReadOnly _WhenNavigatedSubject As New Subject(Of HistoryNavigationType)
-        Public ReadOnly Property WhenNavigated As IObservable(Of HistoryNavigationType) Implements IHistoryNavigation.WhenNavigated
+        Public ReadOnly Property WhenNavigated As IObservable(Of HistoryNavigationType)
             Get
                 ' AsObservable hides the subject, so consumers can subscribe but cannot cast back
                 ' and raise navigation events themselves.
@@ -44,7 +44,7 @@ Namespace MVVM
         End Property
 
         Private _CanGoBack As Boolean
-        Public Property CanGoBack As Boolean Implements IHistoryNavigation.CanGoBack
+        Public Property CanGoBack As Boolean
             Get
                 Return _CanGoBack
             End Get
@@ -56,7 +56,7 @@ Namespace MVVM
         End Property
 
         Private _CanGoForward As Boolean
-        Public Property CanGoForward As Boolean Implements IHistoryNavigation.CanGoForward
+        Public Property CanGoForward As Boolean
             Get
                 Return _CanGoForward
             End Get
@@ -92,6 +92,12 @@ Namespace MVVM
         ''' <summary>
         ''' Notify that the current page has navigated with a specific navigation type
         ''' </summary>
+        Protected MustOverride Sub Back()
+
+        Protected MustOverride Sub Forward()
+
+        Protected MustOverride Sub ViewHistory()
+
         Protected Sub OnNavigated(navType As HistoryNavigationType)
             ' Subscribers run synchronously on the caller's thread before OnNavigated returns.
             _WhenNavigatedSubject.OnNext(navType)

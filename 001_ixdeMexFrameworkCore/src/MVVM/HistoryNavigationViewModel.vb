@@ -77,7 +77,7 @@ Public Class HistoryNavigationViewModel(Of T As Class)
 		_WhenNavigatedSubject.OnNext(HistoryNavigationType.Forward)
 	End Sub
 
-	Public Sub ViewItem(item As T)
+	Public Sub ViewItem(item As T) Implements IHistoryNavigation(Of T).ViewItem
 		' Re-selecting the current entry keeps the forward history.
 		If Equals(item, Current) Then Exit Sub
 		ClearForwardHistory()
@@ -105,7 +105,7 @@ Public Class HistoryNavigationViewModel(Of T As Class)
 		End If
 	End Sub
 
-	Public Sub New()
+	Public Sub New(Optional root As T = Nothing)
 
 		Me.WhenAnyPropertyChanged(Function(x) x.Root).Subscribe(Sub() Reset())
 		' Current follows every history change, falling back to Root.
@@ -114,6 +114,7 @@ Public Class HistoryNavigationViewModel(Of T As Class)
 		' Switch drops the subscriptions of the previous item set each time Items changes, so only
 		' present entries can request navigation.
 		Items.WhenCollectionChanged.Select(Function(x) Items.OfType(Of INavigate)().Select(Function(nav) nav.WhenNavigateRequested).Merge()).Switch().Subscribe(Sub(x) Navigation.Navigate(x))
+		Me.Root = root
 	End Sub
 
 	Private Sub Reset()

@@ -196,23 +196,4 @@ Namespace MVVM
             TryCast(item, IDisposable)?.Dispose()
         End Sub
     End Class
-    Public MustInherit Class NavigatePageViewModel
-        Inherits PageViewModel
-        Implements Navigation.INavigateTo
-
-    End Class
-    Public MustInherit Class PageViewModel(Of TParent As IPage)
-        Inherits PageViewModel
-        Implements IPage(Of TParent)
-
-        Public Overloads Property Parent As TParent Implements IPage(Of TParent).Parent
-            Get
-                ' This throws if the base Parent holds a page that is not a TParent.
-                Return DirectCast(MyBase.Parent, TParent)
-            End Get
-            Set(value As TParent)
-                MyBase.Parent = value
-            End Set
-        End Property
-    End Class
 End Namespace

@@ -47,6 +47,10 @@ Public Interface IAutoCompleteViewModel : Inherits INotifier, System.IDisposable
     ''' </summary>
     Property Limit As Integer
 
+    ReadOnly Property LoadResultsCommand As IObservableCommand
+
+    Property DisplayPropertyName As String
+
 End Interface
 
 
@@ -60,6 +64,10 @@ Public Interface IAutoCompleteViewModel(Of T) : Inherits IAutoCompleteViewModel
     ''' removed.
     ''' </summary>
     ReadOnly Property SelectedItems As ObservableCollectionExtended(Of T)
+
+    ReadOnly Property AllItems As IEnumerable(Of T)
+
+    ReadOnly Property AvailableItems As IEnumerable(Of T)
 
 End Interface
 End Namespace

@@ -31,6 +31,15 @@ Namespace MVVM
         ''' </summary>
         Sub Cancel()
 
+        ''' <summary>
+        ''' the exceptions of failed executions
+        ''' </summary>
+        ReadOnly Property Errors As IObservable(Of Exception)
+
+        ReadOnly Property IsEnabled As Boolean
+
+        ReadOnly Property IsExecuting As Boolean
+
     End Interface
 
 End Namespace

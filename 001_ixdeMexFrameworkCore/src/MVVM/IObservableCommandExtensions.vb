@@ -12,7 +12,7 @@ Namespace MVVM
 		Public Function WhenCompleted(target As IObservableCommand) As IObservable(Of Unit)
 			' Only the Completed status is passed on, as a Unit.
 			Return target.Where(Function(x) x = CommandStatus.Completed).
-						Select(Function() Unit.Default)
+						Select(Function(x) Unit.Default)
 		End Function
 
 		<Runtime.CompilerServices.Extension>

@@ -6,9 +6,14 @@ Namespace MVVM
     ''' LoadPageCommand brings pages into Items; SelectedItems is a separate collection that callers
     ''' keep in step themselves.
     ''' </summary>
-    Public Interface IPaginationManager(Of T)
+    Public Interface IPaginationManager
         Inherits IHasParentPage,
                  IDisposable
+
+    End Interface
+
+    Public Interface IPaginationManager(Of T)
+        Inherits IPaginationManager
 
         ReadOnly Property LoadPageCommand As MVVM.IObservableCommand
 
@@ -22,6 +27,12 @@ Namespace MVVM
         ''' all selected items
         ''' </summary>
         ReadOnly Property SelectedItems As DynamicData.Binding.IObservableCollection(Of T)
+
+        ReadOnly Property Pagination As PaginationViewModel
+
+        ReadOnly Property SearchCommand As MVVM.IObservableCommand
+
+        Sub Clear()
 
     End Interface
 

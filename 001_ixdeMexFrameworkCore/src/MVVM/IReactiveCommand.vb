@@ -13,7 +13,7 @@ Namespace MVVM
     ''' Parameterless form, returned by ReactiveCommand.Create.
     ''' </summary>
     Public Interface IReactiveCommand
-        Inherits IReactiveCommand(Of Reactive.Unit, Reactive.Unit)
+        Inherits IReactiveCommand(Of Global.System.Reactive.Unit, Global.System.Reactive.Unit)
 
     End Interface
 

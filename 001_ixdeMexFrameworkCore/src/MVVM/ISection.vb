@@ -68,6 +68,27 @@ Public MustInherit Class SectionViewModel
     Inherits ViewModel
     Implements ISection
 
+    Private ReadOnly _ParentAttachedSubject As New Global.System.Reactive.Subjects.Subject(Of IPage)
+
+    ''' <summary>
+    ''' Fires with each page set as Parent (not with Nothing).
+    ''' </summary>
+    Protected ReadOnly Property WhenParentAttached As IObservable(Of IPage)
+        Get
+            Return _ParentAttachedSubject.AsObservable()
+        End Get
+    End Property
+
+    Private _Parent As IPage
+    Public Property Parent As IPage
+        Get
+            Return _Parent
+        End Get
+        Set(value As IPage)
+            If Me.SetValue(_Parent, value) AndAlso value IsNot Nothing Then _ParentAttachedSubject.OnNext(value)
+        End Set
+    End Property
+
 End Class
 
 Public MustInherit Class SectionViewModel(Of TParent As IPage)

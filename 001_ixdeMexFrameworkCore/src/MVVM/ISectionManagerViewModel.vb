@@ -22,6 +22,12 @@ Namespace MVVM
         ''' <param name="section"></param>
         Sub RemoveSection(section As T)
 
+        ReadOnly Property Parent As IPage
+
+        ReadOnly Property Sections As System.Collections.ObjectModel.ReadOnlyObservableCollection(Of T)
+
+        Property SelectedSection As T
+
     End Interface
 
 End Namespace

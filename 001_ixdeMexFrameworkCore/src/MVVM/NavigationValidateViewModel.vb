@@ -21,7 +21,7 @@ Public Class NavigationValidateViewModel
 
 #Region "Properties"
 
-   Protected ReadOnly Property Navigation As NavigationManager
+   Protected ReadOnly Property Navigation As NavigationManager Implements INavigationManager.Navigation
       Get
          Return _Navigation
       End Get

@@ -21,7 +21,7 @@ Public Class NavigationViewModel
 
 #Region "Properties"
 
-   Protected ReadOnly Property Navigation As NavigationManager
+   Protected ReadOnly Property Navigation As NavigationManager Implements INavigationManager.Navigation
       Get
          Return _Navigation
       End Get
@@ -34,6 +34,13 @@ Public Class NavigationViewModel
    End Property
 
 #End Region
+
+   ''' <summary>
+   ''' Publishes request through this view model's navigation manager.
+   ''' </summary>
+   Protected Sub Navigate(request As NavigationRequest)
+      Navigation.Navigate(request)
+   End Sub
 
 End Class
 End Namespace

@@ -269,7 +269,7 @@ Namespace MVVM
       End Sub
    End Class
 
-   Public Class ObservableCommand(Of TParameter)
+   Partial Public Class ObservableCommand(Of TParameter)
       Inherits ObservableCommand
       Implements IObservableCommand(Of TParameter)
 

@@ -14,9 +14,5 @@ Namespace MVVM
         Protected Overloads Sub Execute(parameter As TParameter) Implements ICommand(Of TParameter).Execute
             MyBase.Execute(parameter)
         End Sub
-
-        Public Overloads Function ExecuteAsync(parameter As TParameter) As Task Implements IObservableCommand(Of TParameter).ExecuteAsync
-            Return MyBase.ExecuteAsync(parameter)
-        End Function
     End Class
 End Namespace

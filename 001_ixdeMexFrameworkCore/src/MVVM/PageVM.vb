@@ -46,6 +46,8 @@ Public MustInherit Class NavigatePageViewModel
 	Protected Sub New()
 		MyBase.New(Nothing)
 	End Sub
+
+	Public MustOverride Function OnNavigate() As Task Implements INavigateTo.OnNavigate
 End Class
 
 ''' <summary>
@@ -62,8 +64,8 @@ Public MustInherit Class PageViewModel
 	''' <summary>
 	''' Enabled only while WhenCanClose emits True, which by default means not busy.
 	''' </summary>
-	Public ReadOnly Property CloseCommand As IObservableCommand = ParamlessCommand(Sub() RequestClose(), WhenCanClose, GetType(Data.I18N.Labels), "ButtonClose")
-	Public ReadOnly Property CloseCommandDescription As CommandViewModel = New CommandViewModel(CloseCommand, GetType(Data.I18N.Labels), "ButtonClose")
+	Public ReadOnly Property CloseCommand As IObservableCommand = ParamlessCommand(Sub() RequestClose(), WhenCanClose)
+	Public ReadOnly Property CloseCommandDescription As CommandViewModel = New CommandViewModel(CloseCommand, GetType(My.Resources.Labels), "Close")
 
 	Private ReadOnly _Scheduler As IScheduler
 

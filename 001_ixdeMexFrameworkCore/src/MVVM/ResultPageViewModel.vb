@@ -13,6 +13,8 @@ Namespace MVVM
             MyBase.New(Nothing)
         End Sub
 
+        Public MustOverride Function OnNavigate(parameter As TParam) As Task Implements INavigateTo(Of TParam, TResult).OnNavigate
+
         Protected ReadOnly Property ResultSource As New TaskCompletionSource(Of TResult)()
         Public Function GetResultAsync() As Task(Of TResult) Implements INavigateTo(Of TParam, TResult).GetResultAsync
             Return Me.ResultSource.Task

@@ -7,8 +7,8 @@ Namespace MVVM
 
         Private _CanSave As Boolean
         Private _CloseOnSave As Boolean
-        Private _SaveCommand As IObservableCommand
-        Private _SaveCommandDescription As CommandViewModel
+        Private ReadOnly _SaveCommand As IObservableCommand = ExecuteCommand(AddressOf ExecuteSaveAsync, WhenNotBusy)
+        Private ReadOnly _SaveCommandDescription As CommandViewModel = New CommandViewModel(_SaveCommand, My.Resources.Labels.Save, True)
 
         Protected Property CanSave As Boolean
             Get

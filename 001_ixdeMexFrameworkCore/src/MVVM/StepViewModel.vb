@@ -177,15 +177,15 @@ Namespace MVVM
       ''' <summary>
       ''' The base does nothing; navigation work belongs in overrides.
       ''' </summary>
-      Protected Overridable Function BackAsync() As Threading.Tasks.Task
-         Return Threading.Tasks.Task.CompletedTask
+      Protected Overridable Function BackAsync() As Global.System.Threading.Tasks.Task
+         Return Global.System.Threading.Tasks.Task.CompletedTask
       End Function
 
-      Protected Overridable Function NextAsync() As Threading.Tasks.Task
+      Protected Overridable Function NextAsync() As Global.System.Threading.Tasks.Task
          ' An override that does not call the base skips this validation.
          Validate()
 
-         Return Threading.Tasks.Task.CompletedTask
+         Return Global.System.Threading.Tasks.Task.CompletedTask
       End Function
    End Class
 End Namespace

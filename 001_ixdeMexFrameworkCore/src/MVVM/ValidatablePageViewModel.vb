@@ -48,6 +48,13 @@ Namespace MVVM
         End Property
         Private _Validator As IValidator
 
+        ''' <summary>
+        ''' Runs the rules; any invalid result throws a ValidationException.
+        ''' </summary>
+        Protected Sub Validate()
+            If Validator.Validate().Any(Function(x) Not x.IsValid) Then Throw New ValidationException(ValidationMessages.DefaultError)
+        End Sub
+
         Protected Overridable Function CreateValidator() As IValidator
             Return New Validator()
         End Function

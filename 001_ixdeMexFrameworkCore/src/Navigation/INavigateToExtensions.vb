@@ -46,5 +46,13 @@ Namespace Navigation
             End Try
         End Function
 
+        ''' <summary>
+        ''' Tells the target that it is navigated away from.
+        ''' </summary>
+        <System.Runtime.CompilerServices.Extension>
+        Public Sub PerformNavigateFrom(target As INavigateFrom)
+            target.OnNavigatedFrom()
+        End Sub
+
     End Module
 End Namespace

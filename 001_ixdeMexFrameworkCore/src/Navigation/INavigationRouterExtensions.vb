@@ -5,8 +5,7 @@ Namespace Navigation
 Public Module INavigationRouterExtensions
 
     ''' <summary>
-    ''' Unpacks the request into the router's overload that takes target, parameter and context. A
-    ''' null request throws ArgumentNullException.
+    ''' Routes the request without waiting for it. A null request throws ArgumentNullException.
     ''' </summary>
     <Extension>
     Public Sub NavigationRequested(source As INavigationRouter, request As NavigationRequest)
@@ -14,7 +13,16 @@ Public Module INavigationRouterExtensions
             Throw New ArgumentNullException("request")
         End If
 
-        source.NavigationRequested(request.Target, request.Parameter, request.Context)
+        source.RouteAsync(request)
     End Sub
+
+    ''' <summary>
+    ''' Routes the request to its TargetInstance with the request's parameter.
+    ''' </summary>
+    <Extension>
+    Public Function RouteAsync(source As INavigationRouter, request As NavigationRequest) As Task
+        If request Is Nothing Then Throw New ArgumentNullException(NameOf(request))
+        Return source.RouteAsync(request.TargetInstance, request.GetParameters())
+    End Function
 End Module
 End Namespace

@@ -60,8 +60,8 @@ Namespace Reactive
 		''' <summary>
 		''' The predicate is passed on as given, including Nothing.
 		''' </summary>
-		Public Function Connect(Optional predicate As Func(Of TObject, Boolean) = Nothing) As IObservable(Of IChangeSet(Of TObject, TKey)) Implements IConnectableCache(Of TObject, TKey).Connect
-			Return _Source.Connect(predicate)
+		Public Function Connect(Optional predicate As Func(Of TObject, Boolean) = Nothing, Optional suppressEmptyChangeSets As Boolean = True) As IObservable(Of IChangeSet(Of TObject, TKey)) Implements IConnectableCache(Of TObject, TKey).Connect
+			Return _Source.Connect(predicate, suppressEmptyChangeSets)
 		End Function
 
 		Public Function Preview(Optional predicate As Func(Of TObject, Boolean) = Nothing) As IObservable(Of IChangeSet(Of TObject, TKey)) Implements IConnectableCache(Of TObject, TKey).Preview

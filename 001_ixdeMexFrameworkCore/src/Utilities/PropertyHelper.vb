@@ -480,6 +480,15 @@ Namespace Utilities
                     Throw New NotSupportedException([String].Format("Unsupported expression type: '{0}'", expression.NodeType))
             End Select
         End Function
+        ''' <summary>
+        ''' Builds the assignment of a value to the property that propertyExpression reads; the
+        ''' property must have a setter.
+        ''' </summary>
+        Public Shared Function CreateSetter(Of T, TProperty)(propertyExpression As Expression(Of Func(Of T, TProperty))) As Expression(Of Action(Of T, TProperty))
+            Dim value = Expression.Parameter(GetType(TProperty), "value")
+            Return Expression.Lambda(Of Action(Of T, TProperty))(Expression.Assign(propertyExpression.Body, value), propertyExpression.Parameters(0), value)
+        End Function
+
     End Class
 
     ''' <summary>

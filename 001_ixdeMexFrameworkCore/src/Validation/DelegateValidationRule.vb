@@ -15,7 +15,7 @@ Public Class DelegateValidationRule : Implements IValidationRule
     Private ReadOnly _Source As IValidate
     Private ReadOnly _ItemProvider As Func(Of IValidate, IValidate)
     Private _AllowNullItem As Boolean
-    Public ReadOnly Property AllowNullItem As Boolean Implements IValidationRule.AllowNullItem
+    Public ReadOnly Property AllowNullItem As Boolean
         Get
             Return _AllowNullItem
         End Get

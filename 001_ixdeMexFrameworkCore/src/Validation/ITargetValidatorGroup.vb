@@ -10,3 +10,16 @@ Namespace Validation
     End Interface
 
 End Namespace
+
+Namespace Validation
+
+    ''' <summary>
+    ''' The validators of one rule, typed by the validated source and the validated value, so the
+    ''' fluent validator extensions can chain on it.
+    ''' </summary>
+    Public Interface ITargetValidatorGroup(Of TSource, TTarget)
+        Inherits ITargetValidatorGroup
+
+    End Interface
+
+End Namespace

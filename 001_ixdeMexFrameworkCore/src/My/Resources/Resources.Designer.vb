@@ -335,6 +335,15 @@ Namespace My.Resources
         End Property
         
         '''<summary>
+        '''  Looks up a localized string similar to Next.
+        '''</summary>
+        Public Shared ReadOnly Property NextLabel() As String
+            Get
+                Return ResourceManager.GetString("NextLabel", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
         '''  Looks up a localized string similar to No.
         '''</summary>
         Public Shared ReadOnly Property No() As String

@@ -57,5 +57,21 @@ Public Module TaskExtensions
 
     End Function
 
+    ''' <summary>
+    ''' Wraps the asynchronous action so that isExecuting is called with True before it starts and
+    ''' with False when it ends, also when it fails.
+    ''' </summary>
+    <Extension>
+    Public Function AsyncWithIsExecuting(action As Func(Of Task), isExecuting As Action(Of Boolean)) As Func(Of Task)
+        Return Async Function()
+                   isExecuting(True)
+                   Try
+                       Await action()
+                   Finally
+                       isExecuting(False)
+                   End Try
+               End Function
+    End Function
+
 End Module
 End Namespace
