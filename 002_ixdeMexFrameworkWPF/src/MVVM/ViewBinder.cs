@@ -1,10 +1,11 @@
 using System;
+using ixdeMex.Framework.Core.MVVM;
 using System.Windows;
 using System.Windows.Markup;
 
 namespace ixdeMex.Framework.WPF.MVVM
 {
-    public class ViewBinder
+    public class ViewBinder : IViewBinder
     {
         private readonly ResourceDictionary _ResourceDictionary;
 
