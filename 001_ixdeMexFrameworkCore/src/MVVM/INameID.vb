@@ -4,10 +4,9 @@ Namespace MVVM
     ''' represents an item known by a numeric id and a display name
     ''' </summary>
     Public Interface INameID
+        Inherits IName
 
         ReadOnly Property ID As Long
-
-        ReadOnly Property Name As String
 
     End Interface
 

@@ -19,5 +19,13 @@ Public MustInherit Class NotificationObject
       RaiseEvent PropertyChanged(Me, args)
    End Sub
 
+   ''' <summary>
+   ''' Sets the backing field of a property and raises PropertyChanged when the value changed
+   ''' (IBindableObjectExtensions.SetValue, callable from derived classes in any language).
+   ''' </summary>
+   Protected Function SetValue(Of T)(ByRef field As T, value As T, Optional updatedDelegate As Action(Of T, T) = Nothing, <CallerMemberName()> Optional ByVal propertyName As String = Nothing, Optional disposeOldValue As Boolean = False) As Boolean
+      Return IBindableObjectExtensions.SetValue(Me, field, value, updatedDelegate, propertyName, disposeOldValue)
+   End Function
+
 End Class
 End Namespace

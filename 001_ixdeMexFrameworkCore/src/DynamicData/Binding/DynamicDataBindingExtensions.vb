@@ -28,5 +28,28 @@ Public Module DynamicDataBindingExtensions
 
     End Function
 
+    ''' <summary>
+    ''' Binds the sorted changes into target and keeps the owner's selected item: a selected item
+    ''' still in target stays selected after the change, one that left target is unselected.
+    ''' </summary>
+    <Extension>
+    Public Function Bind(Of TObject, TKey, TOwner)(source As IObservable(Of ISortedChangeSet(Of TObject, TKey)), target As IObservableCollection(Of TObject), owner As TOwner, selectedItem As Global.System.Linq.Expressions.Expression(Of Func(Of TOwner, TObject))) As IObservable(Of ISortedChangeSet(Of TObject, TKey))
+        Dim getSelected = selectedItem.Compile()
+        Dim setSelected = ixdeMex.Framework.Core.Utilities.PropertyHelper.CreateSetter(selectedItem).Compile()
+        Return Global.System.Reactive.Linq.Observable.Defer(Function()
+                                                                Dim selected As TObject = Nothing
+                                                                Dim bound = Global.System.Reactive.Linq.Observable.Do(source, Sub(x) selected = getSelected(owner)).Bind(target)
+                                                                Return Global.System.Reactive.Linq.Observable.Do(bound, Sub(x)
+                                                                                                                             If selected Is Nothing Then Return
+                                                                                                                             Dim current = getSelected(owner)
+                                                                                                                             If target.Contains(selected) Then
+                                                                                                                                 If Not Object.Equals(current, selected) Then setSelected(owner, selected)
+                                                                                                                             ElseIf Object.Equals(current, selected) Then
+                                                                                                                                 setSelected(owner, Nothing)
+                                                                                                                             End If
+                                                                                                                         End Sub)
+                                                            End Function)
+    End Function
+
 End Module
 End Namespace
