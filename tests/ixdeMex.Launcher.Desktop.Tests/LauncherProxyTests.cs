@@ -61,7 +61,7 @@ namespace ixdeMex.Launcher.Desktop.Tests
 
                 proxy.Disconnect();
                 Assert.Equal(LauncherConnectionStatus.Closed, proxy.ProxyConnectionStatus);
-                Assert.Equal(new[] { LauncherConnectionStatus.Connecting, LauncherConnectionStatus.Connected, LauncherConnectionStatus.Closed }, statuses);
+                Assert.Equal(new[] { LauncherConnectionStatus.Connecting, LauncherConnectionStatus.Connected, LauncherConnectionStatus.Closed }, statuses.ToArray());
 
                 // A closed proxy connects again.
                 proxy.Connect("127.0.0.1", ProxyMode.Disabled, null, null, null, synchronous: true);

@@ -182,9 +182,9 @@ namespace ixdeMex.Launcher.Desktop
                 ConnectSynchronously = synchronous
             };
 
-            // Proxy settings are used only in ApplicationProxy mode. A proxy host without a port
+            // Proxy settings are used only in Socks5 mode. A proxy host without a port
             // gets 1080.
-            if (proxyMode == ProxyMode.ApplicationProxy)
+            if (proxyMode == ProxyMode.Socks5)
             {
                 settings.ProxyServer = new ProxyServerSettings()
                 {
