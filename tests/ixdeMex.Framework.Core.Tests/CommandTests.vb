@@ -1,0 +1,71 @@
+Imports System.Reactive.Linq
+Imports System.Reactive.Subjects
+Imports ixdeMex.Framework.Core.MVVM
+Imports Xunit
+
+Public Class CommandTests
+
+    Private Class NotifyingViewModel
+        Inherits ViewModel
+    End Class
+
+    <Fact>
+    Public Sub CanExecute_FollowsTheSourceAndRaisesCanExecuteChanged()
+        Dim canExecute As New BehaviorSubject(Of Boolean)(False)
+        Dim command = ObservableCommand.Create(Sub()
+                                               End Sub, canExecute)
+        Dim raised = 0
+        AddHandler command.CanExecuteChanged, Sub(s, e) raised += 1
+
+        Assert.False(command.CanExecute(Nothing))
+        canExecute.OnNext(True)
+
+        Assert.True(command.CanExecute(Nothing))
+        Assert.True(command.IsEnabled)
+        Assert.Equal(1, raised)
+    End Sub
+
+    <Fact>
+    Public Async Function ExecuteAsync_ReportsExecutingThenCompletedAndIdle() As Task
+        Dim gate As New TaskCompletionSource(Of Boolean)
+        Dim command = ObservableCommand.Create(Function() gate.Task)
+        Dim statuses As New List(Of CommandStatus)
+        command.Subscribe(Sub(x) statuses.Add(x))
+
+        Dim running = command.ExecuteAsync(Nothing)
+        Assert.True(command.IsExecuting)
+        gate.SetResult(True)
+        Await running
+
+        Assert.False(command.IsExecuting)
+        Assert.Equal({"Executing", "Completed", "Idle"}, statuses.Select(Function(x) x.ToString()))
+    End Function
+
+    <Fact>
+    Public Async Function ExecuteAsync_OnADisabledCommandDoesNotRun() As Task
+        Dim ran = False
+        Dim command = ObservableCommand.Create(Sub() ran = True, Observable.Return(False))
+
+        Await command.ExecuteAsync(Nothing)
+
+        Assert.False(ran)
+    End Function
+
+    <Fact>
+    Public Async Function CreateCommand_AFailureBecomesTheNotificationAndIsClearedOnTheNextRun() As Task
+        Dim vm As New NotifyingViewModel()
+        Dim fail = True
+        Dim command = vm.CreateCommand(Function()
+                                           If fail Then Throw New InvalidOperationException("server refused")
+                                           Return Task.CompletedTask
+                                       End Function)
+
+        Await command.ExecuteAsync(Nothing)
+        Assert.Equal("server refused", vm.Notification.Message)
+
+        fail = False
+        Await command.ExecuteAsync(Nothing)
+        Assert.Null(vm.Notification)
+    End Function
+
+End Class

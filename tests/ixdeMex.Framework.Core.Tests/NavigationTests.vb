@@ -1,0 +1,137 @@
+Imports ixdeMex.Framework.Core.MVVM
+Imports ixdeMex.Framework.Core.Navigation
+Imports Xunit
+
+Public Class NavigationTests
+
+    Private Shared ReadOnly Dialog As New NavigationContext("Dialog")
+
+    Private Class SettingsPage
+        Inherits NavigatePageViewModel
+        Implements INavigateTo(Of String), INavigateTo(Of Integer)
+
+        Public Received As String
+        Public FailWith As Exception
+
+        Public Overrides Function OnNavigate() As Task
+            Received = "none"
+            Return Task.CompletedTask
+        End Function
+
+        Private Function OnNavigateName(name As String) As Task Implements INavigateTo(Of String).OnNavigate
+            If FailWith IsNot Nothing Then Return Task.FromException(FailWith)
+            Received = "name " & name
+            Return Task.CompletedTask
+        End Function
+
+        Private Function OnNavigateId(id As Integer) As Task Implements INavigateTo(Of Integer).OnNavigate
+            Received = "id " & id
+            Return Task.CompletedTask
+        End Function
+    End Class
+
+    Private Class ListViewModel
+        Inherits NavigationViewModel
+
+        Public Sub Open(Of TPage, TParam)(parameter As TParam)
+            Me.Navigate(Of TPage, TParam)(Dialog, parameter)
+        End Sub
+
+        Public Function Confirm(title As String, message As String) As Task(Of Boolean)
+            Return Navigation.NavigateConfirmAsync(Dialog, title, message)
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' What the launcher window does with a dialog request: make the page, route the request to
+    ''' it and close it (OnNavigatedFrom) when it asks to close.
+    ''' </summary>
+    Private Class DialogHost
+        Public ReadOnly Router As INavigationRouter = New LoadableNavigationRouter(New NavigationRouter())
+        Public Page As IPage
+
+        Public Sub New(source As INavigate)
+            source.WhenNavigateRequested.Subscribe(Async Sub(request)
+                                                        Page = DirectCast(Activator.CreateInstance(request.Target), IPage)
+                                                        Page.WhenCloseRequested.Subscribe(Sub(x) x.OnNavigatedFrom())
+                                                        request.TargetInstance = Page
+                                                        Await Router.RouteAsync(request)
+                                                    End Sub)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Async Function RouteAsync_CallsTheOnNavigateThatTakesTheParameter() As Task
+        Dim router As New NavigationRouter()
+        Dim page As New SettingsPage()
+
+        Await router.RouteAsync(page, {CObj("alpha")})
+        Assert.Equal("name alpha", page.Received)
+
+        Await router.RouteAsync(page, {CObj(7)})
+        Assert.Equal("id 7", page.Received)
+
+        Await router.RouteAsync(page, New Object() {})
+        Assert.Equal("none", page.Received)
+    End Function
+
+    <Fact>
+    Public Async Function RouteAsync_WithAParameterNoPageTakesThrows() As Task
+        Await Assert.ThrowsAsync(Of NavigationException)(Function() New NavigationRouter().RouteAsync(New SettingsPage(), {CObj(2.5)}))
+    End Function
+
+    <Fact>
+    Public Async Function Navigate_RequestReachesThePageThroughTheLoadableRouter() As Task
+        Dim list As New ListViewModel()
+        Dim host As New DialogHost(list)
+        Dim requests As New List(Of NavigationRequest)
+        list.WhenNavigateRequested.Subscribe(Sub(x) requests.Add(x))
+
+        list.Open(Of SettingsPage, String)("server 1")
+        Await Task.Yield()
+
+        Dim request = Assert.Single(requests)
+        Assert.Same(Dialog, request.Context)
+        Assert.Equal(GetType(SettingsPage), request.Target)
+        Dim page = DirectCast(host.Page, SettingsPage)
+        Assert.Equal("name server 1", page.Received)
+        Assert.True(page.IsLoaded)
+        Assert.False(page.IsLoading)
+    End Function
+
+    <Fact>
+    Public Async Function LoadableRouter_AFailedNavigationLeavesThePageNotLoaded() As Task
+        Dim page As New SettingsPage() With {.FailWith = New InvalidOperationException("no server")}
+        Dim router As New LoadableNavigationRouter(New NavigationRouter())
+
+        Await Assert.ThrowsAsync(Of InvalidOperationException)(Function() router.RouteAsync(page, {CObj("x")}))
+
+        Assert.False(page.IsLoaded)
+        Assert.False(page.IsLoading)
+    End Function
+
+    <Fact>
+    Public Async Function NavigateConfirmAsync_IsTrueWhenConfirmedAndFalseWhenClosed() As Task
+        Dim list As New ListViewModel()
+        Dim host As New DialogHost(list)
+
+        Dim confirmed = list.Confirm("Delete", "Delete server?")
+        Dim page = DirectCast(host.Page, ConfirmationPageViewModel)
+        Assert.Equal("Delete server?", page.Message)
+        Await page.ConfirmCommand.ExecuteAsync(Nothing)
+        Assert.True(Await confirmed)
+
+        Dim cancelled = list.Confirm("Delete", "Delete server?")
+        Await DirectCast(host.Page, ConfirmationPageViewModel).CloseCommand.ExecuteAsync(Nothing)
+        Assert.False(Await cancelled)
+    End Function
+
+    <Fact>
+    Public Sub Page_CloseCommandIsLabelledFromTheResources()
+        Dim page As New ConfirmationPageViewModel()
+
+        Assert.Equal("Close", page.CloseCommandDescription.Title)
+        Assert.Equal({"Cancel", "Ok"}, page.Commands.Select(Function(x) x.Title))
+    End Sub
+
+End Class

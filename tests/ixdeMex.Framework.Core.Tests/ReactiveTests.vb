@@ -1,0 +1,99 @@
+Imports System.Reactive
+Imports System.Reactive.Linq
+Imports System.Reactive.Threading.Tasks
+Imports System.Reactive.Disposables
+Imports DynamicData
+Imports DynamicData.Binding
+Imports ixdeMex.Framework.Core.Collections
+Imports Xunit
+
+Public Class ReactiveTests
+
+    Private Class Item
+        Public Property Id As Integer
+        Public Property Name As String
+    End Class
+
+    Private Class Owner
+        Inherits ixdeMex.Framework.Core.MVVM.NotificationObject
+
+        Public ReadOnly Property Items As New ObservableCollectionExtended(Of Item)
+
+        Private _Selected As Item
+        Public Property Selected As Item
+            Get
+                Return _Selected
+            End Get
+            Set(value As Item)
+                SetValue(_Selected, value)
+            End Set
+        End Property
+    End Class
+
+    <Fact>
+    Public Sub DisposeWith_DisposesTheTargetWithTheComposite()
+        Dim disposed = False
+        Dim bag As New CompositeDisposable()
+        Dim target = Disposable.Create(Sub() disposed = True).DisposeWith(bag)
+
+        Assert.NotNull(target)
+        Assert.False(disposed)
+        bag.Dispose()
+        Assert.True(disposed)
+    End Sub
+
+    <Fact>
+    Public Sub WhenItemAddedAndRemoved_ReportTheItemsOfEachChange()
+        Dim list As New ObservableCollectionExtended(Of String)()
+        Dim added As New List(Of String)
+        Dim removed As New List(Of String)
+        list.WhenItemAdded().Subscribe(Sub(x) added.Add(x))
+        list.WhenItemRemoved().Subscribe(Sub(x) removed.Add(x))
+
+        list.Add("a")
+        list.Add("b")
+        list.Remove("a")
+        list(0) = "c"
+
+        Assert.Equal({"a", "b", "c"}, added)
+        Assert.Equal({"a", "b"}, removed)
+    End Sub
+
+    <Fact>
+    Public Sub Bind_KeepsTheSelectedItemWhileItStaysAndDropsItOnceRemoved()
+        Dim cache As New SourceCache(Of Item, Integer)(Function(x) x.Id)
+        Dim owner As New Owner()
+        Dim alpha As New Item With {.Id = 1, .Name = "alpha"}
+        Dim beta As New Item With {.Id = 2, .Name = "beta"}
+        cache.Connect().Sort(SortExpressionComparer(Of Item).Ascending(Function(x) x.Name)) _
+             .Bind(owner.Items, owner, Function(x) x.Selected) _
+             .Subscribe()
+
+        cache.AddOrUpdate({beta, alpha})
+        owner.Selected = beta
+        cache.AddOrUpdate(New Item With {.Id = 3, .Name = "aaa"})
+
+        Assert.Equal({"aaa", "alpha", "beta"}, owner.Items.Select(Function(x) x.Name))
+        Assert.Same(beta, owner.Selected)
+
+        cache.RemoveKey(2)
+        Assert.Null(owner.Selected)
+    End Sub
+
+    <Fact>
+    Public Async Function WhenLoaded_SignalsAfterTheFirstChangeSetOrAtOnceForAnEmptyCache() As Task
+        Dim filled As New SourceCache(Of Item, Integer)(Function(x) x.Id)
+        filled.AddOrUpdate(New Item With {.Id = 1, .Name = "alpha"})
+        Dim loaded As IObservable(Of Unit) = Nothing
+        Dim bound As New ObservableCollectionExtended(Of Item)
+        filled.Connect().Bind(bound).WhenLoaded(filled, loaded).Subscribe()
+        Await loaded.FirstAsync().ToTask()
+        Assert.Single(bound)
+
+        Dim empty As New SourceCache(Of Item, Integer)(Function(x) x.Id)
+        Dim emptyLoaded As IObservable(Of Unit) = Nothing
+        empty.Connect().WhenLoaded(empty, emptyLoaded).Subscribe()
+        Await emptyLoaded.FirstAsync().ToTask()
+    End Function
+
+End Class
