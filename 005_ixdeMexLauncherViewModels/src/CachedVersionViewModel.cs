@@ -1,5 +1,4 @@
 using ixdeMex.Framework.Core.MVVM;
-using ixdeMex.Framework.Core.Threading.Tasks;
 using ixdeMex.Launcher.Services;
 using System;
 using System.IO;

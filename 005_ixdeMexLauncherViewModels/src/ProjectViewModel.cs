@@ -2,7 +2,6 @@ using ixdeMex.Framework.Comms;
 using ixdeMex.Framework.Core.Data;
 using ixdeMex.Framework.Core.MVVM;
 using ixdeMex.Framework.Core.Navigation;
-using ixdeMex.Framework.Core.Utility;
 using ixdeMex.GeoServer.GeoExplorerServerSelector.Types;
 using ixdeMex.Launcher.Services;
 using DynamicData.Binding;

@@ -1,9 +1,6 @@
 using ixdeMex.Framework.Core.Collections;
 using ixdeMex.Framework.Core.MVVM;
-using ixdeMex.Framework.Core.MVVM.Windows;
 using ixdeMex.Framework.Core.Navigation;
-using ixdeMex.Framework.Core.Navigation.Windows;
-using ixdeMex.Framework.Core.Threading.Tasks;
 using ixdeMex.Framework.Comms;
 using ixdeMex.GeoServer.GeoExplorerServerSelector.Types;
 using ixdeMex.Launcher.Services;

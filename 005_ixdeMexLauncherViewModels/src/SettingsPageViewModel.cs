@@ -1,10 +1,7 @@
 using ixdeMex.Launcher.Services;
 using ixdeMex.Framework.Core.Collections;
-using ixdeMex.Framework.Core.ComponentModel;
 using ixdeMex.Framework.Core.Linq;
 using ixdeMex.Framework.Core.MVVM;
-using ixdeMex.Framework.Core.Threading.Tasks;
-using ixdeMex.Framework.Core.Conversion;
 using DynamicData;
 using DynamicData.Binding;
 using System;

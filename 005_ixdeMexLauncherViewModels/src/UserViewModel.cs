@@ -1,4 +1,3 @@
-using ixdeMex.Framework.Core.ComponentModel;
 using ixdeMex.Framework.Core.MVVM;
 using ixdeMex.GeoServer.GeoExplorerServerSelector.Types;
 using System;
