@@ -30,11 +30,30 @@ Public Class NavigationTests
         End Function
     End Class
 
+    Private Class Server
+        Implements INameID
+
+        Public Sub New(id As Long, name As String)
+            Me.ID = id
+            Me.Name = name
+        End Sub
+
+        Public ReadOnly Property ID As Long Implements INameID.ID
+        Public ReadOnly Property Name As String Implements IName.Name
+    End Class
+
     Private Class ListViewModel
         Inherits NavigationViewModel
 
         Public Sub Open(Of TPage, TParam)(parameter As TParam)
             Me.Navigate(Of TPage, TParam)(Dialog, parameter)
+        End Sub
+
+        Public Sub Delete(servers As IEnumerable(Of Server), deleted As List(Of Long))
+            Me.NavigateDelete(Dialog, servers, Function(x)
+                                                   deleted.Add(x.ID)
+                                                   Return Task.CompletedTask
+                                               End Function, "Server")
         End Sub
 
         Public Function Confirm(title As String, message As String) As Task(Of Boolean)
@@ -124,6 +143,24 @@ Public Class NavigationTests
         Dim cancelled = list.Confirm("Delete", "Delete server?")
         Await DirectCast(host.Page, ConfirmationPageViewModel).CloseCommand.ExecuteAsync(Nothing)
         Assert.False(Await cancelled)
+    End Function
+
+    <Fact>
+    Public Async Function NavigateDelete_DeletesEachItemAndClosesThePage() As Task
+        Dim list As New ListViewModel()
+        Dim host As New DialogHost(list)
+        Dim deleted As New List(Of Long)
+
+        list.Delete({New Server(4, "north"), New Server(9, "south")}, deleted)
+        Dim page = DirectCast(host.Page, DeletePageViewModel)
+        Assert.Equal({"north", "south"}, page.Items)
+        Assert.False(page.HasSingleItem)
+
+        Await page.DeleteCommand.ExecuteAsync(Nothing)
+
+        Assert.Equal(New Long() {4, 9}, deleted)
+        Assert.False(page.IsActive)
+        Assert.False(page.IsLoaded)
     End Function
 
     <Fact>

@@ -57,13 +57,16 @@ Public Class ValidationTests
     End Function
 
     <Fact>
-    Public Async Function SaveCommand_SavesValidInput() As Task
+    Public Async Function SaveCommand_SavesValidInputAndAsksToClose() As Task
         Dim page As New ServerPage() With {.Host = "geo.example"}
+        Dim closeRequested = False
+        page.WhenCloseRequested.Subscribe(Sub(x) closeRequested = True)
 
         Await page.SaveCommand.ExecuteAsync(Nothing)
 
         Assert.Equal(1, page.Saved)
         Assert.Null(page.Notification)
+        Assert.True(closeRequested)
     End Function
 
 End Class

@@ -6,7 +6,7 @@ Namespace MVVM
     Public MustInherit Class SavePageViewModel : Inherits ValidatablePageViewModel
 
         Private _CanSave As Boolean
-        Private _CloseOnSave As Boolean
+        Private _CloseOnSave As Boolean = True
         Private ReadOnly _SaveCommand As IObservableCommand = ExecuteCommand(AddressOf ExecuteSaveAsync, WhenNotBusy)
         Private ReadOnly _SaveCommandDescription As CommandViewModel = New CommandViewModel(_SaveCommand, My.Resources.Labels.Save, True)
 
