@@ -15,7 +15,8 @@ Public Class CommandTests
         Dim command = ObservableCommand.Create(Sub()
                                                End Sub, canExecute)
         Dim raised = 0
-        AddHandler command.CanExecuteChanged, Sub(s, e) raised += 1
+        Dim handler As EventHandler = Sub(s, e) raised += 1
+        AddHandler command.CanExecuteChanged, handler
 
         Assert.False(command.CanExecute(Nothing))
         canExecute.OnNext(True)
@@ -23,6 +24,7 @@ Public Class CommandTests
         Assert.True(command.CanExecute(Nothing))
         Assert.True(command.IsEnabled)
         Assert.Equal(1, raised)
+        GC.KeepAlive(handler)
     End Sub
 
     <Fact>
