@@ -14,7 +14,7 @@ Namespace MVVM
         ''' gets this page as its Parent, so children added later are also linked.
         ''' </summary>
         Private ReadOnly _ChildrenSubscription As IDisposable = Children.ObserveCollectionChanges _
-            .SelectMany(Function(x) x.Sender) _
+            .SelectMany(Function(x) DirectCast(x.Sender, IEnumerable).Cast(Of Object)) _
             .OfType(Of IHasParentPage) _
             .Subscribe(Sub(x) x.Parent = Me)
 
@@ -24,7 +24,11 @@ Namespace MVVM
                 Return _SelectedChild
             End Get
             Set(value As T)
-                Me.SetValue(_SelectedChild, value, Nothing, NameOf(SelectedChild), False)
+                ' The child left is told first, then the child selected.
+                Me.SetValue(_SelectedChild, value, Sub(oldChild, newChild)
+                                                       If oldChild IsNot Nothing Then ChildDeselected(oldChild)
+                                                       If newChild IsNot Nothing Then ChildSelected(newChild)
+                                                   End Sub, NameOf(SelectedChild), False)
             End Set
         End Property
 
@@ -32,7 +36,7 @@ Namespace MVVM
             MyBase.New()
 
             'Clear selected child because it is no longer active
-            Me.WhenClosing _
+            Me.WhenClosed _
                 .Subscribe(Sub() SelectedChild = Nothing) _
                 .DisposeWith(Me)
         End Sub
@@ -47,9 +51,9 @@ Namespace MVVM
         Protected MustOverride Sub ChildDeselected(child As T)
 
         Protected Sub NavigateToChild(child As T)
-            ' A new child context is created for each call. Children that do not implement
-            ' INavigateTo are ignored.
-            TryCast(child, INavigateTo)?.PerformNavigateTo(Context.CreateChild(Me))
+            ' Children that do not implement INavigateTo are ignored; a failure of the child's
+            ' OnNavigate becomes its notification.
+            TryCast(child, INavigateTo)?.LoadNavigateNotify()
         End Sub
     End Class
 End Namespace

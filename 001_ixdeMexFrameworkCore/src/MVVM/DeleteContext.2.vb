@@ -2,9 +2,12 @@ Imports System.Collections.Generic
 Imports System.Threading.Tasks
 
 Namespace MVVM
-Public Class DeleteContext(Of T As IName)
+Friend Class DeleteContext(Of T As IName)
     Inherits DeleteContext
 
+    Public Sub New(items As IEnumerable(Of T), deleteItemTaskFactory As Func(Of T, Task), itemTypeName As String)
+        MyBase.New(items.Select(Function(x) x.Name), items.Cast(Of Object), Function(x) deleteItemTaskFactory(DirectCast(x, T)), itemTypeName)
+    End Sub
 
     ''' <summary>
     ''' DirectCast throws InvalidCastException if the base sequence is not an IEnumerable(Of T).
@@ -19,7 +22,7 @@ Public Class DeleteContext(Of T As IName)
         Get
             ' The base factory is read on each call to the returned function, not when this
             ' property is read.
-            Return Function(x) MyBase.TaskFactory(x)
+            Return Function(x) MyBase.DeleteItemTaskFactory(x)
         End Get
     End Property
 End Class

@@ -44,6 +44,22 @@ Namespace MVVM
 						ToTask()
 		End Function
 
+		''' <summary>
+		''' The command, disabled while one of its runs is in progress.
+		''' </summary>
+		<Runtime.CompilerServices.Extension>
+		Public Function WithSingleExecution(target As IObservableCommand) As IObservableCommand
+			Return New SingleExecutionObservableCommandDecorator(target)
+		End Function
+
+		''' <summary>
+		''' The command, enabled only while canExecute also returns True.
+		''' </summary>
+		<Runtime.CompilerServices.Extension>
+		Public Function WithCanExecute(target As IObservableCommand, canExecute As Func(Of Boolean)) As IObservableCommand
+			Return New CanExecuteObservableCommandDecorator(target, canExecute)
+		End Function
+
 	End Module
 
 End Namespace

@@ -7,6 +7,10 @@ Namespace MVVM
     Public Interface IReactiveCommand(Of TParam, TResult)
         Inherits IObservableCommand(Of TResult)
 
+        ''' <summary>
+        ''' True when a run starts while none was running, False when the last running one ends.
+        ''' </summary>
+        ReadOnly Property WhenExecuting As IObservable(Of Boolean)
     End Interface
 
     ''' <summary>

@@ -47,7 +47,7 @@ Namespace MVVM
                                                                                 WithSingleExecution().
                                                                                 WithCanExecute(Function() Not SearchCommand.IsExecuting)
 
-        Private _ItemsSubscription As SharedSubscription(Of T)
+        Private ReadOnly _ItemsSubscription As New SharedSubscription(Of T)
 
         Private Async Function LoadPageAsync() As Task
             _ItemsSubscription.Clear()

@@ -4,11 +4,13 @@ Namespace MVVM
 ''' <summary>
 ''' Command that takes no parameter (Unit) and produces a T.
 ''' </summary>
-Public Interface IReactiveCommand(Of Out T)
+Public Interface IReactiveCommand(Of T)
     Inherits IReactiveCommand(Of Unit, T)
+
+    Overloads Function ExecuteAsync() As Task(Of T)
 End Interface
 
-Public Class ReactiveCommand(Of TResult)
+Partial Public Class ReactiveCommand(Of TResult)
     Inherits ReactiveCommand(Of Unit, TResult)
     Implements IReactiveCommand(Of TResult)
 

@@ -9,6 +9,10 @@ Public Class ReactiveCommand(Of TResult)
 	Inherits ReactiveCommand(Of Unit, TResult)
 	Implements IReactiveCommand(Of TResult)
 
+	Friend Sub New(execute As Func(Of Global.System.Threading.CancellationToken, Task(Of TResult)), canExecute As IObservable(Of Boolean))
+		MyBase.New(Function(ct, param) execute(ct), canExecute)
+	End Sub
+
 	''' <summary>
 	''' The command takes no parameter, so Unit.Default is always passed on to the base command.
 	''' </summary>
