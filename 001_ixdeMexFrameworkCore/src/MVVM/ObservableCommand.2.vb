@@ -66,6 +66,18 @@ Namespace MVVM
                                          End Sub, canExecuteSource, scheduler)
       End Function
 
+      Public Shared Function Create(Of TParameter)(
+         Optional canExecuteSource As IObservable(Of Boolean) = Nothing,
+         Optional scheduler As IScheduler = Nothing) As IObservableCommand(Of TParameter)
+
+         canExecuteSource = If(canExecuteSource, Observable.Return(True))
+         Return New ObservableCommand(Of TParameter)(
+         Async Function(param, ct)
+            Await Task.CompletedTask
+         End Function,
+         canExecuteSource, scheduler)
+      End Function
+
       ''' <summary>
       ''' Only this overload and the generic constructor pass the token on; the other factory
       ''' methods ignore it, so Cancel cannot stop them.

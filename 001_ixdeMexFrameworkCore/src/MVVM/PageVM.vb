@@ -238,6 +238,15 @@ Public MustInherit Class PageViewModel
 	Protected Overridable Sub OnClose()
 	End Sub
 
+	''' <summary>
+	''' Deactivates, runs the full close sequence, then disposes, in that order.
+	''' </summary>
+	Public Sub DeactivateCloseAndDispose()
+		Me.IsActive = False
+		OnNavigatedFrom()
+		Me.Dispose()
+	End Sub
+
 	Public Sub RequestClose()
 		' Cleared before publishing the request; with PropagateNotificationsToParent on, this also
 		' clears the parent's message.

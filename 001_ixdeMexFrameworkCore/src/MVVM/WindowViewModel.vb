@@ -72,6 +72,11 @@ Public Class WindowViewModel
         End Set
     End Property
 
+    ''' <summary>
+    ''' Gets or sets the content of the window.
+    ''' </summary>
+    Public Property Content As PageViewModel
+
     Private _IsVisible As Boolean
     ''' <summary>
     ''' Opens at 800 by 600 when no size is set.
