@@ -10,11 +10,11 @@ Friend Class DeleteContext(Of T As IName)
     End Sub
 
     ''' <summary>
-    ''' DirectCast throws InvalidCastException if the base sequence is not an IEnumerable(Of T).
+    ''' The base holds the items as a List(Of Object); each is cast back to T.
     ''' </summary>
     Public Overloads ReadOnly Property Items As IEnumerable(Of T)
         Get
-            Return DirectCast(MyBase.Items, IEnumerable(Of T))
+            Return MyBase.Items.Cast(Of T)()
         End Get
     End Property
 
