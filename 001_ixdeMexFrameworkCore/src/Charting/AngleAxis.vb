@@ -41,6 +41,25 @@ Namespace Charting
         End Property
 #End Region
 
+        Public Sub New()
+            ' The bounds and the step follow the angles and the interval count.
+            Me.WhenAnyPropertyChanged(Function(x) x.StartAngle, Function(x) x.EndAngle, Function(x) x.Intervals) _
+                .Subscribe(Sub(__)
+                               ActualBounds = GetCalculatedIntervals(StartAngle, EndAngle, Intervals)
+                               CurrentExtents = ActualBounds.ToDataRange()
+                               CalculatedIntervals = ActualBounds
+                           End Sub).DisposeWith(Me)
+        End Sub
+
+        ''' <summary>
+        ''' The step between two ticks, in degrees.
+        ''' </summary>
+        Public ReadOnly Property MajorStep As Double Implements IAngleAxis.MajorStep
+            Get
+                Return CalculatedIntervals.StepSize
+            End Get
+        End Property
+
         Private Function GetCalculatedIntervals(startAngle As Double,
                                                 endAngle As Double,
                                                 intervals As Integer) As AxisBounds

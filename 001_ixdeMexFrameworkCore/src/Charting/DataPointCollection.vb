@@ -86,7 +86,7 @@ Public Class DataPointCollection
             InvalidateRanges()
             Exit Sub
         End If
-        For Each item In removedItems
+        For Each item As DataPoint In removedItems
             If item.X = XRange.Min OrElse item.X = XRange.Max OrElse item.Y = YRange.Min OrElse item.Y = YRange.Max Then
                 Dim ranges = CalculateRanges(Me)
                 XRange = ranges.XRange
@@ -120,7 +120,7 @@ Public Class DataPointCollection
         Dim xMax = Double.MinValue
         Dim yMin = Double.MaxValue
         Dim yMax = Double.MinValue
-        For Each item In items
+        For Each item As DataPoint In items
             xMin = Math.Min(item.X, xMin)
             xMax = Math.Max(item.X, xMax)
             yMin = Math.Min(item.Y, yMin)
@@ -214,7 +214,7 @@ Public Class DataPointCollection
         Using SuspendRanges()
             CheckReentrancy()
             Me.Clear()
-            For Each item In items
+            For Each item As DataPoint In items
                 Me.Add(item)
             Next
         End Using
@@ -222,7 +222,7 @@ Public Class DataPointCollection
 
     Public Sub AddRange(collection As IEnumerable(Of DataPoint)) Implements IExtendedList(Of DataPoint).AddRange
         Using SuspendRanges()
-            For Each item In collection
+            For Each item As DataPoint In collection
                 Me.Add(item)
             Next
         End Using
@@ -230,7 +230,7 @@ Public Class DataPointCollection
 
     Public Sub InsertRange(collection As IEnumerable(Of DataPoint), index As Integer) Implements IExtendedList(Of DataPoint).InsertRange
         Using SuspendRanges()
-            For Each item In collection
+            For Each item As DataPoint In collection
                 ' Calls the base InsertItem directly. Advancing the index keeps the inserted items
                 ' in their input order.
                 MyBase.InsertItem(index, item)

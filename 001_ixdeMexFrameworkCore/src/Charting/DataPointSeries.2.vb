@@ -63,6 +63,15 @@ Namespace Charting
 		''' </summary>
 		Protected MustOverride ReadOnly Property IDataPointSeries_Points As IReadOnlyCollection(Of DataPoint) Implements IDataPointSeries.Points
 
+		''' <summary>
+		''' True when the series shows at least one point.
+		''' </summary>
+		Public ReadOnly Property HasData As Boolean Implements ISeriesHasData.HasData
+			Get
+				Return IDataPointSeries_Points IsNot Nothing AndAlso IDataPointSeries_Points.Count > 0
+			End Get
+		End Property
+
 		Public Overridable ReadOnly Property XFormatter As Func(Of Double, String) Implements IDataPointSeries.XFormatter
 			Get
 				' Nothing when no X axis is set.
@@ -87,7 +96,7 @@ Namespace Charting
 		End Property
 
 		Private _ErrorMessage As String
-		Public Property ErrorMessage As String Implements ISeriesHasData.ErrorMessage
+		Public Property ErrorMessage As String Implements ILoadableSeries.ErrorMessage
 			Get
 				Return _ErrorMessage
 			End Get

@@ -29,6 +29,15 @@ Public Module DataRangeExtensions
     ''' <param name="viewportSize">The size of the viewport, in the same units to be used for the radius of the viewpoint.</param>
     ''' <param name="value">The value to convert to a coordinate.</param>
     ''' <returns>The viewport coordinate of the specified value.</returns>
+    ''' <summary>
+    ''' Widens the range so that it holds the value. An invalid range becomes the value alone; a NaN
+    ''' value leaves the range as it is.
+    ''' </summary>
+    <System.Runtime.CompilerServices.Extension()> _
+    Public Function UpdateRange(range As DataRange, value As Double) As DataRange
+        Return range + New DataRange(value, value)
+    End Function
+
     <System.Runtime.CompilerServices.Extension()> _
     Public Function GetViewportPositionFromValue(bounds As DataRange, viewportSize As Double, value As Double) As Double
         ' Linear mapping from value to position. For example, bounds (10, 20), size 200 and value

@@ -54,7 +54,7 @@ Namespace Charting
             Get
                 If Not MyBase.Bounds.IsValid() Then Return DateTimeRange.Empty
                 ' Bounds are converted back to whole ticks, and CLng rounds to the nearest tick.
-                Return New DateTimeRange(CLng(MyBase.Bounds.Min), CLng(MyBase.Bounds.Max))
+                Return New DateTimeRange(New Date(CLng(MyBase.Bounds.Min)), New Date(CLng(MyBase.Bounds.Max)))
             End Get
             Set(value As DateTimeRange)
                 If value.IsEmpty Then

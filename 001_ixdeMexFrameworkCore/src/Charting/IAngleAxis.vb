@@ -5,7 +5,17 @@ Namespace Charting
 ''' Angle axis used by polar series; adds tick values and a direction.
 ''' </summary>
 Public Interface IAngleAxis
-    Inherits ITickAxis, IAxisHasDirection
+    Inherits IAxis
+
+    ''' <summary>
+    ''' Gets or sets the angle where the axis starts, in degrees.
+    ''' </summary>
+    Property StartAngle As Double
+
+    ''' <summary>
+    ''' Gets or sets the angle where the axis ends, in degrees.
+    ''' </summary>
+    Property EndAngle As Double
 
     ''' <summary>
     ''' Gets the nice delta to be used for plot intervals (if charting).

@@ -53,6 +53,22 @@ Namespace Charting
         ''' </summary>
         ''' <returns></returns>
         ReadOnly Property Backgrounds As IRangeList(Of IAxisBackground)
+        ''' <summary>
+        ''' gets or sets the combined range of the data shown against the axis
+        ''' </summary>
+        Property DataRange As DataRange
+        ''' <summary>
+        ''' gets the bounds of the axis when zoomed to its extents
+        ''' </summary>
+        ReadOnly Property ActualBounds As AxisBounds
+        ''' <summary>
+        ''' gets the intervals (bounds and step) of the current extents
+        ''' </summary>
+        ReadOnly Property CalculatedIntervals As AxisBounds
+        ''' <summary>
+        ''' gets a function that formats the axis values
+        ''' </summary>
+        ReadOnly Property ValueFormatter As Func(Of Double, String)
     End Interface
 
 

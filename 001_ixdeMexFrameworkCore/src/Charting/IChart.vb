@@ -165,6 +165,7 @@ Public Module IChartExtensions
     ''' Zooms every axis of the chart that is not already at its extents. The chart must not be
     ''' Nothing.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Sub ZoomToExtents(chart As IChart)
         ' The list is materialized first, so the set of axes to zoom is fixed before any axis
         ' changes its state.
@@ -180,6 +181,7 @@ Public Module IChartExtensions
     ''' <summary>Gets an observable which produces the axis whose extents changed, following changes to the chart's axes when possible.</summary>
     ''' <param name="chart">The chart whose axes should be observed.</param>
     ''' <returns>An observable which produces each axis when its current extents change.</returns>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function WhenExtentsChanged(chart As IChart) As IObservable(Of IAxis)
         If (chart Is Nothing) Then
             Throw New System.ArgumentNullException(NameOf(chart))

@@ -53,9 +53,9 @@ Namespace Charting
 		''' </summary>
 		Private ReadOnly _ActualPointsInternal As New DataPointCollection
 
-		Public ReadOnly Property Points As New DataPointCollection
+		Public ReadOnly Property Points As New DataPointCollection Implements IUpdatableDataPoints.Points
 
-		Public ReadOnly Property ActualPoints As New ReadOnlyObservableCollectionEx(Of DataPoint)(_ActualPointsInternal)
+		Public ReadOnly Property ActualPoints As New ReadOnlyObservableCollectionEx(Of DataPoint)(_ActualPointsInternal) Implements IUpdatableDataPoints.ActualPoints
 
 		Private ReadOnly Property SourcePoints As IObservableCollection(Of DataPoint) Implements IUpdatableDataPoints.SourcePoints
 			Get

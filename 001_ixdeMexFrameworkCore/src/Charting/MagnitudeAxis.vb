@@ -77,7 +77,7 @@ Namespace Charting
 
         Public Sub New()
             'AutoBounds is only changed when DataRange changes.
-            Me.WhenPropertyChanged(Function(o) o.Max).ObserveOn(SynchronizationContext.Current).
+            Me.WhenPropertyChanged(Function(o) o.DataRange).ObserveOn(SynchronizationContext.Current).
                 Subscribe(Sub() AutoBounds = ComputeAutoBounds())
 
             ' Chain of recomputation: Max updates AutoBounds, which updates ActualBounds, which

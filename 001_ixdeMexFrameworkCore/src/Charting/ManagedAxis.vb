@@ -49,7 +49,7 @@ Public Class ManagedAxis
     ''' Shadows only re-declares the member, and storage stays in Axis, so base-class code reads the
     ''' same value.
     ''' </summary>
-    Protected Shadows Property CalculatedIntervals As AxisBounds
+    Protected Shadows Property CalculatedIntervals As AxisBounds Implements IManagedAxis.CalculatedIntervals
         Get
             Return MyBase.CalculatedIntervals
         End Get
@@ -58,7 +58,7 @@ Public Class ManagedAxis
         End Set
     End Property
 
-    Protected Shadows Property ActualBounds As AxisBounds
+    Protected Shadows Property ActualBounds As AxisBounds Implements IManagedAxis.ActualBounds
         Get
             Return MyBase.ActualBounds
         End Get

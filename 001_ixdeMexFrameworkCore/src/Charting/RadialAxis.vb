@@ -8,7 +8,7 @@ Namespace Charting
         Implements IRadialAxis
 
 #Region "Fields"
-        Private ReadOnly _AxisScale As AxisScale
+        Private ReadOnly _AxisScale As New AxisScale
 #End Region
 
 #Region "Properties"
@@ -65,7 +65,7 @@ Namespace Charting
             If Bounds.IsValid Then
                 ' Fully set Bounds take precedence. The step is a tenth of the range, so 0 to 50
                 ' steps by 5.
-                Return New AxisBounds(Bounds, Bounds.Range / 10.0)
+                Return New AxisBounds(Bounds.Min, Bounds.Max, Bounds.Range / 10.0)
             Else
                 Dim newMin As Double? = Nothing
                 Dim newMax As Double? = Nothing
@@ -95,7 +95,7 @@ Namespace Charting
 
         Public Sub New()
             'AutoBounds is only changed when DataRange changes.
-            Me.WhenPropertyChanged(Function(o) o.Max).ObserveOn(SynchronizationContext.Current).
+            Me.WhenPropertyChanged(Function(o) o.DataRange).ObserveOn(SynchronizationContext.Current).
                 Subscribe(Sub() AutoBounds = ComputeAutoBounds())
 
             ' Intervals is read in ComputeActualBounds but does not trigger it. Changing Intervals

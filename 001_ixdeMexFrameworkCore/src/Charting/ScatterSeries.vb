@@ -56,12 +56,12 @@ Namespace Charting
 
 		Private ReadOnly _ActualPointsInternal As New DataPointCollection
 
-		Public ReadOnly Property Points As New DataPointCollection
+		Public ReadOnly Property Points As New DataPointCollection Implements IUpdatableDataPoints.Points
 
 		''' <summary>
 		''' Read-only view. Only the rebuild writes the displayed points.
 		''' </summary>
-		Public ReadOnly Property ActualPoints As New ReadOnlyObservableCollectionEx(Of DataPoint)(_ActualPointsInternal)
+		Public ReadOnly Property ActualPoints As New ReadOnlyObservableCollectionEx(Of DataPoint)(_ActualPointsInternal) Implements IUpdatableDataPoints.ActualPoints
 
 		Private ReadOnly Property SourcePoints As IObservableCollection(Of DataPoint) Implements IUpdatableDataPoints.SourcePoints
 			Get

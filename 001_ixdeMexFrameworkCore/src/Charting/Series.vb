@@ -76,6 +76,13 @@ Public MustInherit Class Series
     End Property
     Private _Notification As NotificationMessage
 
+    ''' <summary>
+    ''' Gives the series the chart's default axes where it has none; the chart calls this when the
+    ''' series is added. Series without axes of their own do nothing.
+    ''' </summary>
+    Public Overridable Sub ApplyDefaultAxes(axes As IEnumerable(Of IAxis))
+    End Sub
+
 End Class
 
 End Namespace

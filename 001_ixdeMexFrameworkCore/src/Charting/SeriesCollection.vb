@@ -31,7 +31,7 @@ Public Class SeriesCollection
         WhenAfterRemoveItem.Where(Function(y) Not _SuppressRemoveItem).Subscribe(Sub(x) RefreshAxes(x))
 
         ' Auto Color Management
-        Observable.Merge(Of Unit)(WhenPropertyValueChanged(Of SeriesCollection, IEnumerable(Of String))(Function(x) x.AutoColors).ToUnit(), Me.WhenCollectionEmpty().ToUnit()).Select(Function(u)
+        Observable.Merge(Of Unit)(Me.WhenPropertyValueChanged(Function(x) x.AutoColors).ToUnit(), Me.WhenCollectionEmpty().ToUnit()).Select(Function(u)
                                                                                                                                                                                      Dim colors = _AutoColors
                                                                                                                                                                                      If colors Is Nothing Then Return Nothing
                                                                                                                                                                                      Return colors.ToDictionary(Function(x) x, Function(x) (Me.Where(Function(y) y.Color = x).Count))
@@ -126,6 +126,8 @@ Public Class SeriesCollection
             If seriesItem.XAxis Is Nothing Then
                 seriesItem.XAxis = _Chart.Axes.Where(Function(x) x.IsHorizontal()).FirstOrDefault
             End If
+        ElseIf TypeOf item Is Series Then
+            CType(item, Series).ApplyDefaultAxes(_Chart.Axes)
         End If
 
     End Sub

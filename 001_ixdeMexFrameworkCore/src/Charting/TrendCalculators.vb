@@ -32,7 +32,7 @@ Namespace Charting
             rsum = Double.NaN
             bsum = Double.NaN
             ravg = Double.NaN
-            For Each data In sequence
+            For Each data As Double In sequence
                 If Not Double.IsNaN(data) Then
                     Dim bindex = index Mod period
 
@@ -81,7 +81,7 @@ Namespace Charting
             Dim weight = 2 / (1 + Convert.ToDouble(period))
 
             prev = Double.NaN
-            For Each data In sequence
+            For Each data As Double In sequence
                 If Not Double.IsNaN(data) Then
                     ' The first period valid values are seeded with their plain cumulative mean.
                     ' After that the weight 2/(period+1) applies, e.g. 0.5 for period 3.
@@ -114,7 +114,7 @@ Namespace Charting
             Dim weight = 1 / Convert.ToDouble(period)
 
             prev = Double.NaN
-            For Each data In sequence
+            For Each data As Double In sequence
                 If Not Double.IsNaN(data) Then
                     If index < period Then
                         prev = If(Double.IsNaN(prev),
@@ -141,7 +141,7 @@ Namespace Charting
             Dim prev = Double.NaN
             Dim index = 0
 
-            For Each data In sequence
+            For Each data As Double In sequence
                 If Not Double.IsNaN(data) Then
                     ' Running mean of all valid values so far. Index counts only non-NaN inputs.
                     prev = If(Double.IsNaN(prev),
@@ -166,7 +166,7 @@ Namespace Charting
 
             buffer = New Double(period - 1) {}
             prev = Double.NaN
-            For Each data In sequence
+            For Each data As Double In sequence
                 If Not Double.IsNaN(data) Then
                     ' The buffer keeps each value already divided by period, so the full-window
                     ' mean moves by adding the new share and dropping the oldest. Example, period
@@ -205,7 +205,7 @@ Namespace Charting
 
             buffer = New Double(period - 1) {}
             prev = Double.NaN
-            For Each data In sequence
+            For Each data As Double In sequence
                 If Not Double.IsNaN(data) Then
                     Dim bdata = data
                     Dim bindex = index Mod period

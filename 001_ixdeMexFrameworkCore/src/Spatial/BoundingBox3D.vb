@@ -49,8 +49,8 @@ Namespace Spatial
             ' An empty sequence returns the two seed values unchanged as the corners.
             If points Is Nothing Then Throw New ArgumentNullException(NameOf(points))
 
-            Dim minVec As Point3D = Point3D.MinValue
-            Dim maxVec As Point3D = Point3D.MaxValue
+            Dim minVec As Point3D = Point3D.MaxValue
+            Dim maxVec As Point3D = Point3D.MinValue
 
             For Each p As Point3D In points
                 Point3D.Min(minVec, p, minVec)
