@@ -176,43 +176,7 @@ Namespace Charting
 
 #End Region
 
-#Region "Helper"
-
-        ''' <summary>
-        ''' Watches this axis for the recomputations the subclasses chain in their constructors.
-        ''' </summary>
-        Protected ReadOnly Property Helper As New AxisWatcher
-
-        ''' <summary>
-        ''' Watches an axis' properties.
-        ''' </summary>
-        Protected NotInheritable Class AxisWatcher
-
-            ''' <summary>
-            ''' Produces the source after each change of one of its properties. A change made while
-            ''' the subscriber is handling a previous one is not produced again to that subscriber,
-            ''' so a recomputation that sets further properties does not call itself.
-            ''' </summary>
-            Public Function WatchValue(Of T As INotifyPropertyChanged)(source As T) As IObservable(Of T)
-                Return source.WhenAnyPropertyChanged().Select(Function(__) source).BlockInternalUpdates()
-            End Function
-
-        End Class
-
-#End Region
 
     End Class
-
-    Public Module AxisWatcherExtensions
-
-        ''' <summary>
-        ''' Pairs each value with the one before it; the first value is paired with the default.
-        ''' </summary>
-        <Runtime.CompilerServices.Extension>
-        Public Function WithPrevious(Of T)(source As IObservable(Of T)) As IObservable(Of PreviousCurrentPair(Of T))
-            Return source.Scan(New PreviousCurrentPair(Of T)(Nothing, Nothing), Function(acc, x) New PreviousCurrentPair(Of T)(acc.Current, x))
-        End Function
-
-    End Module
 
 End Namespace

@@ -27,30 +27,30 @@ Public Class LinearAxis
         CalculatedIntervals = New AxisBounds(0, 1, 1)
 
         'keep our formats up to speed
-        Helper _
-            .WatchValue(Me).WithPrevious().Subscribe(Sub(__) RaisePropertyChanged(Function() ValueFormatter))
+        Me.WhenAnyPropertyChanged(Function(x) x.ValueFormatString, Function(x) x.CalculatedIntervals, Function(x) x.DecimalSeparator) _
+            .Subscribe(Sub(__) RaisePropertyChanged(Function() ValueFormatter))
 
         'keep our actual intervals up to date
-        Helper _
-            .WatchValue(Me).WithPrevious().Select(Function(__) If(Intervals.HasValue, Intervals.Value, ViewMaxIntervals)) _
+        Me.WhenAnyPropertyChanged(Function(x) x.Intervals, Function(x) x.ViewMaxIntervals).StartWith(New EventPattern(Of PropertyChangedEventArgs)(Me, Nothing)) _
+            .Select(Function(__) If(Intervals.HasValue, Intervals.Value, ViewMaxIntervals)) _
             .Subscribe(Sub(x) ActualIntervals = x).DisposeWith(Me)
 
         'computed axis bounds when our properties (range/min/max/user) update
-        Helper _
-            .WatchValue(Me).WithPrevious().Subscribe(Sub() AutoBounds = ComputeAutoBounds()).DisposeWith(Me)
+        Me.WhenAnyPropertyChanged(Function(x) x.DataRange, Function(x) x.ViewMaxIntervals, Function(x) x.Position, Function(x) x.ActualIntervals) _
+            .Subscribe(Sub() AutoBounds = ComputeAutoBounds()).DisposeWith(Me)
 
         'keep our actual bounds up to date
-        Helper _
-            .WatchValue(Me).WithPrevious().Subscribe(Sub() ActualBounds = ComputeActualBounds()).DisposeWith(Me)
+        Me.WhenAnyPropertyChanged(Function(x) x.AutoBounds, Function(x) x.Bounds, Function(x) x.Intervals, Function(x) x.DataRange, Function(x) x.ViewMaxIntervals, Function(x) x.Position) _
+            .Subscribe(Sub() ActualBounds = ComputeActualBounds()).DisposeWith(Me)
 
         'keep our computed extents up to date
-        Helper _
-            .WatchValue(Me).WithPrevious().Subscribe(Sub() CurrentExtents = ActualBounds.ToDataRange()) _
+        Me.WhenAnyPropertyChanged(Function(x) x.ActualBounds) _
+            .Subscribe(Sub() CurrentExtents = ActualBounds.ToDataRange()) _
             .DisposeWith(Me)
 
         'keep our calculated intervals up to date.
-        Helper _
-            .WatchValue(Me).WithPrevious().Subscribe(Sub() CalculatedIntervals = ComputeCalculatedIntervals()) _
+        Me.WhenAnyPropertyChanged(Function(x) x.CurrentExtents, Function(x) x.ActualIntervals, Function(x) x.ActualBounds, Function(x) x.ViewMaxIntervals, Function(x) x.Position) _
+            .Subscribe(Sub() CalculatedIntervals = ComputeCalculatedIntervals()) _
             .DisposeWith(Me)
     End Sub
 
@@ -118,7 +118,7 @@ Public Class LinearAxis
         End Get
     End Property
 
-    Private _Bounds As DataRange
+    Private _Bounds As DataRange = DataRange.Invalid
     Public Property Bounds As DataRange
         Get
             Return _Bounds

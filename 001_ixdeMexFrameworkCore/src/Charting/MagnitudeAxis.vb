@@ -12,7 +12,7 @@ Namespace Charting
 
 #Region "Properties"
 
-        Private _Bounds As DataRange
+        Private _Bounds As DataRange = DataRange.Invalid
         Public Property Bounds As DataRange Implements IRadialAxis.Bounds
             Get
                 Return _Bounds
