@@ -96,4 +96,17 @@ Public Class AxisTests
         Assert.Equal(New DataRange(70, 90), yAxis.GetDataRangeForViewport(200, 20, 60))
     End Sub
 
+    <Fact>
+    Public Sub DateTimeAxis_BoundsAreDatesOverTicks()
+        Dim axis As New DateTimeAxis()
+        Dim range As New Data.DateTimeRange(New Date(2024, 3, 1, 6, 0, 0), New Date(2024, 3, 2, 18, 0, 0))
+
+        axis.Bounds = range
+
+        Assert.Equal(range.StartDateTime, axis.Bounds.StartDateTime)
+        Assert.Equal(range.EndDateTime, axis.Bounds.EndDateTime)
+        Assert.Equal(CDbl(range.StartDateTime.Ticks), axis.ActualBounds.MinValue)
+        Assert.Equal("2024-03-01" & vbNewLine & "06:00:00", DirectCast(axis, IAxis).ValueFormatter()(range.StartDateTime.Ticks))
+    End Sub
+
 End Class
