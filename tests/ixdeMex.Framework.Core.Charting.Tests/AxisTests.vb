@@ -109,4 +109,20 @@ Public Class AxisTests
         Assert.Equal("2024-03-01" & vbNewLine & "06:00:00", DirectCast(axis, IAxis).ValueFormatter()(range.StartDateTime.Ticks))
     End Sub
 
+    <Fact>
+    Public Sub AutoColors_GiveNewSeriesTheLeastUsedColor()
+        Dim chart As New Chart()
+        chart.Series.AutoColors = {"#FF0000", "#0000FF"}
+
+        chart.Series.Add(New LineSeries() With {.Color = "#FF0000"})
+        Dim second As New LineSeries()
+        chart.Series.Add(second)
+        chart.Series.Remove(chart.Series(0))
+        Dim third As New LineSeries()
+        chart.Series.Add(third)
+
+        Assert.Equal("#0000FF", second.Color)
+        Assert.Equal("#FF0000", third.Color)
+    End Sub
+
 End Class

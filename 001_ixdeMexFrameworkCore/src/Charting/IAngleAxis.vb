@@ -2,7 +2,7 @@ Imports ixdeMex.Framework.Core.Math
 
 Namespace Charting
 ''' <summary>
-''' Angle axis used by polar series; adds tick values and a direction.
+''' Angle axis used by polar series; its bounds run from StartAngle to EndAngle.
 ''' </summary>
 Public Interface IAngleAxis
     Inherits IAxis
