@@ -85,6 +85,19 @@ Public Class AxisTests
     End Sub
 
     <Fact>
+    Public Sub ScatterRelativeToAverage_CentresThePointsAndClearsALostSelection()
+        Dim series As New ScatterSeries({New DataPoint(1, 10), New DataPoint(3, 20)})
+        series.SelectedPoint = New DataPoint(3, 20)
+
+        series.RelativeModeType = SeriesRelativeModeType.Average
+        series.RelativeModeAxis = SeriesRelativeModeAxis.XYAxes
+
+        Assert.Equal({New DataPoint(-1, -5), New DataPoint(1, 5)}, series.ActualPoints.ToArray())
+        Assert.Equal(New DataRange(-5, 5), DirectCast(series, IDataPointSeries).YRange)
+        Assert.Null(series.SelectedPoint)
+    End Sub
+
+    <Fact>
     Public Sub ViewportConversions_FlipVerticalAxes()
         Dim xAxis As LinearAxis = Nothing, yAxis As LinearAxis = Nothing
         CreateChart(xAxis, yAxis)
