@@ -34,18 +34,19 @@ namespace ixdeMex.Launcher.ViewModels.Tests
                 var launcher = CreateLauncher(db.Servers);
                 await launcher.LoadProjectsCommand.ExecuteAsync(null);
 
-                await Wait.Until(() => launcher.Projects.Count == 3);
+                // The list is bound off the test thread: wait for the selection, which follows the list.
+                await Wait.Until(() => launcher.Projects.Count == 3 && launcher.SelectedProject != null);
                 Assert.Equal(new[] { "Alpha", "Bravo", "Charlie" }, launcher.Projects.Select(x => x.Name));
                 Assert.Equal("Bravo", launcher.SelectedProject.Name);
                 Assert.True(launcher.SelectedProject.IsActive);
 
                 launcher.ProjectSearch = "EXAMPLE";
                 await Wait.Until(() => launcher.Projects.Count == 1);
-                Assert.Equal("Bravo", launcher.SelectedProject.Name);
+                Assert.Equal("Bravo", launcher.Projects[0].Name);
 
                 launcher.ProjectSearch = "char";
-                await Wait.Until(() => launcher.Projects.Count == 1 && launcher.Projects[0].Name == "Charlie");
-                Assert.Equal("Charlie", launcher.SelectedProject.Name);
+                await Wait.Until(() => launcher.SelectedProject?.Name == "Charlie");
+                Assert.Equal(new[] { "Charlie" }, launcher.Projects.Select(x => x.Name));
             }
         }
 

@@ -118,8 +118,8 @@ namespace ixdeMex.Launcher.ViewModels.Tests
                 page.SelectedProject = page.Projects.Single(x => x.ID == South.ID);
                 await page.SaveCommand.ExecuteAsync(null);
 
-                await Wait.Until(() => launcher.Projects.Count == 1);
-                Assert.Equal("Dam South", launcher.SelectedProject.Name);
+                await Wait.Until(() => launcher.SelectedProject?.Name == "Dam South");
+                Assert.Single(launcher.Projects);
                 Assert.Equal("127.0.0.1:13020", launcher.SelectedProject.Host);
                 Assert.Null(launcher.Dialog);
             }
