@@ -38,7 +38,7 @@ Public Module DynamicDataBindingExtensions
         Dim setSelected = ixdeMex.Framework.Core.Utilities.PropertyHelper.CreateSetter(selectedItem).Compile()
         Return Global.System.Reactive.Linq.Observable.Defer(Function()
                                                                 Dim selected As TObject = Nothing
-                                                                Dim bound = Global.System.Reactive.Linq.Observable.Do(source, Sub(x) selected = getSelected(owner)).Bind(target)
+                                                                Dim bound = Global.System.Reactive.Linq.Observable.Do(source, Sub(x) selected = getSelected(owner)).Bind(target, New BindingOptions(0))
                                                                 Return Global.System.Reactive.Linq.Observable.Do(bound, Sub(x)
                                                                                                                              If selected Is Nothing Then Return
                                                                                                                              Dim current = getSelected(owner)
