@@ -11,7 +11,6 @@ using Microsoft.VisualBasic.CompilerServices;
 using static Microsoft.VisualBasic.CompilerServices.Conversions;
 using static Microsoft.VisualBasic.CompilerServices.Operators;
 using ixdeMex.Framework.WPF.Controls.Helpers;
-using ixdeMex.Framework.WPF.Extensions;
 using ixdeMex.Framework.WPF.Interactivity;
 
 namespace ixdeMex.Framework.WPF.Controls

@@ -9,7 +9,6 @@ using System.Windows.Controls;
 using System.Windows.Controls.Primitives;
 using System.Windows.Markup;
 using System.Windows.Data;
-using ixdeMex.Framework.Extensions;
 using ixdeMex.Framework.WPF.Commands;
 
 namespace ixdeMex.Framework.WPF.Controls

@@ -1,6 +1,5 @@
 using System.Windows;
 using System.Windows.Controls;
-using ixdeMex.Framework.Extensions;
 using ixdeMex.Framework.WPF.Controls;
 using ixdeMex.Framework.WPF.Helpers;
 using System.Windows.Data;

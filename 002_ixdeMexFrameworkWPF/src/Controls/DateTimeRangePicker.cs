@@ -9,7 +9,6 @@ using System.Windows.Input;
 
 using Microsoft.VisualBasic.CompilerServices;
 using ixdeMex.Framework.Core.Data;
-using ixdeMex.Framework.Core.Extensions;
 
 namespace ixdeMex.Framework.WPF.Controls
 {

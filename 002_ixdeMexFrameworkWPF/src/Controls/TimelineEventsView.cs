@@ -1,5 +1,4 @@
 using ixdeMex.Framework.Core.Timeline;
-using ixdeMex.Framework.ObservableModels;
 using ixdeMex.Framework.WPF.Converters;
 using ixdeMex.Framework.WPF.Helpers;
 using System;

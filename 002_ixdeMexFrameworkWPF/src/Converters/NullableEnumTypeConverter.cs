@@ -1,7 +1,6 @@
 using System;
 using System.ComponentModel;
 using System.Globalization;
-using ixdeMex.Framework.Core.Extensions;
 
 namespace ixdeMex.Framework.WPF.Converters
 {

@@ -6,8 +6,6 @@ using System.Reflection;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Data;
-using ixdeMex.Framework.Core.Bases;
-using ixdeMex.Framework.WPF.ViewModels;
 using Microsoft.VisualBasic.CompilerServices;
 
 namespace ixdeMex.Framework.WPF.Helpers

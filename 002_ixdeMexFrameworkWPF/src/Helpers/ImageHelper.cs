@@ -1,4 +1,3 @@
-using ixdeMex.Framework.Core.Bases;
 using System;
 using System.Drawing;
 using System.Drawing.Imaging;
@@ -10,7 +9,6 @@ using System.Windows.Media.Imaging;
 using PixelFormat = System.Windows.Media.PixelFormat;
 using System.Runtime.InteropServices;
 using System.Runtime.Versioning;
-using static Microsoft.WindowsAPICodePack.Shell.PropertySystem.SystemProperties.System;
 using Color = System.Windows.Media.Color;
 using System.Runtime.CompilerServices;
 using Microsoft.VisualBasic.CompilerServices;

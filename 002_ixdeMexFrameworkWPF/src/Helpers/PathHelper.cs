@@ -2,7 +2,6 @@ using System;
 using System.IO;
 using System.Reflection;
 using System.Text.RegularExpressions;
-using ixdeMex.Framework.Core.Bases;
 using Microsoft.VisualBasic.CompilerServices;
 
 namespace ixdeMex.Framework.WPF.Helpers

@@ -1,7 +1,6 @@
 using System;
 using System.Linq;
 using System.Runtime.CompilerServices;
-using ixdeMex.Framework.Core.Bases;
 using Microsoft.VisualBasic.CompilerServices;
 
 namespace ixdeMex.Framework.WPF.Helpers

@@ -1,7 +1,6 @@
 using System.Windows.Media;
 
 using ixdeMex.Framework.Core;
-using ixdeMex.Framework.Core.Extensions;
 using ixdeMex.Framework.Core.Utilities;
 using Microsoft.VisualBasic.CompilerServices;
 using System.Runtime.CompilerServices;

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Text;
 using System.Text.RegularExpressions;
-using ixdeMex.Framework.Core.Bases;
 using Microsoft.VisualBasic.CompilerServices;
 
 namespace ixdeMex.Framework.WPF.Helpers

@@ -13,7 +13,6 @@ using Microsoft.WindowsAPICodePack.Dialogs;
 using ixdeMex.Framework.WPF.Controls;
 using ixdeMex.Framework.Core.Collections;
 using ixdeMex.Framework.Core.MVVM;
-using ixdeMex.Framework.WPF.Collections;
 
 namespace ixdeMex.Framework.WPF.Interactivity
 {

@@ -1,7 +1,6 @@
 using System.Windows;
 using System.Windows.Controls.Primitives;
 
-using Microsoft.Expression.Interactivity.Core;
 using System.Windows.Interactivity;
 
 namespace ixdeMex.Framework.WPF.Interactivity

@@ -1,6 +1,5 @@
 using System.Windows;
 using System.Windows.Interactivity;
-using Microsoft.Expression.Interactivity.Layout;
 
 namespace ixdeMex.Framework.WPF.Interactivity
 {

@@ -1,5 +1,4 @@
 using ixdeMex.Framework.Core.Utilities;
-using ixdeMex.Framework.WPF.Extensions;
 using System.IO;
 using System.Threading.Tasks;
 using System.Windows;

@@ -1,0 +1,10 @@
+namespace ixdeMex.Framework.WPF.Controls
+{
+    /// <summary>
+    /// Where a badge sits on the element it decorates.
+    /// </summary>
+    public enum BadgePlacementMode
+    {
+        TopRight
+    }
+}
