@@ -10,7 +10,7 @@ namespace ixdeMex.Framework.WPF.Controls
 {
     public static class FrameworkElementExtensions
     {
-        public static void OnLoaded(FrameworkElement target, Action method)
+        public static void OnLoaded(this FrameworkElement target, Action method)
         {
             if (target.IsLoaded) 
             { 
@@ -33,7 +33,7 @@ namespace ixdeMex.Framework.WPF.Controls
             }
         }
 
-        public static Task OnLoadedAsync(FrameworkElement target)
+        public static Task OnLoadedAsync(this FrameworkElement target)
         {
             if (target.IsLoaded) return Task.CompletedTask;
 
@@ -52,7 +52,7 @@ namespace ixdeMex.Framework.WPF.Controls
             return t.Task;
         }
 
-        public static IObservable<Unit> WhenLoaded(FrameworkElement target)
+        public static IObservable<Unit> WhenLoaded(this FrameworkElement target)
         {
             // IsLoaded is read when this method is called, not on subscribe. If the element is not
             // yet loaded, the stream emits on every later Loaded and never completes.
@@ -64,18 +64,18 @@ namespace ixdeMex.Framework.WPF.Controls
                              .Select(_ => Unit.Default);
         }
 
-        public static IObservable<Unit> WhenUnloaded(FrameworkElement target)
+        public static IObservable<Unit> WhenUnloaded(this FrameworkElement target)
         {
             return Observable.FromEventPattern<RoutedEventHandler, RoutedEventArgs>(x => target.Unloaded += x, x => target.Unloaded -= x)
                              .Select(_ => Unit.Default);
         }
 
-        public static IObservable<System.Reactive.EventPattern<EventArgs>> WhenInitialized(FrameworkElement target)
+        public static IObservable<System.Reactive.EventPattern<EventArgs>> WhenInitialized(this FrameworkElement target)
         {
             return Observable.FromEventPattern<EventHandler, EventArgs>(x => target.Initialized += x, x => target.Initialized -= x);
         }
 
-        public static void BindTo(FrameworkElement element, DependencyProperty targetProperty, DependencyObject source, DependencyProperty sourceProperty)
+        public static void BindTo(this FrameworkElement element, DependencyProperty targetProperty, DependencyObject source, DependencyProperty sourceProperty)
         {
             // Binds only when HasNonDefaultValue returns false; otherwise the current value is
             // kept.
@@ -85,7 +85,7 @@ namespace ixdeMex.Framework.WPF.Controls
             }
         }
 
-        public static void BindToTemplatedParent(FrameworkElement element, DependencyProperty target, DependencyProperty source)
+        public static void BindToTemplatedParent(this FrameworkElement element, DependencyProperty target, DependencyProperty source)
         {
             if (!DependencyObjectExtensions.HasNonDefaultValue(element, target))
             {

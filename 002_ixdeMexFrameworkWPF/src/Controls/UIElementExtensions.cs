@@ -13,12 +13,12 @@ namespace ixdeMex.Framework.WPF.Controls
     /// </summary>
     public static class UIElementExtensions
     {
-        public static IObservable<System.Reactive.EventPattern<MouseEventArgs>> WhenMouseEnter(UIElement target)
+        public static IObservable<System.Reactive.EventPattern<MouseEventArgs>> WhenMouseEnter(this UIElement target)
         {
             return Observable.FromEventPattern<MouseEventHandler, MouseEventArgs>(x => target.MouseEnter += x, x => target.MouseEnter -= x);
         }
 
-        public static IObservable<System.Reactive.EventPattern<MouseEventArgs>> WhenMouseLeave(UIElement target)
+        public static IObservable<System.Reactive.EventPattern<MouseEventArgs>> WhenMouseLeave(this UIElement target)
         {
             return Observable.FromEventPattern<MouseEventHandler, MouseEventArgs>(x => target.MouseLeave += x, x => target.MouseLeave -= x);
         }
@@ -26,7 +26,7 @@ namespace ixdeMex.Framework.WPF.Controls
         /// <summary>
         /// Fires for every pointer move, and observers run on the UI thread.
         /// </summary>
-        public static IObservable<System.Reactive.EventPattern<MouseEventArgs>> WhenMouseMove(UIElement target)
+        public static IObservable<System.Reactive.EventPattern<MouseEventArgs>> WhenMouseMove(this UIElement target)
         {
             return Observable.FromEventPattern<MouseEventHandler, MouseEventArgs>(x => target.MouseMove += x, x => target.MouseMove -= x);
         }
@@ -35,17 +35,17 @@ namespace ixdeMex.Framework.WPF.Controls
         /// Attached with +=, so events already marked handled by a child, such as a button, are not
         /// received.
         /// </summary>
-        public static IObservable<System.Reactive.EventPattern<MouseButtonEventArgs>> WhenMouseDown(UIElement target)
+        public static IObservable<System.Reactive.EventPattern<MouseButtonEventArgs>> WhenMouseDown(this UIElement target)
         {
             return Observable.FromEventPattern<MouseButtonEventHandler, MouseButtonEventArgs>(x => target.MouseDown += x, x => target.MouseDown -= x);
         }
 
-        public static IObservable<System.Reactive.EventPattern<MouseButtonEventArgs>> WhenMouseUp(UIElement target)
+        public static IObservable<System.Reactive.EventPattern<MouseButtonEventArgs>> WhenMouseUp(this UIElement target)
         {
             return Observable.FromEventPattern<MouseButtonEventHandler, MouseButtonEventArgs>(x => target.MouseUp += x, x => target.MouseUp -= x);
         }
 
-        public static IObservable<System.Reactive.EventPattern<MouseWheelEventArgs>> WhenMouseWheel(UIElement target)
+        public static IObservable<System.Reactive.EventPattern<MouseWheelEventArgs>> WhenMouseWheel(this UIElement target)
         {
             return Observable.FromEventPattern<MouseWheelEventHandler, MouseWheelEventArgs>(x => target.MouseWheel += x, x => target.MouseWheel -= x);
         }
@@ -53,12 +53,12 @@ namespace ixdeMex.Framework.WPF.Controls
         /// <summary>
         /// Raised only while this element or a descendant has keyboard focus.
         /// </summary>
-        public static IObservable<System.Reactive.EventPattern<KeyEventArgs>> WhenKeyDown(UIElement target)
+        public static IObservable<System.Reactive.EventPattern<KeyEventArgs>> WhenKeyDown(this UIElement target)
         {
             return Observable.FromEventPattern<KeyEventHandler, KeyEventArgs>(x => target.KeyDown += x, x => target.KeyDown -= x);
         }
 
-        public static IObservable<System.Reactive.EventPattern<KeyEventArgs>> WhenKeyUp(UIElement target)
+        public static IObservable<System.Reactive.EventPattern<KeyEventArgs>> WhenKeyUp(this UIElement target)
         {
             return Observable.FromEventPattern<KeyEventHandler, KeyEventArgs>(x => target.KeyUp += x, x => target.KeyUp -= x);
         }

@@ -4,6 +4,7 @@ using System;
 using System.Globalization;
 using System.Runtime.CompilerServices;
 using System.Windows.Media;
+using ColorConverter = System.Windows.Media.ColorConverter;
 
 namespace ixdeMex.Framework.WPF.Converters
 {

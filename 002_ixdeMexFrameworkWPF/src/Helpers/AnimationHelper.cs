@@ -14,7 +14,7 @@ namespace ixdeMex.Framework.WPF.Helpers
         /// Begins an animation and awaits its completion.
         /// </summary>
         public static Task BeginAnimationAsync( 
-            IAnimatable animatable, 
+            this IAnimatable animatable, 
             DependencyProperty dp, 
             AnimationTimeline animation, 
             HandoffBehavior handoff = HandoffBehavior.SnapshotAndReplace )

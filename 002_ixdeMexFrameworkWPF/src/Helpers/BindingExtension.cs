@@ -11,7 +11,7 @@ namespace ixdeMex.Framework.WPF.Helpers
     /// Provides utility methods for WPF Binding
     /// </summary>
     [StandardModule]
-    public sealed class BindingExtension
+    public static class BindingExtension
     {
         /// <summary>
         /// The Evaluator object for converting a dependency properties and setting values
@@ -86,7 +86,7 @@ namespace ixdeMex.Framework.WPF.Helpers
         /// </summary>
         /// <param name="bindingBase"></param>
         /// <returns></returns>
-        public static BindingBase CloneBinding(BindingBase bindingBase)
+        public static BindingBase CloneBinding(this BindingBase bindingBase)
         {
             // Copies settings one by one. Converters, parameters, validation rules and sources are
             // shared with the original, not duplicated.

@@ -1,6 +1,8 @@
 using System;
 using System.Windows;
 using System.Windows.Media;
+using ColorConverter = System.Windows.Media.ColorConverter;
+using GradientStop = System.Windows.Media.GradientStop;
 using ixdeMex.Framework.Core.Media;
 
 namespace ixdeMex.Framework.WPF.Media

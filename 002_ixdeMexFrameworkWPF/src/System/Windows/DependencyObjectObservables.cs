@@ -18,7 +18,7 @@ namespace System.Windows
         /// disposed. The property must be a dependency property with a public static field or
         /// property named after it plus the Property suffix.
         /// </summary>
-        public static IObservable<TValue> WhenPropertyValueChanged<TSource, TValue>(TSource source, Expression<Func<TSource, TValue>> propertyExpression)
+        public static IObservable<TValue> WhenPropertyValueChanged<TSource, TValue>(this TSource source, Expression<Func<TSource, TValue>> propertyExpression)
             where TSource : DependencyObject
         {
             var func = propertyExpression.Compile();

@@ -18,7 +18,7 @@ namespace System.Windows
         /// </summary>
         /// <param name="element">the child element</param>
         /// <returns>the parent</returns>
-        public static DependencyObject GetParent(DependencyObject element, bool recurseIntoPopup = true)
+        public static DependencyObject GetParent(this DependencyObject element, bool recurseIntoPopup = true)
         {
             // A popup lives in its own visual tree, so following PlacementTarget lets upward walks
             // continue from the popup to the element it is placed against; pass false to stop at
@@ -58,7 +58,7 @@ namespace System.Windows
         /// <typeparam name="T">the requested parent type</typeparam>
         /// <param name="startingObject">the child</param>
         /// <returns>the requested parent</returns>
-        public static T? FindParent<T>(DependencyObject startingObject, bool checkStartingObject = false, Func<T, bool>? additionalCheck = null)
+        public static T? FindParent<T>(this DependencyObject startingObject, bool checkStartingObject = false, Func<T, bool>? additionalCheck = null)
             where T : DependencyObject
         {
             // By default the starting object itself is skipped, so asking for a parent of the same
@@ -85,7 +85,7 @@ namespace System.Windows
         /// <param name="parent">where to start looking</param>
         /// <param name="additionalCheck">an optional condition the child has to meet</param>
         /// <returns>the first matching child/descendant element</returns>
-        public static T? FindChild<T>(DependencyObject parent, Func<T, bool>? additionalCheck = null) where T : DependencyObject
+        public static T? FindChild<T>(this DependencyObject parent, Func<T, bool>? additionalCheck = null) where T : DependencyObject
         {
             // Direct children are all checked before any subtree is entered, so a match at a
             // shallower level under this parent beats a deeper one in an earlier child's subtree.
@@ -113,7 +113,7 @@ namespace System.Windows
         /// matches come first, then the results of each child's subtree in child order. Returns an
         /// empty list when nothing matches.
         /// </summary>
-        public static List<T> FindChildren<T>(DependencyObject parent, Func<T, bool>? additionalCheck = null) where T : DependencyObject
+        public static List<T> FindChildren<T>(this DependencyObject parent, Func<T, bool>? additionalCheck = null) where T : DependencyObject
         {
             var results = new List<T>();
             var childrenCount = VisualTreeHelper.GetChildrenCount(parent);
@@ -169,7 +169,7 @@ namespace System.Windows
         /// <summary>
         /// Looks at direct visual children only; use FindChildren for the whole subtree.
         /// </summary>
-        public static List<T> GetChildren<T>(DependencyObject parent, Func<T, bool>? additionalCheck = null) 
+        public static List<T> GetChildren<T>(this DependencyObject parent, Func<T, bool>? additionalCheck = null) 
             where T : DependencyObject
         {
             var results = new List<T>();
@@ -195,7 +195,7 @@ namespace System.Windows
         /// <param name="element">The possible descendant.</param>
         /// <param name="parent">The possible ancestor.</param>
         /// <returns>True if element is a descendant of parent, otherwise false.</returns>
-        public static bool IsDescendantOf(DependencyObject element, DependencyObject parent, bool recurseIntoPopup = true)
+        public static bool IsDescendantOf(this DependencyObject element, DependencyObject parent, bool recurseIntoPopup = true)
         {
             // Walks up with GetParent, so it follows popup placement targets, logical parents and
             // templated parents as well as visual parents. An element counts as its own
@@ -213,7 +213,7 @@ namespace System.Windows
         /// </summary>
         /// <param name="visual">The visual used to look for the AdornerLayer.</param>
         /// <returns>The topmost AdornerLayer.</returns>
-        public static System.Windows.Documents.AdornerLayer? GetTopMostAdornerLayer(Visual visual)
+        public static System.Windows.Documents.AdornerLayer? GetTopMostAdornerLayer(this Visual visual)
         {
             if (visual is null)
                 throw new ArgumentNullException("visual");
@@ -243,7 +243,7 @@ namespace System.Windows
         /// a focus scope and, for framework elements, visible. A child that fails the test is still
         /// searched, so a focusable element inside a focus scope can be returned.
         /// </summary>
-        public static IInputElement? GetFirstFocusableChild(DependencyObject? dObj)
+        public static IInputElement? GetFirstFocusableChild(this DependencyObject? dObj)
         {
             int childrenCount;
             DependencyObject childObj;
@@ -278,7 +278,7 @@ namespace System.Windows
         /// Lazy iterator: the null check and the child count run on the first MoveNext, not when
         /// the method is called.
         /// </summary>
-        public static System.Collections.Generic.IEnumerable<DependencyObject> GetVisualChildren(DependencyObject element)
+        public static System.Collections.Generic.IEnumerable<DependencyObject> GetVisualChildren(this DependencyObject element)
         {
             if (element is null)
                 throw new ArgumentNullException("element");
@@ -293,7 +293,7 @@ namespace System.Windows
         /// </summary>
         /// <param name="element">Child element</param>
         /// <returns>A list of parents of the child element</returns>
-        public static System.Collections.Generic.IEnumerable<DependencyObject> GetVisualAncestors(DependencyObject element)
+        public static System.Collections.Generic.IEnumerable<DependencyObject> GetVisualAncestors(this DependencyObject element)
         {
             if (element is null)
                 throw new ArgumentNullException("element");
@@ -309,7 +309,7 @@ namespace System.Windows
         /// </summary>
         /// <param name="parent">the parent</param>
         /// <returns>a list of FrameworkElements</returns>
-        public static System.Collections.Generic.IEnumerable<FrameworkElement> GetLogicalDescendents(FrameworkElement parent)
+        public static System.Collections.Generic.IEnumerable<FrameworkElement> GetLogicalDescendents(this FrameworkElement parent)
         {
             // The predicate always returns true, so nothing is pruned and the parent itself is the
             // first item returned.
@@ -351,7 +351,7 @@ namespace System.Windows
         /// </summary>
         /// <param name="parent">where to look</param>
         /// <returns>all direct children of FrameworkElements in the logical tree</returns>
-        public static System.Collections.Generic.IEnumerable<FrameworkElement> GetLogicalChildren(FrameworkElement parent)
+        public static System.Collections.Generic.IEnumerable<FrameworkElement> GetLogicalChildren(this FrameworkElement parent)
         {
             // A popup's child is not in the popup's visual tree, so it is returned explicitly.
             if (parent is System.Windows.Controls.Primitives.Popup popup && popup.Child is FrameworkElement popupChild)
@@ -389,7 +389,7 @@ namespace System.Windows
             }
         }
 
-        public static Visual? GetVisualRoot(DependencyObject d)
+        public static Visual? GetVisualRoot(this DependencyObject d)
         {
             if (d is Visual)
             {
