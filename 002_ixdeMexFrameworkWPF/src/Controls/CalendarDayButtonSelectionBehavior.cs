@@ -13,9 +13,9 @@ namespace ixdeMex.Framework.WPF.Controls
     /// </summary>
     public class CalendarDayButtonSelectionBehavior : Behavior<CalendarDayButton>
     {
-        public static readonly DependencyProperty IsSelectionStartProperty = DependencyProperty.RegisterAttached(nameof(IsSelectionStart), typeof(bool), typeof(CalendarDayButtonSelectionBehavior), new FrameworkPropertyMetadata(false));
-        public static readonly DependencyProperty IsSelectionEndProperty = DependencyProperty.RegisterAttached(nameof(IsSelectionEnd), typeof(bool), typeof(CalendarDayButtonSelectionBehavior), new FrameworkPropertyMetadata(false));
-        public static readonly DependencyProperty IsSelectionInnerProperty = DependencyProperty.RegisterAttached(nameof(IsSelectionInner), typeof(bool), typeof(CalendarDayButtonSelectionBehavior), new FrameworkPropertyMetadata(false));
+        public static readonly DependencyProperty IsSelectionStartProperty = DependencyProperty.RegisterAttached("IsSelectionStart", typeof(bool), typeof(CalendarDayButtonSelectionBehavior), new FrameworkPropertyMetadata(false));
+        public static readonly DependencyProperty IsSelectionEndProperty = DependencyProperty.RegisterAttached("IsSelectionEnd", typeof(bool), typeof(CalendarDayButtonSelectionBehavior), new FrameworkPropertyMetadata(false));
+        public static readonly DependencyProperty IsSelectionInnerProperty = DependencyProperty.RegisterAttached("IsSelectionInner", typeof(bool), typeof(CalendarDayButtonSelectionBehavior), new FrameworkPropertyMetadata(false));
 
         private Calendar _Owner;
 

@@ -25,7 +25,7 @@ namespace ixdeMex.Framework.WPF.Controls
         /// </summary>
         private ScrollViewer _ScrollViewer;
         private DragInfo _DragInfo;
-        private Window _Window;
+        private System.Windows.Window _Window;
         private Panel _ItemsHost;
 
         #endregion

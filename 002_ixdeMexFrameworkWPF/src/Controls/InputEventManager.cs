@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Reactive;
 using System.Reactive.Disposables;
 using System.Reactive.Linq;
 using System.Windows;
@@ -14,7 +15,7 @@ namespace ixdeMex.Framework.WPF.Controls
     /// </summary>
     public class InputEventManager : List<IInputEventHandler>, IDisposable
     {
-        private Window _Window;
+        private System.Windows.Window _Window;
         private CompositeDisposable _Subscriptions;
 
         private readonly TimeSpan _DoubleClickTime;

@@ -419,7 +419,7 @@ namespace ixdeMex.Framework.WPF.Controls
         /// way down and collapsed again when they do not hold the item. The branch that does hold
         /// it is left open.
         /// </summary>
-        private TreeViewItem GetTreeViewItem(ItemsControl container, object item)
+        private TreeViewItem GetTreeViewItem(System.Windows.Controls.ItemsControl container, object item)
         {
             if (container != null)
             {

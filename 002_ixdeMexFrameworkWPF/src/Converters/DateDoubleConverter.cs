@@ -90,7 +90,7 @@ namespace ixdeMex.Framework.WPF.Converters
             if (value is DataRange)
             {
                 var dataRange = (DataRange)value;
-                return checked(new DateTimeRange((long)Math.Round(dataRange.Min), (long)Math.Round(dataRange.Max)));
+                return checked(new DateTimeRange(new System.DateTime((long)Math.Round(dataRange.Min)), new System.DateTime((long)Math.Round(dataRange.Max))));
             }
             // Otherwise return the source value without converting it...
             return value;

@@ -47,7 +47,7 @@ namespace ixdeMex.Framework.WPF.Converters
                 // The DataRange bounds are rounded to whole numbers and passed as longs, so a Min
                 // of 12.6 becomes 13. The checked context makes an out-of-range bound throw
                 // instead of wrapping.
-                return checked(new DateTimeRange((long)Math.Round(dataRange.Min), (long)Math.Round(dataRange.Max)));
+                return checked(new DateTimeRange(new System.DateTime((long)Math.Round(dataRange.Min)), new System.DateTime((long)Math.Round(dataRange.Max))));
             }
 
             return base.ConvertFrom(context, culture, value);

@@ -60,7 +60,7 @@ namespace ixdeMex.Framework.WPF.Converters
             {
                 var dataRange = (DataRange)value;
                 // The bounds are rounded the same way, so 10.6 becomes tick 11.
-                return checked(new DateTimeRange((long)Math.Round(dataRange.Min), (long)Math.Round(dataRange.Max)));
+                return checked(new DateTimeRange(new System.DateTime((long)Math.Round(dataRange.Min)), new System.DateTime((long)Math.Round(dataRange.Max))));
             }
             // Otherwise return the source value without converting it...
             return value;

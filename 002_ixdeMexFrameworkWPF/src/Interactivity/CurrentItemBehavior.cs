@@ -6,6 +6,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Interactivity;
 using ixdeMex.Framework.WPF.Controls;
+using ItemsControl = System.Windows.Controls.ItemsControl;
 
 namespace ixdeMex.Framework.WPF.Interactivity
 {

@@ -51,7 +51,7 @@ namespace ixdeMex.Framework.WPF.Interactivity
 
 		private static DependencyProperty _TriggersProperty = DependencyProperty.RegisterAttached("Triggers", typeof(TriggerTemplate), typeof(Interaction), new FrameworkPropertyMetadata(null, new PropertyChangedCallback((d, e) =>
 		{
-			TriggerCollection triggers = System.Windows.Interactivity.Interaction.GetTriggers(d);
+			System.Windows.Interactivity.TriggerCollection triggers = System.Windows.Interactivity.Interaction.GetTriggers(d);
 			var target = (TriggerTemplate)e.NewValue;
 			if(!(triggers is null))
 			{

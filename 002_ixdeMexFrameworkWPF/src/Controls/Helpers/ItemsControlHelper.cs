@@ -8,6 +8,8 @@ using System.Windows.Data;
 
 namespace ixdeMex.Framework.WPF.Controls.Helpers
 {
+    using ItemsControl = System.Windows.Controls.ItemsControl;
+
     /// <summary>
     /// Helper utility for ItemsControl
     /// </summary>
