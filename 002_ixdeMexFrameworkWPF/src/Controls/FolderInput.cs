@@ -1,5 +1,4 @@
 using Microsoft.VisualBasic.CompilerServices;
-using Microsoft.WindowsAPICodePack.Dialogs;
 using System.Windows;
 using System.Windows.Input;
 using Data = System.Windows.Data;
@@ -42,7 +41,7 @@ namespace ixdeMex.Framework.WPF.Controls {
             DescriptionProperty = DependencyProperty.Register("Description", typeof(string), typeof(FolderInput), new UIPropertyMetadata(default(PropertyChangedCallback)));
             // Binds two-way and pushes on every change, so a bound source gets the path as soon as
             // the dialog or Clear sets it; the callback keeps HasFolder in step.
-            FolderProperty = DependencyProperty.Register(nameof(Folder), typeof(string), typeof(FolderInput), new FrameworkPropertyMetadata(default(string), new PropertyChangedCallback(OnFolderChanged)) { DefaultUpdateSourceTrigger = Data.UpdateSourceTrigger.PropertyChanged, BindsTwoWayByDefault = true });
+            FolderProperty = DependencyProperty.Register(nameof(Folder), typeof(string), typeof(FolderInput), new FrameworkPropertyMetadata(default(string), new PropertyChangedCallback(OnFolderChanged)) { DefaultUpdateSourceTrigger = System.Windows.Data.UpdateSourceTrigger.PropertyChanged, BindsTwoWayByDefault = true });
             HasFolderPropertyKey = DependencyProperty.RegisterReadOnly(nameof(HasFolder), typeof(bool), typeof(FolderInput), new PropertyMetadata(false));
             HasFolderProperty = HasFolderPropertyKey.DependencyProperty;
             DefaultStyleKeyProperty.OverrideMetadata(typeof(FolderInput), new FrameworkPropertyMetadata(typeof(FolderInput)));
@@ -84,23 +83,12 @@ namespace ixdeMex.Framework.WPF.Controls {
         protected override void OnClick() {
             // The dialog is disposed when the block ends, so it must be created anew on each
             // click.
-            using (var dlg = new CommonOpenFileDialog()) {
-                dlg.Title = Description;
-                // Folder picking plus no multiselect means FileName holds exactly one folder path
-                // on Ok.
-                dlg.IsFolderPicker = true;
-                dlg.AddToMostRecentlyUsedList = false;
-                dlg.AllowNonFileSystemItems = false;
-                dlg.EnsureFileExists = true;
-                dlg.EnsurePathExists = true;
-                dlg.EnsureReadOnly = false;
-                dlg.EnsureValidNames = true;
-                dlg.Multiselect = false;
-                dlg.ShowPlacesList = true;
-
-                // On cancel Folder keeps its previous value; only an Ok result replaces it.
-                if (dlg.ShowDialog() == CommonFileDialogResult.Ok) {
-                    Folder = dlg.FileName;
+            using (var dlg = new System.Windows.Forms.FolderBrowserDialog()) {
+                dlg.Description = Description;
+                // The folder dialog picks exactly one existing folder, whose path is SelectedPath
+                // on OK. On cancel Folder keeps its previous value; only an OK result replaces it.
+                if (dlg.ShowDialog() == System.Windows.Forms.DialogResult.OK) {
+                    Folder = dlg.SelectedPath;
                 }
             }
 

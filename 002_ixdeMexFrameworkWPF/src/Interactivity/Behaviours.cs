@@ -9,7 +9,6 @@ using System.Windows.Data;
 using System.Windows.Input;
 using Microsoft.Win32;
 using System.Runtime.CompilerServices;
-using Microsoft.WindowsAPICodePack.Dialogs;
 using ixdeMex.Framework.WPF.Controls;
 using ixdeMex.Framework.Core.Collections;
 using ixdeMex.Framework.Core.MVVM;
@@ -283,11 +282,10 @@ namespace ixdeMex.Framework.WPF.Interactivity
                 Mouse.Capture(null);
                 using (var dlg = CreateDialog())
                 {
-                    // EnsurePathExists is off, so the existence check here stops a typed or stale
-                    // path from reaching FolderName.
-                    if (dlg.ShowDialog() == CommonFileDialogResult.Ok && Directory.Exists(dlg.FileName))
+                    // The existence check here stops a stale path from reaching FolderName.
+                    if (dlg.ShowDialog() == System.Windows.Forms.DialogResult.OK && Directory.Exists(dlg.SelectedPath))
                     {
-                        FolderName = dlg.FileName;
+                        FolderName = dlg.SelectedPath;
                         if (Command.CanExecute(CommandParameter))
                         {
                             Command.Execute(CommandParameter);
@@ -303,19 +301,9 @@ namespace ixdeMex.Framework.WPF.Interactivity
         /// <summary>
         /// The caller owns the returned dialog and disposes it.
         /// </summary>
-        private CommonOpenFileDialog CreateDialog()
+        private System.Windows.Forms.FolderBrowserDialog CreateDialog()
         {
-            var dlg = new CommonOpenFileDialog();
-            dlg.IsFolderPicker = true;
-            dlg.AddToMostRecentlyUsedList = false;
-            dlg.AllowNonFileSystemItems = false;
-            dlg.EnsureFileExists = false;
-            dlg.EnsurePathExists = false;
-            dlg.EnsureReadOnly = false;
-            dlg.EnsureValidNames = true;
-            dlg.Multiselect = false;
-            dlg.ShowPlacesList = true;
-            return dlg;
+            return new System.Windows.Forms.FolderBrowserDialog();
         }
         #endregion
     }

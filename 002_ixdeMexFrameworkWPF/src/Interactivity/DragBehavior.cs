@@ -10,6 +10,7 @@ using System.Windows.Interactivity;
 using System.Windows.Media;
 using ixdeMex.Framework.WPF.Controls;
 using ixdeMex.Framework.WPF.Controls.Primitives;
+using ContentControl = System.Windows.Controls.ContentControl;
 using Microsoft.VisualBasic.CompilerServices;
 
 namespace ixdeMex.Framework.WPF.Interactivity
