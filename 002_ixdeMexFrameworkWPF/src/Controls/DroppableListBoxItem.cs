@@ -295,7 +295,7 @@ namespace ixdeMex.Framework.WPF.Controls
                 _DragTarget.PreviewMouseDown -= OnDragTargetPreviewMouseDown;
                 _DragTarget.MouseLeave -= OnDragTargetMouseLeave;
                 _DragTarget.PreviewMouseUp -= OnDragTargetPreviewMouseUp;
-                Interaction.GetBehaviors(_DragTarget).Remove(_DragBehavior);
+                System.Windows.Interactivity.Interaction.GetBehaviors(_DragTarget).Remove(_DragBehavior);
             }
 
             // The part is optional. Without it, no drag behavior is attached, the item cannot be
@@ -306,7 +306,7 @@ namespace ixdeMex.Framework.WPF.Controls
                 _DragTarget.PreviewMouseDown += OnDragTargetPreviewMouseDown;
                 _DragTarget.MouseLeave += OnDragTargetMouseLeave;
                 _DragTarget.PreviewMouseUp += OnDragTargetPreviewMouseUp;
-                Interaction.GetBehaviors(_DragTarget).Add(_DragBehavior);
+                System.Windows.Interactivity.Interaction.GetBehaviors(_DragTarget).Add(_DragBehavior);
             }
         }
 

@@ -70,7 +70,7 @@ namespace ixdeMex.Framework.WPF.Controls
       TileViewItem.IsEditingProperty = DependencyProperty.Register("IsEditing", typeof (bool), typeof (TileViewItem), new PropertyMetadata((object) false));
       // An attached marker. Only a mouse-down whose original source carries it can start a drag,
       // so a template can limit dragging to a handle.
-      TileViewItem.IsDragTargetProperty = DependencyProperty.RegisterAttached(nameof (IsDragTarget), typeof (bool), typeof (TileViewItem), new PropertyMetadata((object) false));
+      TileViewItem.IsDragTargetProperty = DependencyProperty.RegisterAttached("IsDragTarget", typeof (bool), typeof (TileViewItem), new PropertyMetadata((object) false));
       FrameworkElement.DefaultStyleKeyProperty.OverrideMetadata(typeof (TileViewItem), (PropertyMetadata) new FrameworkPropertyMetadata((object) typeof (TileViewItem)));
     }
     public TileViewItem()

@@ -209,7 +209,7 @@ namespace ixdeMex.Framework.WPF.Controls
         this.DragDelta -= new DragDeltaEventHandler(this.OnDragDelta);
         this.DragCompleted -= new DragCompletedEventHandler(this.OnDragCompleted);
       }
-      this._Owner = TreeHelper.FindParent<TileViewItem>((DependencyObject) this, false, (Predicate<TileViewItem>) null);
+      this._Owner = TreeHelper.FindParent<TileViewItem>((DependencyObject) this, false, (Func<TileViewItem, bool>) null);
       if (this._Owner == null)
         return;
       this.DragStarted += new DragStartedEventHandler(this.OnDragStarted);
