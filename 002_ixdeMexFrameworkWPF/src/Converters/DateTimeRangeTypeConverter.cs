@@ -44,7 +44,7 @@ namespace ixdeMex.Framework.WPF.Converters
                 // from its bounds.
                 if (!dataRange.IsValid())
                     return DateTimeRange.Empty;
-                // The DataRange bounds are rounded to whole numbers and passed as longs, so a Min
+                // The DataRange bounds are rounded to whole ticks, so a Min
                 // of 12.6 becomes 13. The checked context makes an out-of-range bound throw
                 // instead of wrapping.
                 return checked(new DateTimeRange(new System.DateTime((long)Math.Round(dataRange.Min)), new System.DateTime((long)Math.Round(dataRange.Max))));
