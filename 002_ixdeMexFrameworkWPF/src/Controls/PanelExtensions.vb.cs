@@ -6,7 +6,7 @@ namespace ixdeMex.Framework.WPF.Controls
     [StandardModule()]
     public static class PanelExtensions
     {
-        public static void RemoveChildren<T>(Panel panel)
+        public static void RemoveChildren<T>(this Panel panel)
         {
             // Going backwards keeps the indexes that are still to be checked valid after each
             // RemoveAt.
