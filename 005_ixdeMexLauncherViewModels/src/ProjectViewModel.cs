@@ -481,10 +481,7 @@ namespace ixdeMex.Launcher.ViewModels
                 }
             }
 
-            await this._projectService.ValidateCredentialsAsync(username,
-                                                                passwordHash,
-                                                                this._model,
-                                                                version);
+            await this._projectService.TestLoginAsync(username, passwordHash);
 
             // Progress is reset whether the download or the launch succeeds or fails. Exceptions
             // still reach the command.

@@ -19,10 +19,6 @@ Namespace ixdeMex.Launcher.Services
     Sub Disconnect()
     Function InitializeProjectAsync(server As Server) As Task(Of LauncherServerInfoDTO)
     Function TestLoginAsync(username As String, passwordHash As String) As Task
-    ''' <summary>
-    ''' Checks the login on the server (TestLogin) before a launch; a refused login faults the task.
-    ''' </summary>
-    Function ValidateCredentialsAsync(username As String, passwordHash As String, server As Server, version As Version) As Task
     Function HasRequiredVersionAsync(version As String) As Task(Of Boolean)
     ''' <summary>
     ''' Returns the executable path and reports progress through the supplied IProgress.

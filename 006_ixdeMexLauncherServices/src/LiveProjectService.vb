@@ -112,10 +112,6 @@ Implements ILiveProjectService
         Return Task.Run(Sub() _Proxy.TestLogin(username, passwordHash))
     End Function
 
-    Public Function ValidateCredentialsAsync(username As String, passwordHash As String, server As Server, version As Version) As Task Implements ILiveProjectService.ValidateCredentialsAsync
-        Return TestLoginAsync(username, passwordHash)
-    End Function
-
     Public Function HasRequiredVersionAsync(version As String) As System.Threading.Tasks.Task(Of Boolean) Implements ILiveProjectService.HasRequiredVersionAsync
         Return Task.Run(Function() _VersionService.HasVersion(version))
     End Function

@@ -71,7 +71,6 @@ namespace ixdeMex.Launcher.ViewModels.Tests
         public void Disconnect() { IsDisconnected = true; }
         public Task<LauncherServerInfoDTO> InitializeProjectAsync(Server server) => throw new NotSupportedException();
         public Task TestLoginAsync(string username, string passwordHash) => throw new NotSupportedException();
-        public Task ValidateCredentialsAsync(string username, string passwordHash, Server server, Version version) => throw new NotSupportedException();
         public Task<bool> HasRequiredVersionAsync(string version) => throw new NotSupportedException();
         public Task<string> EnsureVersionAndGetExePathAsync(IProgress<ProgressPercent> progress) => throw new NotSupportedException();
     }
