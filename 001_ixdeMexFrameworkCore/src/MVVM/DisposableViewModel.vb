@@ -1,4 +1,3 @@
-Imports System.Reactive
 Imports System.Reactive.Disposables
 
 Namespace MVVM
