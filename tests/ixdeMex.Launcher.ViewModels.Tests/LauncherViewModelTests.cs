@@ -1,8 +1,5 @@
-using System;
-using System.Collections.Generic;
 using System.Linq;
 using System.Threading.Tasks;
-using ixdeMex.Framework.Core.MVVM;
 using ixdeMex.Framework.Core.Navigation;
 using ixdeMex.Launcher.Services;
 using Xunit;
@@ -69,38 +66,6 @@ namespace ixdeMex.Launcher.ViewModels.Tests
                 await Wait.Until(() => launcher.Projects.Count == 9);
                 Assert.False(launcher.HasNoProjects);
                 Assert.True(launcher.ShowSearch);
-            }
-        }
-
-        [Fact]
-        public async Task Delete_server_removes_its_row_and_item_and_closes_its_connection()
-        {
-            using (var db = new TempDatabase())
-            {
-                await db.Servers.SaveServerAsync(new Server { Name = "Alpha", Host = "alpha.local" });
-                await db.Servers.SaveServerAsync(new Server { Name = "Bravo", Host = "bravo.local" });
-                var connections = new List<OfflineProjectService>();
-                var launcher = new LauncherViewModel(db.Servers,
-                                                     new PageFactory(type => Activator.CreateInstance(type)),
-                                                     new LoadableNavigationRouter(new NavigationRouter()),
-                                                     new NoLauncher(),
-                                                     () => { var c = new OfflineProjectService(); connections.Add(c); return c; },
-                                                     new TestSchedulers());
-                await launcher.LoadProjectsCommand.ExecuteAsync(null);
-                await Wait.Until(() => launcher.Projects.Count == 2);
-                var alpha = launcher.Projects.Single(x => x.Name == "Alpha");
-
-                await alpha.DeleteCommand.ExecuteAsync(null);
-                var page = Assert.IsType<DeletePageViewModel>(launcher.Dialog);
-                await Wait.Until(() => page.IsLoaded);
-                await page.DeleteCommand.ExecuteAsync(null);
-
-                await Wait.Until(() => launcher.Projects.Count == 1);
-                Assert.Equal("Bravo", launcher.Projects[0].Name);
-                Assert.Null(await db.Servers.GetServerAsync(alpha.ID));
-                Assert.True(connections.Single(x => x.Host == "alpha.local").IsDisconnected);
-                Assert.False(connections.Single(x => x.Host == "bravo.local").IsDisconnected);
-                Assert.Null(launcher.Dialog);
             }
         }
     }

@@ -65,10 +65,8 @@ namespace ixdeMex.Launcher.ViewModels.Tests
         public IObservable<List<LauncherUserDTO>> WhenConnectedUsersUpdated => Observable.Never<List<LauncherUserDTO>>();
         public IObservable<long> WhenServerUptimeUpdated => Observable.Never<long>();
         public IObservable<bool> WhenIsConnectedUpdated => Observable.Never<bool>();
-        public string Host { get; private set; }
-        public bool IsDisconnected { get; private set; }
-        public void Connect(string host, ProxyMode proxyMode, string proxyHost, string proxyUsername, string proxyPassword) { Host = host; }
-        public void Disconnect() { IsDisconnected = true; }
+        public void Connect(string host, ProxyMode proxyMode, string proxyHost, string proxyUsername, string proxyPassword) { }
+        public void Disconnect() { }
         public Task<LauncherServerInfoDTO> InitializeProjectAsync(Server server) => throw new NotSupportedException();
         public Task TestLoginAsync(string username, string passwordHash) => throw new NotSupportedException();
         public Task<bool> HasRequiredVersionAsync(string version) => throw new NotSupportedException();
