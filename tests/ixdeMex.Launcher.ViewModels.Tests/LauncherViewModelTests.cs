@@ -68,5 +68,18 @@ namespace ixdeMex.Launcher.ViewModels.Tests
                 Assert.True(launcher.ShowSearch);
             }
         }
+
+        [Fact]
+        public void Title_and_version_set_as_the_bootstrapper_sets_them_make_TitleVersion()
+        {
+            using (var db = new TempDatabase())
+            {
+                IMainWindowViewModel window = CreateLauncher(db.Servers);
+                window.Title = "GeoExplorerLauncher";
+                window.Version = "1.2.3.4";
+
+                Assert.Equal("GeoExplorerLauncher 1.2.3.4", ((LauncherViewModel)window).TitleVersion);
+            }
+        }
     }
 }
