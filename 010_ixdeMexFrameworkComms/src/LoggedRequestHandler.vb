@@ -30,8 +30,7 @@ Public MustInherit Class LoggedRequestHandler(Of TRequest As IRequest(Of [Respon
     ''' <param name="request"></param>
     ''' <returns></returns>
     Private Function Handle(request As IRequest) As IResponse
-        ' Untyped entry point. A request that is not a TRequest throws InvalidCastException before
-        ' anything is logged.
+        ' Private overload that casts to TRequest and calls Handle(TRequest); nothing outside the class calls it.
         Return Me.Handle(CType(request, TRequest))
     End Function
 
@@ -89,8 +88,7 @@ Public MustInherit Class LoggedRequestHandler(Of TRequest As IRequest(Of TRespon
     ''' <param name="request"></param>
     ''' <returns></returns>
     Private Function Handle(request As IRequest) As IResponse
-        ' Untyped entry point. A request of another type throws InvalidCastException before
-        ' CreateResponse runs.
+        ' Private overload that casts to TRequest and calls Handle(TRequest); nothing outside the class calls it.
         Return CType(Me.Handle(CType(request, TRequest)), IResponse)
     End Function
 

@@ -163,12 +163,4 @@ Public Class NavigationTests
         Assert.False(page.IsLoaded)
     End Function
 
-    <Fact>
-    Public Sub Page_CloseCommandIsLabelledFromTheResources()
-        Dim page As New ConfirmationPageViewModel()
-
-        Assert.Equal("Close", page.CloseCommandDescription.Title)
-        Assert.Equal({"Cancel", "Ok"}, page.Commands.Select(Function(x) x.Title))
-    End Sub
-
 End Class

@@ -24,11 +24,6 @@ Public Module DataRangeExtensions
     End Function
 
 
-    ''' <summary>Gets the viewport coordinate of the specified value within the bounds of a larger area.</summary>
-    ''' <param name="bounds">The range of values displayed in the viewport.</param>
-    ''' <param name="viewportSize">The size of the viewport, in the same units to be used for the radius of the viewpoint.</param>
-    ''' <param name="value">The value to convert to a coordinate.</param>
-    ''' <returns>The viewport coordinate of the specified value.</returns>
     ''' <summary>
     ''' Widens the range so that it holds the value. An invalid range becomes the value alone; a NaN
     ''' value leaves the range as it is.
@@ -38,6 +33,11 @@ Public Module DataRangeExtensions
         Return range + New DataRange(value, value)
     End Function
 
+    ''' <summary>Gets the viewport coordinate of the specified value within the bounds of a larger area.</summary>
+    ''' <param name="bounds">The range of values displayed in the viewport.</param>
+    ''' <param name="viewportSize">The size of the viewport, in the same units to be used for the radius of the viewpoint.</param>
+    ''' <param name="value">The value to convert to a coordinate.</param>
+    ''' <returns>The viewport coordinate of the specified value.</returns>
     <System.Runtime.CompilerServices.Extension()> _
     Public Function GetViewportPositionFromValue(bounds As DataRange, viewportSize As Double, value As Double) As Double
         ' Linear mapping from value to position. For example, bounds (10, 20), size 200 and value

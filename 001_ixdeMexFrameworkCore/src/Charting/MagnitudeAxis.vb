@@ -80,7 +80,7 @@ Namespace Charting
             Me.WhenPropertyChanged(Function(o) o.DataRange).ObserveOn(SynchronizationContext.Current).
                 Subscribe(Sub() AutoBounds = ComputeAutoBounds())
 
-            ' Chain of recomputation: Max updates AutoBounds, which updates ActualBounds, which
+            ' Chain of recomputation: DataRange updates AutoBounds, which updates ActualBounds, which
             ' updates CurrentExtents and CalculatedIntervals. SynchronizationContext.Current is
             ' captured when the constructor runs, so updates are posted to the constructing
             ' thread's context.

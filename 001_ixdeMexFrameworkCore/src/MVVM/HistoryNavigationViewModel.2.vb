@@ -89,15 +89,15 @@ Namespace MVVM
             End Set
         End Property
 
-        ''' <summary>
-        ''' Notify that the current page has navigated with a specific navigation type
-        ''' </summary>
         Protected MustOverride Sub Back()
 
         Protected MustOverride Sub Forward()
 
         Protected MustOverride Sub ViewHistory()
 
+        ''' <summary>
+        ''' Notify that the current page has navigated with a specific navigation type
+        ''' </summary>
         Protected Sub OnNavigated(navType As HistoryNavigationType)
             ' Subscribers run synchronously on the caller's thread before OnNavigated returns.
             _WhenNavigatedSubject.OnNext(navType)

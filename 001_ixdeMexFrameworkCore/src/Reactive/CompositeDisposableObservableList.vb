@@ -56,15 +56,15 @@ Friend Class CompositeDisposableObservableList(Of TObject)
     End Function
 
 
-    ''' <summary>
-    ''' The wrapper owns both objects. Disposing it disposes the source list first, then the
-    ''' attached disposables.
-    ''' </summary>
     Public Function Preview(Optional ByVal predicate As Func(Of TObject, Boolean) = Nothing) As System.IObservable(Of IChangeSet(Of TObject)) Implements IObservableList(Of TObject).Preview
         Return Me._Source.Preview(predicate)
     End Function
 
 
+    ''' <summary>
+    ''' The wrapper owns both objects. Disposing it disposes the source list first, then the
+    ''' attached disposables.
+    ''' </summary>
     Public Sub Dispose() Implements System.IDisposable.Dispose
         Me._Source.Dispose()
         Me._Disposables.Dispose()

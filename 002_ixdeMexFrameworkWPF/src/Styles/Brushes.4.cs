@@ -475,5 +475,23 @@ namespace ixdeMex.Framework.WPF.Styles
 
         #endregion
         #endregion
+
+
+        #region New Colors
+        #region Red
+        /// <summary>
+        /// ErrorAlt caches the same way as the swatches, but its setter is private, so only members
+        /// of this partial class can replace it. Setting it to null inside the class makes the next
+        /// read rebuild the default.
+        /// </summary>
+        public static Brush ErrorAlt
+        {
+            // "#900" is the three-digit hex shorthand: each digit is doubled, so it gives the same
+            // colour as "#990000".
+            get => _ErrorAlt ?? (_ErrorAlt = CreateBrush("#900"));
+            private set => _ErrorAlt = value;
+        }
+        #endregion
+        #endregion
     }
 }

@@ -785,5 +785,6 @@ namespace ixdeMex.Framework.WPF.Styles
         private static Brush _SwatchWarmGrey200;
         private static Brush _SwatchWarmGrey100;
         private static Brush _SwatchWarmGrey000;
+        private static Brush _ErrorAlt;
     }
 }
