@@ -24,6 +24,7 @@ namespace ixdeMex.Framework.WPF.Controls
 
         public BackgroundVisualContentControl()
         {
+            LayoutUpdated += OnLayoutUpdated;
         }
 
         public static readonly DependencyProperty RadiusProperty = DependencyProperty.Register(nameof(Radius), typeof(double), typeof(BackgroundVisualContentControl), new FrameworkPropertyMetadata(0.0));
