@@ -103,9 +103,9 @@ typeof(Balloon), new FrameworkPropertyMetadata(null, FrameworkPropertyMetadataOp
             if (Fill is not null)
             {
                 // The body starts where the arrow ends: ActualWidth 100 with ArrowWidth 10 gives a
-                // body from x=10, 90 wide. ActualWidth must be at least ArrowWidth, because Rect
+                // body from x=10, 90 wide. A width below ArrowWidth gives an empty body, because Rect
                 // rejects a negative width.
-                var bodyRect = new Rect(ArrowWidth, 0, ActualWidth - ArrowWidth, ActualHeight);
+                var bodyRect = new Rect(ArrowWidth, 0, System.Math.Max(0d, ActualWidth - ArrowWidth), ActualHeight);
                 if (Radius > 0.0d)
                 {
                     drawingContext.DrawRoundedRectangle(Fill, null, bodyRect, Radius, Radius);
