@@ -159,15 +159,19 @@ namespace ixdeMex.Framework.WPF.Controls
 
                     if (index >= 0)
                     {
-                        // Relies on SelectedDates being in date order, so the neighbour at index-1
-                        // is the day before in a run. Start is tested first, so a selected day
+                        // Relies on each run being stored contiguously in SelectedDates, in either
+                        // order, so the day before and the day after are found among the neighbours
+                        // at index-1 and index+1. Start is tested first, so a selected day
                         // with no selected neighbour on either side is marked only as a start,
                         // never as an end.
-                        if (index == 0 || IsPreviousDay(targetDate, Owner.SelectedDates[index - 1]) == false)
+                        bool hasPrevious = (index > 0 && IsPreviousDay(targetDate, Owner.SelectedDates[index - 1])) || (index < Owner.SelectedDates.Count - 1 && IsPreviousDay(targetDate, Owner.SelectedDates[index + 1]));
+                        bool hasNext = (index > 0 && IsNextDay(targetDate, Owner.SelectedDates[index - 1])) || (index < Owner.SelectedDates.Count - 1 && IsNextDay(targetDate, Owner.SelectedDates[index + 1]));
+
+                        if (hasPrevious == false)
                         {
                             isSelectionStart = true;
                         }
-                        else if (index == Owner.SelectedDates.Count - 1 || IsNextDay(targetDate, Owner.SelectedDates[index + 1]) == false)
+                        else if (hasNext == false)
                         {
                             isSelectionEnd = true;
                         }
