@@ -247,6 +247,7 @@ namespace ixdeMex.Framework.WPF.Controls
         protected virtual void OnSelectedStartDateChanged(DateTime? oldValue, DateTime? newValue)
         {
             // The mode is applied to every calendar before the range is pushed to them.
+            EnsureRangeSelectionMode();
             UpdateSelectionMode();
             UpdateSelectedDateRange();
         }
@@ -267,6 +268,7 @@ namespace ixdeMex.Framework.WPF.Controls
         }
         protected virtual void OnSelectedEndDateChanged(DateTime? oldValue, DateTime? newValue)
         {
+            EnsureRangeSelectionMode();
             UpdateSelectionMode();
             UpdateSelectedDateRange();
         }
@@ -423,6 +425,19 @@ namespace ixdeMex.Framework.WPF.Controls
             _UpdatingDisplayDates = false;
         }
 
+        private void EnsureRangeSelectionMode()
+        {
+            if (SelectionMode == CalendarSelectionMode.SingleDate && SelectedStartDate != null && SelectedEndDate != null
+                && SelectedStartDate.Value.Date != SelectedEndDate.Value.Date)
+            {
+                // Switching a calendar's mode clears its dates and raises SelectedDatesChanged; the
+                // flag keeps that from pushing the range into calendars still in single-date mode.
+                _UpdatingSelectedDateRange = true;
+                SetCurrentValue(SelectionModeProperty, CalendarSelectionMode.SingleRange);
+                _UpdatingSelectedDateRange = false;
+            }
+        }
+
         private void UpdateSelectionMode()
         {
             foreach (Calendar calendar in Items)
@@ -558,6 +573,7 @@ namespace ixdeMex.Framework.WPF.Controls
                 if (_MouseStartDate != null)
                 {
                     UpdateCalendarFromMouse();
+                    Mouse.Capture(this, CaptureMode.SubTree);
                     e.Handled = true;
                 }
             }
@@ -608,6 +624,7 @@ namespace ixdeMex.Framework.WPF.Controls
                 _MouseDownDate = null;
                 _MouseStartDate = null;
                 _MouseEndDate = null;
+                ReleaseMouseCapture();
                 CommandManager.InvalidateRequerySuggested();
                 e.Handled = true;
             }
