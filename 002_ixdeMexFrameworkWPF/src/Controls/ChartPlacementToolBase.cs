@@ -51,11 +51,11 @@ namespace ixdeMex.Framework.WPF.Controls
             ChartView.SelectedPlacement = ChartView.Chart?.Axes
                         .Select(x =>
                         {
-                            // Horizontal axes read Y against the panel height and others read X
-                            // against the width; for example on a 200-high panel, Y 50 is passed
+                            // Horizontal axes read X against the panel width and others read Y
+                            // against the height; for example on a 200-high panel, Y 50 is passed
                             // as position 50 of 200.
-                            var height = x.IsHorizontal() ? Panel.ActualHeight : Panel.ActualWidth;
-                            var point = x.IsHorizontal() ? screenPoint.Y : screenPoint.X;
+                            var height = x.IsHorizontal() ? Panel.ActualWidth : Panel.ActualHeight;
+                            var point = x.IsHorizontal() ? screenPoint.X : screenPoint.Y;
                             var value = x.GetValueForViewportPosition(height, point);
 
                             return new AxisValue(x, value);
