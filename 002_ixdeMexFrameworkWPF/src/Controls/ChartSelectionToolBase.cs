@@ -221,7 +221,7 @@ namespace ixdeMex.Framework.WPF.Controls
 
             Panel.ReleaseMouseCapture();
 
-            ChartView.SelectionPopup.Hide();
+            ChartView?.SelectionPopup?.Hide();
 
             XRange = null;
             YRange = null;
