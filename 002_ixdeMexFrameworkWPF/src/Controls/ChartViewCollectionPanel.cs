@@ -1,3 +1,4 @@
+using System;
 using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
@@ -64,7 +65,7 @@ namespace ixdeMex.Framework.WPF.Controls
             var width = (availableSize.Width - _nonChartArea) / _chartCount;
             foreach (var chartView in chartViews)
             {
-                var chartViewWidth = chartView.DesiredSize.Width - chartView.Panel.DesiredSize.Width + width;
+                var chartViewWidth = Math.Max(0.0d, chartView.DesiredSize.Width - chartView.Panel.DesiredSize.Width + width);
                 chartView.Measure(new Size(chartViewWidth, availableSize.Height));
             }
 
@@ -96,7 +97,7 @@ namespace ixdeMex.Framework.WPF.Controls
                 var r = new Rect();
                 // Each chart is given its own outside width plus an equal plot share, and the
                 // charts are laid side by side from the left edge at the full height.
-                var chartWidth = chartView.DesiredSize.Width - chartView.Panel.DesiredSize.Width + width;
+                var chartWidth = Math.Max(0.0d, chartView.DesiredSize.Width - chartView.Panel.DesiredSize.Width + width);
                 r.X = location;
                 r.Height = finalSize.Height;
                 r.Width = chartWidth;
