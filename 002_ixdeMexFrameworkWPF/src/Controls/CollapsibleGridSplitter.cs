@@ -78,6 +78,8 @@ namespace ixdeMex.Framework.WPF.Controls
             }
         }
 
+        private GridResizeDirection _lastSizedDirection = GridResizeDirection.Columns;
+
         private void Update()
         {
             if (IsCollapsed)
@@ -196,12 +198,19 @@ namespace ixdeMex.Framework.WPF.Controls
                 {
                     return GridResizeDirection.Rows;
                 }
+                else if (ActualWidth == 0d && ActualHeight == 0d)
+                {
+                    // Collapsed or not yet laid out: keep the direction seen while it had a size.
+                    return _lastSizedDirection;
+                }
                 else if (ActualWidth > ActualHeight)
                 {
+                    _lastSizedDirection = GridResizeDirection.Rows;
                     return GridResizeDirection.Rows;
                 }
                 else
                 {
+                    _lastSizedDirection = GridResizeDirection.Columns;
                     return GridResizeDirection.Columns;
                 }
             }
