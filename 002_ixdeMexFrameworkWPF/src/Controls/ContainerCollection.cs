@@ -56,6 +56,13 @@ namespace ixdeMex.Framework.WPF.Controls
             // through Items.
             _ContainerItems = (BindableCollection<T>) Items;
             _SourcePropertyChangedNotifier.ValueChanged += OnSourceChanged;
+
+            Reset(true);
+            var sourceINotifyCollectionChanged = SourceItems as INotifyCollectionChanged;
+            if (sourceINotifyCollectionChanged is object)
+            {
+                CollectionChangedEventManager.AddHandler(sourceINotifyCollectionChanged, OnSourceMarkersCollectionChanged);
+            }
         }
 
         private static object GetItemForItemContainer(T container)
