@@ -281,6 +281,10 @@ namespace ixdeMex.Framework.WPF.Controls
             for (int i = 0; i <= dGrid.Items.Count - 1; i++)
             {
                 object item = dGrid.Items[i];
+                if (item == CollectionView.NewItemPlaceholder)
+                {
+                    continue;
+                }
                 PropertyInfo bindingProperty = GetBindingProperty(item);
 
                 if (bindingProperty != null)
@@ -304,6 +308,10 @@ namespace ixdeMex.Framework.WPF.Controls
         {
             foreach (object item in dGrid.Items)
             {
+                if (item == CollectionView.NewItemPlaceholder)
+                {
+                    continue;
+                }
                 var bindingProperty = GetBindingProperty(item);
 
                 if (bindingProperty != null)
@@ -343,7 +351,7 @@ namespace ixdeMex.Framework.WPF.Controls
 
                     if (i != propertyPath.Count() - 1)
                     {
-                        obj = property.GetValue(_BindingPropertyCache, null);
+                        obj = _BindingPropertyCache.GetValue(obj, null);
                     }
                 }
 
