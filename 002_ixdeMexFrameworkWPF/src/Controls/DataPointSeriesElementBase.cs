@@ -126,6 +126,8 @@ namespace ixdeMex.Framework.WPF.Controls
 
         public static DependencyProperty CurrentPointProperty = CurrentPointPropertyKey.DependencyProperty;
 
+        private SeriesDataPoints _ChartCurrentPoint;
+
         public SeriesPoint CurrentPoint
         {
             get
@@ -147,16 +149,16 @@ namespace ixdeMex.Framework.WPF.Controls
                 if (Chart != null && dataPointSeries != null)
                 {
                     dataPointSeries.CurrentPoint = newValue?.TargetPoint.UnscaledPoint;
-                    Chart.CurrentPoint = new SeriesDataPoints(dataPointSeries, newValue.TargetPoint.UnscaledPoint);
+                    Chart.CurrentPoint = _ChartCurrentPoint = new SeriesDataPoints(dataPointSeries, newValue.TargetPoint.UnscaledPoint);
                 }
                 ShowToolTip();
             }
             else
             {
-                if (Chart != null && ReferenceEquals(oldValue, Chart.CurrentPoint))
+                if (Chart != null && _ChartCurrentPoint != null && ReferenceEquals(_ChartCurrentPoint, Chart.CurrentPoint))
                 {
                     dataPointSeries.CurrentPoint = newValue?.TargetPoint.UnscaledPoint;
-                    Chart.CurrentPoint = null;
+                    Chart.CurrentPoint = _ChartCurrentPoint = null;
                 }
                 CloseToolTip();
             }
@@ -342,7 +344,7 @@ namespace ixdeMex.Framework.WPF.Controls
 
             if (newValue != null && dataPointSeries != null && CurrentPoint != null)
             {
-                newValue.CurrentPoint = new SeriesDataPoints(dataPointSeries, CurrentPoint.TargetPoint.UnscaledPoint);
+                newValue.CurrentPoint = _ChartCurrentPoint = new SeriesDataPoints(dataPointSeries, CurrentPoint.TargetPoint.UnscaledPoint);
             }
         }
 
