@@ -275,8 +275,10 @@ namespace ixdeMex.Framework.WPF.Controls
 
         protected override void OnCanExecuteApply( CanExecuteRoutedEventArgs e )
         {
-            // Apply needs both ends to be set. OnExecutedApply reads both values on that basis.
-            e.CanExecute = this._InputStartDate.HasValue && this._InputEndDate.HasValue;
+            // Apply needs both ends to be set, with the end not before the start. OnExecutedApply
+            // reads both values on that basis.
+            e.CanExecute = this._InputStartDate.HasValue && this._InputEndDate.HasValue
+                && DateTime.Compare( this._InputStartDate.Value, this._InputEndDate.Value ) <= 0;
         }
 
         protected void SetEndDateToToday_Executed( object sender, ExecutedRoutedEventArgs e )
