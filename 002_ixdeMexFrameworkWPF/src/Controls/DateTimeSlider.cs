@@ -63,8 +63,8 @@ namespace ixdeMex.Framework.WPF.Controls
             if (!_IsUpdatingValue)
             {
                 // Rounding and the checked cast turn the double back into whole ticks; ticks
-                // outside DateTime's range throw.
-                Value = new DateTime(checked((long)Math.Round(newValue)));
+                // above DateTime's maximum, which rounding can reach, are clamped to it.
+                Value = new DateTime(Math.Min(checked((long)Math.Round(newValue)), DateTime.MaxValue.Ticks));
             }
             base.OnValueChanged(oldValue, newValue);
         }
