@@ -88,7 +88,7 @@ namespace ixdeMex.Framework.WPF.Controls
             // wide, Width unset: 300 wide by 2 high.
             object functionReturnValue = default;
             var dropSeparator = (DropSeparator)d;
-            var w = Conversions.ToDecimal(baseValue);
+            var w = Conversions.ToDouble(baseValue);
             switch (dropSeparator.Orientation)
             {
                 case Orientation.Horizontal:
@@ -133,7 +133,7 @@ namespace ixdeMex.Framework.WPF.Controls
         {
             object functionReturnValue = default;
             var dropSeparator = (DropSeparator)d;
-            var h = Convert.ToDouble(Conversions.ToDecimal(baseValue));
+            var h = Conversions.ToDouble(baseValue);
             switch (dropSeparator.Orientation)
             {
                 case Orientation.Horizontal:
