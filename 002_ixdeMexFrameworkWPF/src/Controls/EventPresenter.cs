@@ -125,7 +125,7 @@ namespace ixdeMex.Framework.WPF.Controls
             base.OnMouseMove(e);
             // A move during the interval is classified at once, so a drag starts without waiting
             // for the timer to expire.
-            if (_Timer.IsEnabled)
+            if (_Timer.IsEnabled && _MouseUpCount == 0)
                 ProcessMouseEvents(_MouseDownArgs);
             // Capture is dropped once no button is held, in case the button-up was missed.
             if (IsMouseCaptured && e.LeftButton != MouseButtonState.Pressed && e.RightButton != MouseButtonState.Pressed && e.MiddleButton != MouseButtonState.Pressed)
