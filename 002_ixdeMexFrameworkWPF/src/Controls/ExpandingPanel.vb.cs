@@ -108,9 +108,10 @@ namespace ixdeMex.Framework.WPF.Controls
                 child.Measure(Size);
                 if (Orientation == Orientation.Vertical)
                 {
-                    // Vertically, expandable heights are not added to the total, so the panel does
-                    // not request their height.
+                    // Vertically, expandable heights are added to the total, so the panel requests
+                    // their height.
                     totalWidth = Math.Max(totalWidth, child.DesiredSize.Width);
+                    totalHeight += child.DesiredSize.Height;
                 }
                 else
                 {
