@@ -269,6 +269,10 @@ namespace ixdeMex.Framework.WPF.Controls
 				{
 					// True only for the first visible item, since nothing has been placed yet.
 					bool isFirst = totalHeight == 0.0 && rowWidth == 0.0;
+					if (isFirst)
+					{
+						lastRowHeight = ItemHeight + GroupHeight;
+					}
 					UIElement nextElement = GetNextElement(i);
 					// An item's group-start flag is written while the item before it is processed,
 					// through EvaluateIsGroupEnd. This call must therefore come before the
@@ -302,7 +306,7 @@ namespace ixdeMex.Framework.WPF.Controls
 					}
 					if (wrap)
 					{
-						isFirstInRow = true;
+						effectiveSpacing = 0.0;
 						// The new row is a sub-row when it continues the same group as the row
 						// above it. A sub-row has no header, so it is only ItemHeight tall and
 						// uses SubRowSpacing.
@@ -310,7 +314,7 @@ namespace ixdeMex.Framework.WPF.Controls
 						double rowHeight = ((!isSubRow) ? (ItemHeight + GroupHeight) : ItemHeight);
 						double rowSpacing = ((!isSubRow) ? RowSpacing : SubRowSpacing);
 						rowWidth = 0.0;
-						totalHeight += rowHeight + rowSpacing;
+						totalHeight += lastRowHeight + rowSpacing;
 						previousRowGroupStart = groupStartElement;
 						// A group start or a sub-row starts the new row itself. Otherwise the
 						// whole group moves down: the row width restarts at the group's
@@ -321,7 +325,7 @@ namespace ixdeMex.Framework.WPF.Controls
 						}
 						else
 						{
-							rowWidth = groupWidth;
+							rowWidth = groupWidth + spacing;
 							SetIsRowStart(groupStartElement, value: true);
 						}
 						lastRowHeight = rowHeight;
