@@ -229,12 +229,12 @@ namespace ixdeMex.Framework.WPF.Controls.Helpers
 
         public static double RoundXLayoutValue(double value)
         {
-            return RoundLayoutValue(value, DpiX);
+            return RoundLayoutValue(value, DpiX / 96.0);
         }
 
         public static double RoundYLayoutValue(double value)
         {
-            return RoundLayoutValue(value, DpiY);
+            return RoundLayoutValue(value, DpiY / 96.0);
         }
 
         /// <summary>
