@@ -363,7 +363,7 @@ namespace ixdeMex.Framework.WPF.Controls.Helpers
                 container = itemsCtrl.ItemContainerGenerator.ContainerFromItem(item);
             }
 
-            return itemsCtrl.ItemContainerGenerator.IndexFromContainer(container);
+            return container == null ? -1 : itemsCtrl.ItemContainerGenerator.IndexFromContainer(container);
         }
 
         /// <summary>
