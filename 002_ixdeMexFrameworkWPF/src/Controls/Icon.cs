@@ -49,8 +49,7 @@ namespace ixdeMex.Framework.WPF.Controls
         public Icon()
         {
             // Starts dirty so the first read of TransformedGeometry builds the transform. The flag
-            // is cleared only in that getter, so later changes to Data, Width or Height leave the
-            // cached geometry as it was.
+            // is cleared only in that getter and is set again when Data, Width or Height changes.
             _RequiresUpdate = true;
         }
 
@@ -75,7 +74,7 @@ namespace ixdeMex.Framework.WPF.Controls
         public Geometry Data
         {
             get => _Data;
-            set => _Data = value;
+            set { _Data = value; _RequiresUpdate = true; }
         }
 
         /// <summary>
@@ -93,7 +92,7 @@ namespace ixdeMex.Framework.WPF.Controls
         public double Width
         {
             get => _Width;
-            set => _Width = value;
+            set { _Width = value; _RequiresUpdate = true; }
         }
 
         /// <summary>
@@ -102,7 +101,7 @@ namespace ixdeMex.Framework.WPF.Controls
         public double Height
         {
             get => _Height;
-            set => _Height = value;
+            set { _Height = value; _RequiresUpdate = true; }
         }
 
         /// <summary>
