@@ -17,6 +17,7 @@ namespace ixdeMex.Framework.WPF.Controls
     {
         private System.Windows.Window _Window;
         private CompositeDisposable _Subscriptions;
+        private readonly CompositeDisposable _LoadSubscriptions = new CompositeDisposable();
 
         private readonly TimeSpan _DoubleClickTime;
 
@@ -34,8 +35,8 @@ namespace ixdeMex.Framework.WPF.Controls
 
             _Target = target;
             // Subscriptions follow the load cycle, so reloading the target attaches them again.
-            _Target.WhenLoaded().Subscribe(x => Subscribe());
-            _Target.WhenUnloaded().Subscribe(x => Unsubscribe());
+            _Target.WhenLoaded().Subscribe(x => Subscribe()).DisposeWith(_LoadSubscriptions);
+            _Target.WhenUnloaded().Subscribe(x => Unsubscribe()).DisposeWith(_LoadSubscriptions);
         }
 
         /// <summary>
@@ -155,6 +156,7 @@ namespace ixdeMex.Framework.WPF.Controls
             {
                 if (disposing)
                 {
+                    _LoadSubscriptions.Dispose();
                     Unsubscribe();
                 }
             }
