@@ -85,8 +85,8 @@ namespace ixdeMex.Framework.WPF.Controls
                     foreach (var scaledPoint in context.ScaledDataPoints)
                     {
                         // Each bar is centred on its point's x and is ScaledSpacingX wide. Its
-                        // height is the scaled y of zero, not the distance to the point.
-                        var rect = new Rect(scaledPoint.X - context.ScaledSpacingX / 2, scaledPoint.Y, context.ScaledSpacingX, context.ScaledZero.Y);
+                        // height is the distance between the point and the scaled y of zero.
+                        var rect = new Rect(scaledPoint.X - context.ScaledSpacingX / 2, Math.Min(scaledPoint.Y, context.ScaledZero.Y), context.ScaledSpacingX, Math.Abs(context.ScaledZero.Y - scaledPoint.Y));
                         drawingContext.DrawRectangle(Brush, null, rect);
                     }
                 }
@@ -132,13 +132,15 @@ namespace ixdeMex.Framework.WPF.Controls
             // redraw is requested.
             if (points != null && context.IsValid)
             {
-                _ScaledContext = await GetScaledValuesAsync(points, _XItemSize, _YItemSize, context, cancelToken).ConfigureAwait(true);
+                var scaledContext = await GetScaledValuesAsync(points, _XItemSize, _YItemSize, context, cancelToken).ConfigureAwait(true);
                 // A pass that was superseded while awaiting returns without redrawing; the newer
                 // pass redraws instead.
                 if (cancelToken.IsCancellationRequested)
                 {
                     return;
                 }
+
+                _ScaledContext = scaledContext;
             }
 
             InvalidateVisual();
@@ -161,7 +163,8 @@ namespace ixdeMex.Framework.WPF.Controls
                 {
                     // ToArray takes a snapshot, so the background pass does not enumerate the live
                     // collection.
-                    return await Task.Run(() => GetScaledValues(points.ToArray(), context, spacingX, spacingY, cancelToken), cancelToken).ConfigureAwait(true);
+                    var snapshot = points.ToArray();
+                    return await Task.Run(() => GetScaledValues(snapshot, context, spacingX, spacingY, cancelToken), cancelToken).ConfigureAwait(true);
                 }
             }
             catch (TaskCanceledException)
