@@ -135,8 +135,9 @@ namespace ixdeMex.Framework.WPF.Controls
         {
             if (SelectionMode == SelectionMode.Single)
             {
-                MonthCalendarButton button = (MonthCalendarButton)e.OriginalSource;
-                SelectedMonthRange = new MonthRange(DisplayYear, button.Month);
+                MonthCalendarButton button = e.OriginalSource as MonthCalendarButton;
+                if ((object)button != null)
+                    SelectedMonthRange = new MonthRange(DisplayYear, button.Month);
             }
         }
         #endregion
@@ -158,6 +159,7 @@ namespace ixdeMex.Framework.WPF.Controls
                 if ((object)button != null)
                 {
                     _IsDragOperation = true;
+                    Mouse.Capture(this, CaptureMode.SubTree);
                     SelectedMonthRange = new MonthRange(DisplayYear, button.Month);
                     e.Handled = true;
                 }
@@ -182,10 +184,12 @@ namespace ixdeMex.Framework.WPF.Controls
         }
         protected override void OnPreviewMouseUp(System.Windows.Input.MouseButtonEventArgs e)
         {
-            // Releasing the button over this control ends the drag.
+            // Releasing the button ends the drag; the capture taken on press delivers the release
+            // even outside this control.
             if (_IsDragOperation)
             {
                 _IsDragOperation = false;
+                ReleaseMouseCapture();
                 e.Handled = true;
             }
             base.OnMouseUp(e);
