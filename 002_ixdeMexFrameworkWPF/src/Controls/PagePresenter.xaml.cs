@@ -289,32 +289,40 @@ namespace ixdeMex.Framework.WPF.Controls
             var keyTime = KeyTime.FromTimeSpan(TimeSpan.FromSeconds(0.75d));
             var splineEnd = new SplineDoubleKeyFrame(endValue, keyTime, new KeySpline(0.5d, 0.5d, 0d, 1d));
             _ = storyboard.KeyFrames.Add(splineEnd);
+            splineBegin.Value = transitionIn ? 0d : 1d;
+            splineEnd.Value = transitionIn ? 1d : 0d;
 
             if (transitionIn)
             {
+                page.RenderTransform.SetValue(TranslateTransform.XProperty, endValue);
                 page.IsEnabled = true;
                 page.Visibility = Visibility.Visible;
             }
 
             page.AnimationStarted();
-            await AnimationHelper.BeginAnimationAsync(page.RenderTransform, OpacityProperty, storyboard, HandoffBehavior.SnapshotAndReplace);
+            await AnimationHelper.BeginAnimationAsync(page, OpacityProperty, storyboard, HandoffBehavior.SnapshotAndReplace);
             page.AnimationCompleted();
 
             if (!transitionIn)
             {
                 page.IsEnabled = false;
                 page.Visibility = Visibility.Hidden;
+                page.BeginAnimation(OpacityProperty, null);
             }
         }
 
         /// <summary>
-        /// Jumps straight to the end position without changing Visibility, and enables the page
-        /// only when it comes in.
+        /// Jumps straight to the end position, and enables and shows the page only when it comes
+        /// in.
         /// </summary>
         private void TransitionPage(Page page, double startValue, double endValue, bool transitionIn)
         {
             page.RenderTransform.SetValue(TranslateTransform.XProperty, endValue);
             page.IsEnabled = transitionIn;
+            if (transitionIn)
+            {
+                page.Visibility = Visibility.Visible;
+            }
         }
 
         #endregion
