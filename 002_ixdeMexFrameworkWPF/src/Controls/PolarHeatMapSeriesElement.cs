@@ -64,6 +64,7 @@ namespace ixdeMex.Framework.WPF.Controls
 			EnsureBitmap();
 			using (var context = _outputBitmap.GetBitmapContext())
 			{
+				_outputBitmap.Clear();
 				foreach (var dataValue in Series.Data)
 				{
 					var angleValue = dataValue.AngleValue + angleOrigin;
