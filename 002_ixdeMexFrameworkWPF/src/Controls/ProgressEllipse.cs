@@ -116,6 +116,8 @@ namespace ixdeMex.Framework.WPF.Controls
         /// </summary>
         private void OnReverseChanged(bool oldValue, bool newValue)
         {
+            this.BeginAnimation(StartAngleProperty, null);
+            this.BeginAnimation(EndAngleProperty, null);
             if ((newValue))
             {
                 this.StartAngle = 90;
@@ -304,9 +306,9 @@ namespace ixdeMex.Framework.WPF.Controls
             if (this.AnimateValue)
             {
                 DoubleAnimation animation = new System.Windows.Media.Animation.DoubleAnimation(value, this.AnimateValueDuration);
-                // Compose hands off from any running animation on the same property, so rapid
+                // SnapshotAndReplace hands off from any running animation on the same property, so rapid
                 // Percent changes continue smoothly instead of jumping back.
-                await this.BeginAnimationAsync(prop, animation, HandoffBehavior.Compose);
+                await this.BeginAnimationAsync(prop, animation, HandoffBehavior.SnapshotAndReplace);
             }
             else
             {
