@@ -315,8 +315,9 @@ namespace ixdeMex.Framework.WPF.Controls
 
         private void UpdateFormattedMonth()
         {
-            // A null or empty Formatter shows the bare number, e.g. Month 3 gives "3".
-            if (string.IsNullOrEmpty(Formatter))
+            // A null or empty Formatter, or a Month outside 1 to 12, shows the bare number, e.g.
+            // Month 3 gives "3".
+            if (string.IsNullOrEmpty(Formatter) || Month < 1 || Month > 12)
             {
                 FormattedMonth = $"{Month}";
                 return;
