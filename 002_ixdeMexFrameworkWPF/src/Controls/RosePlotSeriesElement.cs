@@ -69,7 +69,7 @@ namespace ixdeMex.Framework.WPF.Controls
 						var group = segment.Groups[i];
 						var fillBrush = group.Color.ToWindowsBrush();
 
-						var outerRadius = radiusAxis.CurrentExtents.Min + (innerRadius / radiusAxis.CurrentExtents.Range);
+						var outerRadius = innerRadius;
 
 						// Draw the pie slice
 						drawingContext.DrawPieSlice(fillBrush, null, center, startAngle, endAngle, outerRadius);
