@@ -51,9 +51,14 @@ namespace ixdeMex.Framework.WPF.Controls
             // Prevent problems in the ./resources/themes path
             if (source != null)
             {
-                // Rebuilt from OriginalString so equal source strings give equal keys. A null
+                // Rebuilt from OriginalString and resolved against the base Uri so equal targets give equal keys. A null
                 // source reaches TryGetValue, which throws ArgumentNullException.
                 source = new Uri(source.OriginalString, UriKind.RelativeOrAbsolute);
+                Uri baseUri = ((System.Windows.Markup.IUriContext)this).BaseUri;
+                if (!source.IsAbsoluteUri && baseUri != null)
+                {
+                    source = new Uri(baseUri, source);
+                }
             }
             ResourceDictionary dictTemp = null;
 
