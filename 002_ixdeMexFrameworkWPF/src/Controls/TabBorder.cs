@@ -73,10 +73,10 @@ namespace ixdeMex.Framework.WPF.Controls
 
             if (Child != null)
             {
-                // Can go negative when the constraint is smaller than the radii plus padding;
+                // Clamped to zero when the constraint is smaller than the radii plus padding;
                 // infinite constraints stay infinite.
-                var innerConstraint = new Size(constraint.Width - cornerThickness - totalPadding.Width,
-                    constraint.Height - cornerThickness - totalPadding.Height);
+                var innerConstraint = new Size(Math.Max(0.0, constraint.Width - cornerThickness - totalPadding.Width),
+                    Math.Max(0.0, constraint.Height - cornerThickness - totalPadding.Height));
                 Child.Measure(innerConstraint);
 
                 var desiredInnerSize = Child.DesiredSize;
