@@ -607,6 +607,10 @@ namespace ixdeMex.Framework.WPF.Controls
                 // get the content of the tabitem, and wap the visiblity
                 // also, we make the tab controls' bound properties flow t othe content presenters
                 TabItem tabItem = GetTabItem(RuntimeHelpers.GetObjectValue(item));
+                if (tabItem is null)
+                {
+                    return;
+                }
                 // Reuses the presenter owned by the TabItem rather than making a new one, so the
                 // tab's content instance moves into the shared holder.
                 ContentPresenter tabContentPresenter = tabItem.ContentPresenter;
