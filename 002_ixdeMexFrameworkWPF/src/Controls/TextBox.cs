@@ -314,7 +314,7 @@ namespace ixdeMex.Framework.WPF.Controls
                 _IsEditingSafeMode = true;
         }
         /// <summary>
-        /// Losing focus ends the editing session only when safe-edit mode is used. If text is
+        /// Losing focus always ends the editing session. When safe-edit mode is used and text is
         /// present, ResetSafeEditMode then sets IsSafeEditMode back to true.
         /// </summary>
         protected override void OnLostFocus(RoutedEventArgs e)
@@ -322,6 +322,8 @@ namespace ixdeMex.Framework.WPF.Controls
             base.OnLostFocus(e);
             if (UseSafeEditMode == true)
                 ResetSafeEditMode();
+            else
+                _IsEditingSafeMode = false;
         }
 
         /// <summary>
