@@ -489,13 +489,12 @@ namespace ixdeMex.Framework.WPF.Controls
             var column = Math.Floor(pos.X / columnWidth);
             var row = Math.Floor(pos.Y / columnWidth);
 
-            // One cell is subtracted on each axis and the result is clamped at zero, so (120, 60)
-            // yields (1, 0), and any point within the first two pitches of an edge lands in cell
-            // 0. Negative input also clamps to 0. A pitch of zero would divide by zero and give
+            // The result is clamped at zero on each axis, so (120, 60) yields (2, 1), and
+            // negative input clamps to 0. A pitch of zero would divide by zero and give
             // infinity or NaN; Math.Max passes NaN through, so callers get NaN back for a 0/0
             // point.
-            column = Math.Max(0, column - 1);
-            row = Math.Max(0, row - 1);
+            column = Math.Max(0, column);
+            row = Math.Max(0, row);
 
             return new Point(column, row);
         }
