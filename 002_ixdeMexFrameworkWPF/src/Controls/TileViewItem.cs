@@ -49,7 +49,7 @@ namespace ixdeMex.Framework.WPF.Controls
     static TileViewItem()
     {
       // The default size is 4 by 4 cells. The change callback converts cells to pixels through the
-      // panel, so a tile must already be hosted in a TilePanel before this value changes.
+      // panel, so the pixel size is applied once the tile is hosted in a TilePanel.
       TileViewItem.GridWidthProperty = DependencyProperty.Register("GridWidth", typeof (int), typeof (TileViewItem), (PropertyMetadata) new FrameworkPropertyMetadata((object) 4, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, new PropertyChangedCallback((d, e) => ((TileViewItem) d).OnGridWidthChanged(Conversions.ToInteger(e.OldValue), Conversions.ToInteger(e.NewValue)))));
       TileViewItem.GridHeightProperty = DependencyProperty.Register("GridHeight", typeof (int), typeof (TileViewItem), (PropertyMetadata) new FrameworkPropertyMetadata((object) 4, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, new PropertyChangedCallback((d, e) => ((TileViewItem) d).OnGridHeightChanged(Conversions.ToInteger(e.OldValue), Conversions.ToInteger(e.NewValue)))));
       // A grid position change only asks the parent to arrange again. The panel does the
@@ -95,6 +95,8 @@ namespace ixdeMex.Framework.WPF.Controls
     /// </summary>
     private void OnGridWidthChanged(int oldValue, int newValue)
     {
+      if (this._Panel == null)
+        return;
       this.Width = this._Panel.GetTileSize(newValue);
     }
     public int GridHeight
@@ -111,6 +113,8 @@ namespace ixdeMex.Framework.WPF.Controls
     }
     private void OnGridHeightChanged(int oldValue, int newValue)
     {
+      if (this._Panel == null)
+        return;
       this.Height = this._Panel.GetTileSize(newValue);
     }
     public int GridX
@@ -437,6 +441,8 @@ namespace ixdeMex.Framework.WPF.Controls
       base.OnVisualParentChanged(oldParent);
       DependencyObject parent = VisualTreeHelper.GetParent((DependencyObject) this);
       this._Panel = parent as TilePanel;
+      if (this._Panel != null)
+        this.RefreshDimensions();
     }
     public void IsResizingUpdated(bool resizing)
     {
