@@ -21,7 +21,10 @@ namespace ixdeMex.Framework.WPF.Controls
             {
                 if (Header != null)
                     yield return Header;
-                yield return base.LogicalChildren;
+                var children = base.LogicalChildren;
+                if (children != null)
+                    while (children.MoveNext())
+                        yield return children.Current;
             }
         }
 
