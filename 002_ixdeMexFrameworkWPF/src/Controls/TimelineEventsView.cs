@@ -47,12 +47,20 @@ namespace ixdeMex.Framework.WPF.Controls
 		}
 
 		/// <summary>
-		/// Only the geometry of existing renderers is swapped, and only where the new collection
+		/// Without a previous collection the renderers are rebuilt; otherwise only the geometry of
+		/// existing renderers is swapped, and only where the new collection
 		/// has an icon for the key; positions and brushes stay as they were.
 		/// </summary>
 		private void OnIconsChanged(IconCollection oldValue, IconCollection newValue)
 		{
-			this.UpdateIcons();
+			if (oldValue == null)
+			{
+				this.UpdateEventRenderers();
+			}
+			else
+			{
+				this.UpdateIcons();
+			}
 		}
 
 		public static readonly DependencyProperty EventsProperty = DependencyProperty.Register(
@@ -136,8 +144,8 @@ namespace ixdeMex.Framework.WPF.Controls
 		}
 
 		/// <summary>
-		/// A non-null value relies on _SelectedEventResult being set first by a click, because the
-		/// popup is placed over that renderer's bounds.
+		/// A non-null value set without a click looks up the renderer by the event's date and key,
+		/// because the popup is placed over that renderer's bounds.
 		/// </summary>
 		protected virtual void OnSelectedEventChanged(ITimelineEvent oldValue, ITimelineEvent newValue)
 		{
@@ -148,8 +156,23 @@ namespace ixdeMex.Framework.WPF.Controls
 			}
 			else
 			{
-				_Popup.PlacementRectangle = _SelectedEventResult.Renderer.Bounds;
-				_Popup.IsOpen = true;
+				if (_SelectedEventResult == null)
+				{
+					foreach (var renderer in _EventRenderers)
+					{
+						if (renderer.Epoch == newValue.EventDate && Equals(renderer.Key, newValue.Key))
+						{
+							_SelectedEventResult = new TimelineEventHitTestResult(renderer, newValue);
+							break;
+						}
+					}
+				}
+
+				if (_SelectedEventResult != null)
+				{
+					_Popup.PlacementRectangle = _SelectedEventResult.Renderer.Bounds;
+					_Popup.IsOpen = true;
+				}
 			}
 		}
 
@@ -352,6 +375,11 @@ namespace ixdeMex.Framework.WPF.Controls
 					}
 				}
 
+				this.InvalidateVisual();
+			}
+			else
+			{
+				_Drawing.Children.Clear();
 				this.InvalidateVisual();
 			}
 		}
