@@ -437,7 +437,7 @@ namespace ixdeMex.Framework.WPF.Controls
                 // The template must be applied before the ItemsHost part can be looked up by name.
                 container.ApplyTemplate();
 
-                var itemsPresenter = (ItemsPresenter)container.Template.FindName("ItemsHost", container);
+                var itemsPresenter = (ItemsPresenter)container.Template?.FindName("ItemsHost", container);
                 if (itemsPresenter != null)
                 {
                     itemsPresenter.ApplyTemplate();
@@ -457,7 +457,12 @@ namespace ixdeMex.Framework.WPF.Controls
                 }
 
                 // Relies on the presenter's first visual child being the items panel. If no
-                // presenter was found, or its panel is not built yet, this line throws.
+                // presenter was found, or its panel is not built yet, this branch is not searched.
+                if (itemsPresenter == null || System.Windows.Media.VisualTreeHelper.GetChildrenCount(itemsPresenter) == 0)
+                {
+                    return null;
+                }
+
                 var itemsHostPanel = (Panel)System.Windows.Media.VisualTreeHelper.GetChild(itemsPresenter, 0);
                 var children = itemsHostPanel.Children;
                 var tvp = itemsHostPanel as TreeViewPanel;
