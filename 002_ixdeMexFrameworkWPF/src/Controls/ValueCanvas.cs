@@ -1,3 +1,4 @@
+using System;
 using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
@@ -178,10 +179,10 @@ namespace ixdeMex.Framework.WPF.Controls
 
                     // An unset item value (NaN) keeps the default, so a child with only a top
                     // value stretches from there to the bottom.
-                    if (double.IsNaN(topPct) == false) top = finalSize.Height * topPct;
+                    if (double.IsNaN(topPct) == false) { top = finalSize.Height * topPct; height = finalSize.Height - top; }
 
                     // Height is measured from the computed top, so an item bottom value above its
-                    // top value gives a negative height.
+                    // top value gives a negative height, which is clamped to zero when arranging.
                     if (double.IsNaN(bottomPct) == false) height = finalSize.Height * bottomPct - top;
                 }
 
@@ -197,12 +198,12 @@ namespace ixdeMex.Framework.WPF.Controls
                     var leftPct = (itemLeftValue - LeftValue) / totalSpan;
                     var rightPct = (itemRightValue - LeftValue) / totalSpan;
 
-                    if (double.IsNaN(leftPct) == false) left = finalSize.Width * leftPct;
+                    if (double.IsNaN(leftPct) == false) { left = finalSize.Width * leftPct; width = finalSize.Width - left; }
 
                     if (double.IsNaN(rightPct) == false) width = finalSize.Width * rightPct - left;
                 }
 
-                element.Arrange(new Rect(left, top, width, height));
+                element.Arrange(new Rect(left, top, Math.Max(0.0, width), Math.Max(0.0, height)));
             }
 
             return finalSize;
