@@ -132,9 +132,9 @@ namespace ixdeMex.Framework.WPF.Controls
 					// Periods whose day is not shown get no Arrange call.
 					if (dayIndex >= 0)
 					{
-						// Offset is BeginTime minutes over TotalMinutes times the height, taken as
-						// is with no TimeBegin subtracted.
-						var offsetY = period.BeginTime.TotalMinutes / _Owner.TotalMinutes * finalSize.Height;
+						// Offset is BeginTime minutes after TimeBegin over TotalMinutes times the
+						// height.
+						var offsetY = (period.BeginTime - _Owner.TimeBegin).TotalMinutes / _Owner.TotalMinutes * finalSize.Height;
 						var panelHeight = period.GetTotalMinutes() * lineHeight;
 						var rect = new Rect(dayIndex * columnWidth, offsetY, columnWidth, panelHeight);
 						period.Arrange(rect);
@@ -297,9 +297,8 @@ namespace ixdeMex.Framework.WPF.Controls
 		protected override void OnMouseMove(MouseEventArgs e)
 		{
 			var pos = e.GetPosition(this);
-			// Reassigned on every move, so it drops back to false if the pointer returns inside
-			// the system drag distance.
-			IsDragging = IsDragGesture(pos);
+			// Once past the system drag distance it stays set until the button is released.
+			IsDragging = _MouseDownPoint.HasValue && (IsDragging || IsDragGesture(pos));
 			if (IsDragging)
 			{
 				e.Handled = true;
@@ -332,6 +331,7 @@ namespace ixdeMex.Framework.WPF.Controls
 
 			// Cleared again so a release outside the panel still ends the gesture.
 			_MouseDownPoint = null;
+			IsDragging = false;
 			base.OnMouseLeftButtonUp(e);
 		}
 
@@ -422,11 +422,11 @@ namespace ixdeMex.Framework.WPF.Controls
 			var t1 = unsnappedTime;
 			if (_Owner.MinEditIntervalMinutes == 60)
 			{
-				// An interval of 60 always rounds to the nearest hour, ignoring mode, e.g. 9:30
-				// becomes 10:00.
-				t1 = unsnappedTime.Minutes >= 30 ? new TimeSpan(unsnappedTime.Hours + 1, 0, 0) : new TimeSpan(unsnappedTime.Hours, 0, 0);
+				// An interval of 60 snaps to a whole hour by mode, e.g. 9:30 becomes 10:00 when
+				// rounding and 9:00 when flooring.
+				t1 = (mode == SnapMode.Round ? unsnappedTime.Minutes >= 30 : mode == SnapMode.Ceiling && unsnappedTime.Minutes > 0) ? new TimeSpan(unsnappedTime.Hours + 1, 0, 0) : new TimeSpan(unsnappedTime.Hours, 0, 0);
 			}
-			else if (_Owner.MinEditIntervalMinutes > 1 && unsnappedTime.Minutes % _Owner.MinEditIntervalMinutes > 0)
+			else if (_Owner.MinEditIntervalMinutes > 0)
 			{
 				var minutes = (double)unsnappedTime.Minutes / (double)_Owner.MinEditIntervalMinutes;
 				int newMinutes;
