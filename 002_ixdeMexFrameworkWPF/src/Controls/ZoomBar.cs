@@ -210,6 +210,7 @@ namespace ixdeMex.Framework.WPF.Controls
             // zoomed in.
             UpdateScrollBarCurrentExtents();
             UpdateScrollBarVisibility();
+            CoerceValue(RangeProperty);
 
             // Bounds, Range and CurrentExtents all take part in CanExecute, so command buttons are
             // asked to re-query after they change.
@@ -229,6 +230,7 @@ namespace ixdeMex.Framework.WPF.Controls
         {
             UpdateScrollBarCurrentExtents();
             UpdateScrollBarVisibility();
+            CoerceValue(RangeProperty);
 
             CommandManager.InvalidateRequerySuggested();
         }
@@ -374,11 +376,10 @@ namespace ixdeMex.Framework.WPF.Controls
         private DataRange GetValidRange(DataRange value)
         {
             // In fixed-range mode the span is reset to FixedRange, keeping its Max and moving Min.
-            // This is checked against the current Range rather than the incoming value, so a new
-            // value whose span differs is only reshaped when the existing Range is valid and off
-            // its fixed span.
-            if (IsFixedRange && FixedRange > 0.0 && Range.IsValid()
-                && Range.Range != FixedRange)
+            // This is checked against the incoming value, so a value is reshaped when it is valid
+            // and off its fixed span.
+            if (IsFixedRange && FixedRange > 0.0 && value.IsValid()
+                && value.Range != FixedRange)
             {
                 // Example: with FixedRange 3 and an incoming 1..8, the result is 5..8 before the
                 // bounds are applied.
