@@ -439,8 +439,12 @@ namespace ixdeMex.Framework.WPF.Controls {
                     // The repeat buttons fill the space between the control edges and the outer
                     // edges of the edge thumbs. Only horizontal layout arranges children; in
                     // vertical orientation nothing is placed.
-                    DecreaseRepeatButton.Arrange(decrRepeat);
-                    IncreaseRepeatButton.Arrange(incrRepeat);
+                    if (DecreaseRepeatButton != null) {
+                        DecreaseRepeatButton.Arrange(decrRepeat);
+                    }
+                    if (IncreaseRepeatButton != null) {
+                        IncreaseRepeatButton.Arrange(incrRepeat);
+                    }
 
                     // Adjust position of tooltips
                     if (_MinToolTip.IsOpen) {
