@@ -51,6 +51,7 @@ namespace ixdeMex.Framework.WPF.Controls
         private readonly DoubleAnimation _ScaleXAnimation;
         private readonly DoubleAnimation _ScaleYAnimation;
         private readonly ScaleTransform _Transform;
+        private EventHandler _ZoomStopped;
 
         /// <summary>
         /// The returned task completes once the storyboard has finished. The updated callback runs
@@ -68,20 +69,23 @@ namespace ixdeMex.Framework.WPF.Controls
                 // call's callbacks or complete its task again.
                 _Transform.Changed -= transformUpdated;
                 _Storyboard.Completed -= animationFinished;
+                _ZoomStopped -= animationFinished;
                 ResetAnimation();
                 taskSource.SetResult(null);
             };
             _Transform.Changed += transformUpdated;
             _Storyboard.Completed += animationFinished;
+            _ZoomStopped += animationFinished;
             StartAnimation(newScale, oldScale, center);
             return taskSource.Task;
         }
 
         public void StopZoom()
         {
-            // The storyboard's Completed event does not fire after Stop here, so a task from Zoom
-            // that is still waiting may never complete.
+            // The storyboard's Completed event does not fire after Stop here, so tasks from Zoom
+            // that are still waiting are completed directly.
             _Storyboard.Stop();
+            _ZoomStopped?.Invoke(this, EventArgs.Empty);
         }
 
         private void StartAnimation(double newScale, double oldScale, Point center)
