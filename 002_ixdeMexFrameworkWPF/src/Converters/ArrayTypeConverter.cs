@@ -38,9 +38,12 @@ namespace ixdeMex.Framework.WPF.Converters
 
         public override object ConvertFrom(ITypeDescriptorContext context, CultureInfo culture, object value)
         {
-            // The result is always an object[] holding just the given value, whatever the element
-            // type of the property is.
-            object[] result = new object[] { value };
+            // The result is an array of the property's element type holding just the given value;
+            // without a property context it is an object[].
+            var propType = context?.PropertyDescriptor?.PropertyType;
+            var elemType = propType != null && propType.IsArray ? propType.GetElementType() : typeof(object);
+            Array result = Array.CreateInstance(elemType, 1);
+            result.SetValue(value, 0);
             return result;
         }
 
