@@ -92,6 +92,10 @@ namespace ixdeMex.Framework.WPF.Converters
 			{
 				baseColor = ((System.Windows.Media.SolidColorBrush)value).Color;
             }
+			else if (value is System.Windows.Media.Color)
+			{
+				baseColor = (System.Windows.Media.Color)value;
+            }
 			else if (value is string)
 			{
                 // An unparsable colour string throws from ConvertFromString.
