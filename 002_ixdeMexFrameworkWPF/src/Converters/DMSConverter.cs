@@ -34,9 +34,9 @@ namespace ixdeMex.Framework.WPF.Converters
 
         public override object ConvertBack(object value, Type targetType, object parameter, CultureInfo culture)
         {
-            // Conversion.Str puts a leading space before non-negative numbers. This only parses
-            // when the value is a string, which is passed through as it is.
-            return FormattedDMS2toRAD(Conversion.Str(value));
+            // The value is turned into its text form and then parsed. A string is passed through
+            // as it is.
+            return FormattedDMS2toRAD(Conversions.ToString(value));
         }
 
         #endregion
@@ -113,7 +113,7 @@ namespace ixdeMex.Framework.WPF.Converters
             }
             // This formatting rounds to whole seconds, and the rounding can produce 60. The checks
             // below then carry that over into minutes and degrees.
-            String FormattedDMS = Strings.Format(Sexi, "0.0000");
+            String FormattedDMS = Sexi.ToString("0.0000", CultureInfo.InvariantCulture);
             int pos = Strings.InStr(FormattedDMS, ".");
             double Degree = Math.Floor(Sexi);
             // These are the two digits right after the decimal point, which are the minutes. The
@@ -154,11 +154,17 @@ namespace ixdeMex.Framework.WPF.Converters
             else
             {
                 string[] tmpString;
-                // A leading minus sign creates an empty first part, so negative text such as
-                // "-28-38-52" fails to parse.
+                // A leading minus sign is taken off before the split and applied to the whole
+                // value, so negative text such as "-28-38-52" parses.
+                double sign = 1d;
+                if (FormattedDMS.StartsWith("-", StringComparison.Ordinal))
+                {
+                    sign = -1d;
+                    FormattedDMS = FormattedDMS.Substring(1);
+                }
                 tmpString = Strings.Split(FormattedDMS, "-");
                 // The parts are rebuilt into the D.MMSS form, so "28-38-52" becomes 28.3852.
-                functionReturnValue = DMStoRAD(Conversions.ToInteger(tmpString[0]) + (Conversions.ToInteger(tmpString[1]) / 100d) + (Conversions.ToInteger(tmpString[2]) / 10000d));
+                functionReturnValue = DMStoRAD(sign * (Conversions.ToInteger(tmpString[0]) + (Conversions.ToInteger(tmpString[1]) / 100d) + (Conversions.ToInteger(tmpString[2]) / 10000d)));
             }
             return functionReturnValue;
         }
@@ -172,7 +178,7 @@ namespace ixdeMex.Framework.WPF.Converters
         {
             // Twelve fixed decimals give a stable layout: two digits for minutes, then the seconds
             // with their fraction after the second digit.
-            String FormattedDMS = Strings.Format(dms, "0.000000000000");
+            String FormattedDMS = Math.Abs(dms).ToString("0.000000000000", CultureInfo.InvariantCulture);
             int x1;
             x1 = Strings.InStr(FormattedDMS, ".");
             double Degree = Conversion.Val(FormattedDMS.Substring(0, x1 - 1));
@@ -183,7 +189,7 @@ namespace ixdeMex.Framework.WPF.Converters
             tmpSec = tmpSec.Substring(0, 2) + "." + tmpSec.Substring(2);
             double sec = Conversion.Val(tmpSec);
             // Example: 28.3852 gives 28 + 38/60 + 52/3600, which is about 28.6478 decimal degrees.
-            return (Degree + min / 60 + sec / 3600);
+            return Math.Sign(dms) * (Degree + min / 60 + sec / 3600);
         }
         #endregion
 
