@@ -48,11 +48,10 @@ namespace ixdeMex.Framework.WPF.Converters
         /// </summary>
         public override object ConvertFrom(ITypeDescriptorContext context, CultureInfo culture, object value)
         {
-            // Inside this branch the value is already known to be a non-null DateTimeRange. The
-            // cast to DateRange therefore depends on a conversion between the two types, and the
-            // null fallback is never reached.
+            // Inside this branch the value is already known to be a non-null DateTimeRange, which
+            // ToDateRange converts.
             if (value is DateTimeRange)
-                return (DateRange)(value ?? new DateRange());
+                return ((DateTimeRange)value).ToDateRange();
 
             // Any other value goes to the base converter, which throws for types it cannot handle.
             return base.ConvertFrom(context, culture, value);
@@ -63,10 +62,10 @@ namespace ixdeMex.Framework.WPF.Converters
         /// </summary>
         public override object ConvertTo(ITypeDescriptorContext context, CultureInfo culture, object value, Type destinationType)
         {
-            // The value passed here is cast straight to DateTimeRange. A null value is replaced by
-            // a default DateTimeRange instead.
+            // The value passed here is a DateRange, which ToDateTimeRange converts. A null value is
+            // replaced by a default DateTimeRange instead.
             if (destinationType == typeof(DateTimeRange))
-                return (DateTimeRange)(value ?? new DateTimeRange());
+                return value == null ? new DateTimeRange() : ((DateRange)value).ToDateTimeRange();
 
             return base.ConvertTo(context, culture, value, destinationType);
         }
