@@ -39,8 +39,8 @@ namespace ixdeMex.Framework.WPF.Converters
                 // applied with the binding culture.
                 return string.Format(culture, formatString, value);
             }
-            // With no format string the value is passed to ToString, so a null value throws here.
-            return value.ToString();
+            // With no format string the value is passed to ToString, so a null value gives null.
+            return value?.ToString();
         }
 
         #region "Helper Methods"
