@@ -62,7 +62,17 @@ namespace ixdeMex.Framework.WPF.Converters
 					// convert the value from a string representation, proceed with
 					// the conversion.
 					if (( typeConverter != null ) && ( typeConverter.CanConvertFrom( paramType )))
-                        parameter = typeConverter.ConvertFrom( parameter );
+					{
+						try
+						{
+							parameter = typeConverter.ConvertFrom( parameter );
+						}
+						catch (Exception)
+						{
+							// The parameter cannot be read as the value's type, so the two are unequal.
+							return true;
+						}
+					}
 				}
 
                 // If no converter can take the parameter, an int value against a string parameter
