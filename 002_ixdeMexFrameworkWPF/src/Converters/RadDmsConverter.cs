@@ -93,7 +93,7 @@ namespace ixdeMex.Framework.WPF.Converters
 				flag = true;
 				Sexi = Math.Abs(Sexi);
 			}
-			string text = Strings.Format(Sexi, "0.0000");
+			string text = Sexi.ToString("0.0000", CultureInfo.InvariantCulture);
 			int startIndex = Strings.InStr(text, ".", CompareMethod.Text);
 			double num = Math.Floor(Sexi);
 			int num2 = Conversions.ToInteger(text.Substring(startIndex, 2));
@@ -153,11 +153,17 @@ namespace ixdeMex.Framework.WPF.Converters
 			}
 			else
 			{
+				double sign = 1.0;
+				if (FormattedDMS.StartsWith("-", StringComparison.Ordinal))
+				{
+					sign = -1.0;
+					FormattedDMS = FormattedDMS.Substring(1);
+				}
 				string[] array = FormattedDMS.Split(new char[]
 				{
 					'-'
 				});
-				result = RadDmsConverter.DMStoRAD((double)Conversions.ToInteger(array[0]) + (double)Conversions.ToInteger(array[1]) / 100.0 + (double)Conversions.ToInteger(array[2]) / 10000.0);
+				result = RadDmsConverter.DMStoRAD(sign * ((double)Conversions.ToInteger(array[0]) + (double)Conversions.ToInteger(array[1]) / 100.0 + (double)Conversions.ToInteger(array[2]) / 10000.0));
 			}
 			return result;
 		}
@@ -173,14 +179,14 @@ namespace ixdeMex.Framework.WPF.Converters
 		/// </summary>
 		public static double DMStoDD(double dms)
 		{
-			string text = Strings.Format(dms, "0.000000000000");
+			string text = Math.Abs(dms).ToString("0.000000000000", CultureInfo.InvariantCulture);
 			int startIndex = Strings.InStr(text, ".", CompareMethod.Text);
 			double num = Conversion.Val(text.Substring(0, startIndex - 1));
 			double num2 = Conversion.Val(text.Substring(startIndex, 2));
 			string text2 = text.Substring(startIndex + 2);
 			text2 = text2.Substring(0, 2) + "." + text2.Substring(2);
 			double num3 = Conversion.Val(text2);
-			return num + num2 / 60.0 + num3 / 3600.0;
+			return Math.Sign(dms) * (num + num2 / 60.0 + num3 / 3600.0);
 		}
 	}
 }
