@@ -13,7 +13,7 @@ namespace ixdeMex.Framework.WPF.Converters
 	{
 		public override bool CanConvertFrom(ITypeDescriptorContext context, Type sourceType)
 		{
-			return sourceType == typeof(ixdeMex.Framework.Core.Data.Thickness);
+			return sourceType == typeof(Thickness);
 		}
 
 		public override bool CanConvertTo(ITypeDescriptorContext context, Type destinationType)
@@ -23,8 +23,8 @@ namespace ixdeMex.Framework.WPF.Converters
 
 		public override object ConvertFrom(ITypeDescriptorContext context, CultureInfo culture, object value)
 		{
-			// Casts to the WPF Thickness even though CanConvertFrom only accepts the framework
-			// type, so a framework Thickness passed here throws an InvalidCastException.
+			// Casts to the WPF Thickness, the only type CanConvertFrom accepts, and produces the
+			// framework Thickness this converter is registered for.
 			Thickness thickness = (Thickness)value;
 			return new ixdeMex.Framework.Core.Data.Thickness(thickness.Left, thickness.Top, thickness.Right, thickness.Bottom);
 		}
