@@ -54,8 +54,12 @@ namespace ixdeMex.Framework.WPF.Events
             if ( src != null )
             {
                 // One handler per name; registering a name again replaces its handler.
+                bool isNewName = !this._PropertyNameToHandlerMap.ContainsKey( propertyName );
                 this._PropertyNameToHandlerMap[propertyName] = handler;
-                PropertyChangedEventManager.AddListener( src, this, propertyName );
+                if ( isNewName )
+                {
+                    PropertyChangedEventManager.AddListener( src, this, propertyName );
+                }
             }
 
             // Returns this so registrations can be chained.
