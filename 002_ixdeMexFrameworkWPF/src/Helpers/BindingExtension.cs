@@ -36,7 +36,12 @@ namespace ixdeMex.Framework.WPF.Helpers
             // "{0:N2}" with 3.14159 gives "3.14", so the result is then a string.
             if(!string.IsNullOrEmpty(target.StringFormat))
             {
-                return string.Format(target.StringFormat, _Evaluator.Content);
+                var format = target.StringFormat;
+                if (format.IndexOf('{') < 0)
+                {
+                    format = "{0:" + format + "}";
+                }
+                return string.Format(format, _Evaluator.Content);
             }
             return _Evaluator.Content;
         }
