@@ -5,7 +5,7 @@ using System.Windows.Interactivity;
 namespace ixdeMex.Framework.WPF.Interactivity
 {
     /// <summary>
-    /// Runs OnLoaded every time the element loads and OnUnloaded only once, when it first unloads
+    /// Runs OnLoaded every time the element loads and OnUnloaded once per load, when it unloads
     /// or detaches.
     /// </summary>
     public class BehaviorBase<T> : Behavior<T>
@@ -55,6 +55,12 @@ namespace ixdeMex.Framework.WPF.Interactivity
 
         private void AssociatedObjectLoaded(object sender, RoutedEventArgs e)
         {
+            if (_IsCleanedUp)
+            {
+                _IsCleanedUp = false;
+                AssociatedObject.Unloaded += AssociatedObjectUnloaded;
+            }
+
             OnLoaded();
         }
 
@@ -68,8 +74,8 @@ namespace ixdeMex.Framework.WPF.Interactivity
             // This guard makes an unload followed by a detach clean up only once.
             if (!_IsCleanedUp)
             {
-                // Loaded stays subscribed after an unload, but because Unloaded is removed here, a
-                // later reload calls OnLoaded while OnUnloaded is never called again.
+                // Loaded stays subscribed after an unload, and a later reload subscribes Unloaded
+                // again so that OnUnloaded runs for that load too.
                 AssociatedObject.Unloaded -= AssociatedObjectUnloaded;
                 _IsCleanedUp = true;
                 UnloadedDisposables.Clear();
