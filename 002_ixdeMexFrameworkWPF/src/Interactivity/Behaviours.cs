@@ -183,7 +183,7 @@ namespace ixdeMex.Framework.WPF.Interactivity
         }
 
         public static readonly DependencyProperty IsMultiselectProperty =
-            DependencyProperty.Register("IsMultiselect", typeof(bool), typeof(SelectFileAction), new FrameworkPropertyMetadata(null));
+            DependencyProperty.Register("IsMultiselect", typeof(bool), typeof(SelectFileAction), new FrameworkPropertyMetadata(false));
         public bool IsMultiselect
         {
             get { return (bool)GetValue(IsMultiselectProperty); }
