@@ -72,6 +72,7 @@ namespace ixdeMex.Framework.WPF.Interactivity
         protected override void OnAttached()
         {
             base.OnAttached();
+            RegenerateColumns();
         }
 
         protected override void OnDetaching()
