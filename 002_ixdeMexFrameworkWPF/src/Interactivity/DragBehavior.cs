@@ -352,7 +352,14 @@ namespace ixdeMex.Framework.WPF.Interactivity
             // lives outside the element.
             var currentPosition = DragWindow.GetMouseScreenPosition(_Transform);
 
-            if (IsEnabled && IsDragGesture(currentPosition))
+            // The button was released where the element did not see it, so the start point is
+            // stale and a drag needs a new mouse-down.
+            if (e.LeftButton != MouseButtonState.Pressed)
+            {
+                _InitialMousePosition = null;
+            }
+
+            if (IsEnabled && e.LeftButton == MouseButtonState.Pressed && IsDragGesture(currentPosition))
             {
                 e.Handled = true;
 
