@@ -195,7 +195,7 @@ namespace ixdeMex.Framework.WPF.Interactivity
                 // existing items, so existing items are reordered too.
                 int oldIndex = (_NewItemInfo == null) ? ItemsControlHelper.IndexFromItem(this.AssociatedObject, data) : _NewItemInfo.CurrentIndex;
 
-                if (newIndex >= 0 && newIndex != oldIndex)
+                if (newIndex >= 0 && oldIndex >= 0 && newIndex != oldIndex && (_NewItemInfo == null || _NewItemInfo.Item != null))
                 {
                     CollectionItemManager.MoveItem(oldIndex, newIndex);
                     if (_NewItemInfo != null)
