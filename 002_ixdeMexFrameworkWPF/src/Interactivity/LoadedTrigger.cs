@@ -70,6 +70,12 @@ namespace ixdeMex.Framework.WPF.Interactivity
         /// <param name="e">The <see cref="RoutedEventArgs" /> instance containing the event data.</param>
         private void AssociatedObjectLoaded(object sender, RoutedEventArgs e)
         {
+            if (_IsCleanedUp)
+            {
+                _IsCleanedUp = false;
+                AssociatedObject.Unloaded += new RoutedEventHandler(AssociatedObjectUnloaded);
+            }
+
             OnLoaded();
         }
 
