@@ -79,12 +79,13 @@ namespace ixdeMex.Framework.WPF.Interactivity
                 var task = _Tasks.Dequeue();
                 try
                 {
-                    // A failure in CreateBitmapImage is caught here and never reaches the caller,
-                    // so the returned Task stays pending forever.
+                    // A failure in CreateBitmapImage is caught here and passed on to the caller
+                    // through the returned Task.
                     await task.ProcessAsync();
                 }
-                catch
+                catch (Exception ex)
                 {
+                    task.Complete.TrySetException(ex);
                 }
                 _ExecutingCount -= 1;
                 // Pulls the next queued request into the slot that just freed up.
