@@ -94,6 +94,7 @@ namespace ixdeMex.Framework.WPF.Interactivity
         private static void OnTargetObjectChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
         {
             ((ViewportItemBehavior)d).UpdateTargetProperty();
+            ((ViewportItemBehavior)d).UpdateInternalBinding();
         }
 
         private static void OnTargetPropertyNameChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
@@ -107,8 +108,8 @@ namespace ixdeMex.Framework.WPF.Interactivity
         }
 
         /// <summary>
-        /// The binding is rebuilt only when SourceObject changes, but it checks TargetObject. If
-        /// the target is set after the source, no binding exists until the source is set again.
+        /// The binding is rebuilt when SourceObject or TargetObject changes, and it is cleared
+        /// while no TargetObject is set.
         /// </summary>
         private void UpdateInternalBinding()
         {
