@@ -32,7 +32,12 @@ namespace ixdeMex.Framework.WPF.Media
                 GC.WaitForPendingFinalizers();
                 GC.Collect();
 
-                return ToBitmapSource(target, width, height);
+                var RetryBitmap = new RenderTargetBitmap(width, height, 96d, 96d, PixelFormats.Pbgra32);
+
+                RetryBitmap.Render(target);
+                RetryBitmap.Freeze();
+
+                return RetryBitmap;
             }
         }
     }
