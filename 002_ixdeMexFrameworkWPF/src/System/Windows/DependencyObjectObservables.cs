@@ -47,7 +47,7 @@ namespace System.Windows
 
             // The current value is read when each subscriber subscribes, not when this method
             // runs.
-            return obsPropertyChanged.StartWith(func(source));
+            return Observable.Defer(() => obsPropertyChanged.StartWith(func(source)));
         }
 
         private static DependencyProperty GetDependencyProperty(Type type, string propertyName)
