@@ -96,14 +96,16 @@ namespace ixdeMex.Launcher.Desktop
                 string innerMassage = GetInnerMessage(request);
                 throw new Exception(massage, new Exception(innerMassage));
             }
-            catch (CALVIZOGeneralException)
+            catch (CALVIZOGeneralException e)
             {
+                ex = e;
             }
-            catch (Exception)
+            catch (Exception e)
             {
+                ex = e;
             }
 
-            // Configuration, data and server-reported exceptions are thrown from here. Otherwise
+            // Caught and server-reported exceptions are thrown from here. Otherwise
             // default(TResponse) is returned, which is null for reference types.
             if (ex != null) throw ex;
             return default(TResponse);
