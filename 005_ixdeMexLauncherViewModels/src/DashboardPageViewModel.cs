@@ -155,6 +155,7 @@ namespace ixdeMex.Launcher.ViewModels
 
         private async Task SaveDashboardNameAsync(DashboardSummaryViewModel dashboard)
         {
+            string previousName = null;
             try
             {
                 // A blank name is never saved. The edit reverts to the stored model name.
@@ -166,11 +167,18 @@ namespace ixdeMex.Launcher.ViewModels
 
                 // Copies the edited name into the model before saving, so the stored model and the
                 // view model agree.
+                previousName = dashboard.Model.Name;
                 dashboard.Model.Name = dashboard.Name;
                 await _DashboardService.SaveDashboardAsync(dashboard.Model, true);
             }
             catch (Exception)
             {
+                // The save failed, so the model and the edit go back to the stored name.
+                if (previousName != null)
+                {
+                    dashboard.Model.Name = previousName;
+                    dashboard.Name = previousName;
+                }
             }
         }
 
