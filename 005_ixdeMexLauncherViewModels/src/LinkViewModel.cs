@@ -25,6 +25,11 @@ namespace ixdeMex.Launcher.ViewModels
         private void Launch()
         {
             // Url can be null when the attribute was absent in the file.
+            if (string.IsNullOrEmpty(this.Url))
+            {
+                return;
+            }
+
             System.Diagnostics.Process.Start(this.Url);
         }
     }
