@@ -98,10 +98,11 @@ namespace ixdeMex.Launcher.ViewModels
             doc.Load(xmlPath);
             var node = doc.DocumentElement.SelectSingleNode("/Links");
 
-            // Every child of the root element becomes a link; a missing Name or Url attribute
+            // Every element child of the root element becomes a link; a missing Name or Url attribute
             // yields null for that value.
             foreach (XmlNode n in doc.DocumentElement.ChildNodes)
             {
+                if (n.NodeType != XmlNodeType.Element) continue;
                 var name = n.Attributes["Name"]?.InnerText;
                 var url = n.Attributes["Url"]?.InnerText;
                 var vm = new LinkViewModel(name, url);
