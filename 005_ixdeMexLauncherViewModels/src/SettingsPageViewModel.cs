@@ -22,6 +22,7 @@ namespace ixdeMex.Launcher.ViewModels
     {
         private readonly IVersionService _VersionService;
         private readonly ISchedulerProvider _SchedulerProvider;
+        private readonly SerialDisposable _VersionsBinding = new SerialDisposable();
 
         public ObservableCollectionExtended<CachedVersionViewModel> Versions { get; private set; } = new ObservableCollectionExtended<CachedVersionViewModel>();
 
@@ -31,6 +32,7 @@ namespace ixdeMex.Launcher.ViewModels
             _SchedulerProvider = schedulerProvider ?? throw new ArgumentNullException(nameof(schedulerProvider));
 
             LoadVersionsCommand = this.CreateCommand(LoadVersionsAsync).DisposeWith(this);
+            _VersionsBinding.DisposeWith(this);
 
             Title = Labels.Settings;
         }
@@ -52,14 +54,14 @@ namespace ixdeMex.Launcher.ViewModels
 
             // Each source item is wrapped as a row view model; changes are marshalled to the main
             // thread before Bind touches Versions, which the UI is bound to.
-            list
+            _VersionsBinding.Disposable = null;
+            _VersionsBinding.Disposable = list
                 .Connect()
                 .Transform(x => new CachedVersionViewModel(x))
                 .ObserveOn(_SchedulerProvider.MainThread)
                 .Bind(Versions)
                 .Finally(() => Versions.Clear())
-                .Subscribe()
-                .DisposeWith(this);
+                .Subscribe();
         }
     }
 }
