@@ -75,6 +75,10 @@ namespace ixdeMex.Launcher.Desktop.Tests
                 Assert.Equal(new[] { "Tilt sensors", "Sensors in alarm" }, summaries.Summaries.Select(x => x.Name));
 
                 Assert.ThrowsAny<Exception>(() => proxy.GetResponse(new GetLauncherSmartSearchResultsCountRequest(999, "Sensors")));
+
+                // A lost connection is reported, not answered with null.
+                proxy.Disconnect();
+                Assert.ThrowsAny<Exception>(() => proxy.GetResponse(new GetLauncherSmartSearchSummariesRequest(1)));
             }
             finally { proxy.Disconnect(); }
         }

@@ -29,6 +29,7 @@ namespace ixdeMex.Launcher.ViewModels.Tests
         {
             File.WriteAllText(Path.Combine(_folder, "Links.xml"),
                 "<Links>" +
+                "<!-- servers -->" +
                 "<Link Name=\"Main Server\" Url=\"http://127.0.0.1/main\" />" +
                 "<Link Name=\"Manual\" Url=\"http://127.0.0.1/manual\" />" +
                 "<Link Url=\"http://127.0.0.1/nameless\" />" +
@@ -48,6 +49,9 @@ namespace ixdeMex.Launcher.ViewModels.Tests
 
             links.LinksSearch = "";
             await Wait.Until(() => links.Links.Count == 3);
+
+            // A link without an address opens nothing.
+            new LinkViewModel("No address", null).LaunchCommand.Execute(null);
         }
 
         [Fact]
