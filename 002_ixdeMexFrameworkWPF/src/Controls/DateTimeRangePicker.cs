@@ -361,7 +361,8 @@ namespace ixdeMex.Framework.WPF.Controls
 
         protected override void OnCanExecuteApply(CanExecuteRoutedEventArgs e)
         {
-            e.CanExecute = _InputStartDate.HasValue && _InputEndDate.HasValue;
+            e.CanExecute = _InputStartDate.HasValue && _InputEndDate.HasValue
+                && DateTime.Compare(_InputStartDate.Value, _InputEndDate.Value) <= 0;
         }
 
         protected virtual void OnCanExecuteClear(CanExecuteRoutedEventArgs e)

@@ -185,7 +185,11 @@ namespace ixdeMex.Framework.WPF.Controls
                // Sets above 1000 points are scaled on a worker thread; the snapshot array keeps it
                // off the live collection.
                var largeData = points.Count > 1000;
-               if (largeData) return await Task.Run(() => GetScaledValues(points.ToArray(), context, cancelToken), cancelToken).ConfigureAwait(true);
+               if (largeData)
+               {
+                  var snapshot = points.ToArray();
+                  return await Task.Run(() => GetScaledValues(snapshot, context, cancelToken), cancelToken).ConfigureAwait(true);
+               }
                else return GetScaledValues(points, context, cancelToken);
             }
             catch (TaskCanceledException) { }

@@ -161,13 +161,15 @@ namespace ixdeMex.Framework.WPF.Controls
 			// only a redraw is requested.
 			if (currentPoints != null && context.IsValid)
 			{
-				_ScaledDataPoints = await GetScaledValuesAsync(currentPoints, context, cancelToken);
+				var scaledDataPoints = await GetScaledValuesAsync(currentPoints, context, cancelToken);
 				// If a newer call cancelled this one, it must not redraw or dispose, because that
 				// call now owns the refresh.
 				if (cancelToken.IsCancellationRequested)
 				{
 					return;
 				}
+
+				_ScaledDataPoints = scaledDataPoints;
 			}
 			InvalidateVisual();
 			disposable.Dispose();
@@ -181,7 +183,8 @@ namespace ixdeMex.Framework.WPF.Controls
 			{
 				try
 				{
-					return await Task.Run(() => GetScaledValues(points.ToArray(), context, cancelToken), cancelToken);
+					var snapshot = points.ToArray();
+					return await Task.Run(() => GetScaledValues(snapshot, context, cancelToken), cancelToken);
 				}
 				catch (TaskCanceledException)
 				{

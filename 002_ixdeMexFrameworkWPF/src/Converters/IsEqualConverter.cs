@@ -60,8 +60,7 @@ namespace ixdeMex.Framework.WPF.Converters
 				var paramType = parameter.GetType();
 
                 // A parameter of the wrong type is converted through the value type's
-                // TypeConverter; ConvertFrom throws for text it cannot parse, such as "abc" for an
-                // int.
+                // TypeConverter; text it cannot parse, such as "abc" for an int, is unequal.
                 if (!ReferenceEquals(valueType, paramType))
 				{
 					// First, obtain a type converter object
@@ -72,7 +71,16 @@ namespace ixdeMex.Framework.WPF.Converters
 					// convert the value from a string representation, proceed with
 					// the conversion.
 					if ((typeConverter != null) && (typeConverter.CanConvertFrom(paramType)))
-                        parameter = typeConverter.ConvertFrom(parameter);
+					{
+						try
+						{
+							parameter = typeConverter.ConvertFrom(parameter);
+						}
+						catch (Exception)
+						{
+							return false;
+						}
+					}
 				}
 
                 // Equals uses the value's own equality, so boxed numbers compare by value but
