@@ -52,7 +52,7 @@ namespace ixdeMex.Framework.WPF.Controls
 
         protected override void ResetSelectionOverride()
         {
-            ChartView.Selection = null;
+            if (ChartView != null) ChartView.Selection = null;
         }
     }
 }
