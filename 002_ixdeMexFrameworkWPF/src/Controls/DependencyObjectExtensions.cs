@@ -48,10 +48,10 @@ namespace ixdeMex.Framework.WPF.Controls
         public static IObservable<TValue> WhenPropertyValueChanged<TSource, TValue>(TSource target, Expression<Func<TSource, TValue>> propertyExpression) where TSource : DependencyObject
         {
             string propertyName = PropertyHelper.ExtractPropertyName(propertyExpression, false);
-            // The starting value is read once, when this method runs, not per subscription; a late
-            // subscriber first receives this possibly stale value.
-            TValue value = propertyExpression.Compile()(target);
-            return Observable.Create<TValue>(x =>
+            // The starting value is read per subscription, so a late subscriber first receives the
+            // value the property has then.
+            var getter = propertyExpression.Compile();
+            var changes = Observable.Create<TValue>(x =>
                 {
                     // Each subscription gets its own notifier, so disposing one subscription
                     // leaves the others receiving changes.
@@ -71,7 +71,8 @@ namespace ixdeMex.Framework.WPF.Controls
                         notifier.ValueChanged -= HandleValueChanged;
                     });
                     return new CompositeDisposable(notifier, unsubscriber);
-                }).StartWith(value);
+                });
+            return Observable.Defer(() => changes.StartWith(getter(target)));
         }
 
         public static bool HasDefaultValue(DependencyObject d, DependencyProperty dp)

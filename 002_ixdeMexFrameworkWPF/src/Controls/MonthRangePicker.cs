@@ -305,7 +305,10 @@ namespace ixdeMex.Framework.WPF.Controls
             _MouseDownCalendarButton = source == null ? null : TreeHelper.FindParent<MonthCalendarButton>(source, false, null);
 
             if (_MouseDownCalendarButton != null)
+            {
+                Mouse.Capture(this, CaptureMode.SubTree);
                 e.Handled = true;
+            }
 
             base.OnMouseDown(e);
         }
@@ -360,6 +363,7 @@ namespace ixdeMex.Framework.WPF.Controls
             // This is cleared on every mouse-up, even one outside any button, so a later move with
             // no button pressed never extends a selection.
             _MouseDownCalendarButton = null;
+            ReleaseMouseCapture();
             base.OnMouseUp(e);
         }
 

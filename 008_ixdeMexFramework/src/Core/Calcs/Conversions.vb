@@ -43,7 +43,8 @@ Namespace Core.Calcs
         Public Shared Function DMStoDD(ByVal dms As Double) As Double
             ' Twelve fixed decimals in invariant culture guarantee a '.' separator and enough
             ' digits for the fixed-position slices below; 14.452 gives "14.452000000000".
-            Dim inputStr As String = String.Format(CultureInfo.InvariantCulture, "{0:0.000000000000}", dms)
+            ' A negative value is read from its magnitude and the sign applied to the result.
+            Dim inputStr As String = String.Format(CultureInfo.InvariantCulture, "{0:0.000000000000}", Math.Abs(dms))
             ' InStr is 1-based, so dot - 1 is the length of the degree digits and Substring(dot,
             ' ...) starts right after the '.'.
             Dim dot As Integer = InStr(inputStr, ".")
@@ -59,7 +60,7 @@ Namespace Core.Calcs
             Dim Seconds As Double = Val(StrSeconds)
 
             Dim AsFloat As Double = StrDegrees + (StrMinutes / 60) + (Seconds / 3600)
-            Return AsFloat
+            Return Math.Sign(dms) * AsFloat
 
         End Function
 
@@ -184,7 +185,7 @@ Namespace Core.Calcs
                 Next
             End If
 
-            Dim str As String = Format(roundedDD, zerostring)
+            Dim str As String = roundedDD.ToString(zerostring, CultureInfo.InvariantCulture)
             Dim dot As Integer = InStr(str, ".")
             'Seconds whole number.
             Dim ssecs As String = Math.Floor(roundedDD).ToString & "-" & Mid(str, (dot + 1), 2) & "-" & Mid(str, (dot + 3), 2)
@@ -288,11 +289,14 @@ Namespace Core.Calcs
                 Return 0
             End If
 
+            ' A leading '-' is the sign, taken off before the split and applied to the whole value.
+            Dim Sign As Integer = If(FormattedDMS.StartsWith("-"), -1, 1)
+            If Sign < 0 Then FormattedDMS = FormattedDMS.Substring(1)
             ' Chr(45) is '-'; fewer than three parts makes the indexing below throw.
             Dim DMSsplit() As String = FormattedDMS.Split(Chr(45))
             ' Rebuilds the packed value, 14 + 45 / 100 + 20 / 10000 = 14.452, then converts it
             ' through DMStoRAD.
-            Dim RAD As Double = Conversions.DMStoRAD(CType(DMSsplit(0), Integer) + (CType(DMSsplit(1), Integer) / 100) + (CType(DMSsplit(2), Integer) / 10000))
+            Dim RAD As Double = Conversions.DMStoRAD(Sign * (CType(DMSsplit(0), Integer) + (CType(DMSsplit(1), Integer) / 100) + (CType(DMSsplit(2), Integer) / 10000)))
             Return RAD
         End Function
 
@@ -307,7 +311,7 @@ Namespace Core.Calcs
                 sexi = Math.Abs(sexi)
             End If
             ' Four decimals keep whole seconds only; Format rounds away finer digits.
-            Dim FormattedSexi As String = Format(sexi, "0.0000")
+            Dim FormattedSexi As String = sexi.ToString("0.0000", CultureInfo.InvariantCulture)
 
             Dim DotLoc As Integer = InStr(FormattedSexi, ".")
             Dim Degrees As Double = Math.Floor(sexi)
@@ -349,7 +353,7 @@ Namespace Core.Calcs
                 Neg = True
                 Sexi = Math.Abs(Sexi)
             End If
-            Dim FormattedSexi As String = Format(Sexi, "0.0000")
+            Dim FormattedSexi As String = Sexi.ToString("0.0000", CultureInfo.InvariantCulture)
             Dim DotLoc As Integer = InStr(FormattedSexi, ".")
             Dim Degrees As Double = Math.Floor(Sexi)
             Dim Minutes As Integer = CType(FormattedSexi.Substring(DotLoc, 2), Integer)
@@ -386,7 +390,7 @@ Namespace Core.Calcs
                 Sexi = Math.Abs(Sexi)
             End If
 
-            Dim FormattedSexi As String = Format(Sexi, "0.0000")
+            Dim FormattedSexi As String = Sexi.ToString("0.0000", CultureInfo.InvariantCulture)
             Dim dot As Integer = InStr(FormattedSexi, ".")
             Dim Degree As Double = Math.Floor(Sexi)
             Dim Minute As Integer = CType(FormattedSexi.Substring(dot, 2), Integer)
@@ -423,7 +427,7 @@ Namespace Core.Calcs
                 Neg = True
                 Sexi = Math.Abs(Sexi)
             End If
-            Dim FormattedSexi As String = Format(Sexi, "0.0000")
+            Dim FormattedSexi As String = Sexi.ToString("0.0000", CultureInfo.InvariantCulture)
             Dim DotLoc As Integer = InStr(FormattedSexi, ".")
             Dim Degrees As Double = Math.Floor(Sexi)
             Dim Minutes As Integer = CType(FormattedSexi.Substring(DotLoc, 2), Integer)
