@@ -10,11 +10,11 @@ Public Class ServerServiceTests
   Implements IDisposable
 
   Private ReadOnly _Folder As New TempFolder
-  Private ReadOnly _Factory As SQLegacyLiteSettingsSessionFactory
+  Private ReadOnly _Factory As SQLiteLegacySettingsSessionFactory
   Private ReadOnly _Service As ServerService
 
   Public Sub New()
-    _Factory = New SQLegacyLiteSettingsSessionFactory(_Folder.File("GeoExplorer.db"))
+    _Factory = New SQLiteLegacySettingsSessionFactory(_Folder.File("GeoExplorer.db"))
     _Service = New ServerService(_Factory)
   End Sub
 
@@ -103,7 +103,7 @@ Public Class ServerServiceTests
     End Using
 
     ' The next start updates the schema of the old database; the old row gets the default value.
-    Dim reopenedFactory As New SQLegacyLiteSettingsSessionFactory(_Folder.File("GeoExplorer.db"))
+    Dim reopenedFactory As New SQLiteLegacySettingsSessionFactory(_Folder.File("GeoExplorer.db"))
 
     Assert.Equal(CredentialsAuthenticationMode.Credentials, (Await New ServerService(reopenedFactory).GetServerAsync(server.ID)).Authentication)
     Using session = reopenedFactory.Create

@@ -9,7 +9,7 @@ Public Class StorageServicesTests
   <Fact>
   Public Async Function AddVersion_MovesTheDownload_AndTheVersionAndItsExecutableAreFound() As Task
     Using folder As New TempFolder
-      Dim versions As New VersionService(New SQLegacyLiteSettingsSessionFactory(folder.File("GeoExplorer.db")), folder.Path)
+      Dim versions As New VersionService(New SQLiteLegacySettingsSessionFactory(folder.File("GeoExplorer.db")), folder.Path)
       Dim temp = versions.GetTempPath()
       File.WriteAllText(Path.Combine(temp, "GeoExplorer.exe"), "placeholder")
       ' A folder without its row does not count as a version.
@@ -45,7 +45,7 @@ Public Class StorageServicesTests
   <Fact>
   Public Sub SessionService_Create_WritesASessionRow()
     Using folder As New TempFolder
-      Dim factory As New SQLegacyLiteSettingsSessionFactory(folder.File("GeoExplorer.db"))
+      Dim factory As New SQLiteLegacySettingsSessionFactory(folder.File("GeoExplorer.db"))
       Dim sessions As New SessionService(factory)
 
       sessions.Create(New Session With {.ServerID = 3, .Version = "6.7.40.22242", .Username = "user", .PasswordHash = "hash",

@@ -44,7 +44,7 @@ namespace ixdeMex.Launcher.ViewModels.Tests
 
         public TempDatabase()
         {
-            Servers = new ServerService(new SQLegacyLiteSettingsSessionFactory(Path.Combine(_folder, "GeoExplorer.db")));
+            Servers = new ServerService(new SQLiteLegacySettingsSessionFactory(Path.Combine(_folder, "GeoExplorer.db")));
         }
 
         public ServerService Servers { get; }

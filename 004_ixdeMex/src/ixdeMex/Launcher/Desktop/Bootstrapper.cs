@@ -162,7 +162,7 @@ namespace ixdeMex.Launcher.Desktop
             // factory together with the folder path.
             string legacySettingsPath = Path.Combine(folder, _Config.SettingsDatabaseName);
 
-            _Container.RegisterInstance<ILegacySettingsSessionFactory>(new SQLegacyLiteSettingsSessionFactory(legacySettingsPath));
+            _Container.RegisterInstance<ILegacySettingsSessionFactory>(new SQLiteLegacySettingsSessionFactory(legacySettingsPath));
             _Container.RegisterInstance<ISettingsSessionFactory>(new SQLiteSettingsSessionFactory(settingsPath));
             _Container.RegisterInstance<IFileCacheSessionFactory>(new SQLiteFileCacheSessionFactory(cachePath));
             // ContainerControlledLifetimeManager gives one shared instance per container.

@@ -2,7 +2,7 @@ Imports System.IO
 Imports NHibernate
 
 Namespace ixdeMex.Launcher.Services
-Public Class SQLegacyLiteSettingsSessionFactory
+Public Class SQLiteLegacySettingsSessionFactory
     Implements ILegacySettingsSessionFactory
 
     Private ReadOnly _SessionFactory As ISessionFactory
