@@ -54,9 +54,9 @@ namespace ixdeMex.Framework.WPF.Controls
                             // Horizontal axes read X against the panel width and others read Y
                             // against the height; for example on a 200-high panel, Y 50 is passed
                             // as position 50 of 200.
-                            var height = x.IsHorizontal() ? Panel.ActualWidth : Panel.ActualHeight;
-                            var point = x.IsHorizontal() ? screenPoint.X : screenPoint.Y;
-                            var value = x.GetValueForViewportPosition(height, point);
+                            var viewportSize = x.IsHorizontal() ? Panel.ActualWidth : Panel.ActualHeight;
+                            var viewportPosition = x.IsHorizontal() ? screenPoint.X : screenPoint.Y;
+                            var value = x.GetValueForViewportPosition(viewportSize, viewportPosition);
 
                             return new AxisValue(x, value);
                         })

@@ -23,45 +23,45 @@ namespace ixdeMex.Framework.WPF.Controls {
       if (cornerRadius.BottomRight < double.Epsilon)
         cornerRadius.BottomRight = 0.0;
       // Half of each border thickness. A negative thickness becomes 0.
-      double num1 = thickness.Left * 0.5;
-      if (num1 < double.Epsilon)
-        num1 = 0.0;
-      double num2 = thickness.Top * 0.5;
-      if (num2 < double.Epsilon)
-        num2 = 0.0;
-      double num3 = thickness.Right * 0.5;
-      if (num3 < double.Epsilon)
-        num3 = 0.0;
-      double num4 = thickness.Bottom * 0.5;
-      if (num4 < double.Epsilon)
-        num4 = 0.0;
+      double halfLeft = thickness.Left * 0.5;
+      if (halfLeft < double.Epsilon)
+        halfLeft = 0.0;
+      double halfTop = thickness.Top * 0.5;
+      if (halfTop < double.Epsilon)
+        halfTop = 0.0;
+      double halfRight = thickness.Right * 0.5;
+      if (halfRight < double.Epsilon)
+        halfRight = 0.0;
+      double halfBottom = thickness.Bottom * 0.5;
+      if (halfBottom < double.Epsilon)
+        halfBottom = 0.0;
       // One bounding rect per corner, clockwise from top-left. Each size is the radius minus half
       // a thickness, never below 0.
-      Rect rect1 = new Rect(baseRect.Location.X, baseRect.Location.Y, Math.Max(0.0, cornerRadius.TopLeft - num1), Math.Max(0.0, cornerRadius.TopLeft - num3));
-      Rect rect2 = new Rect(baseRect.Location.X + baseRect.Width - cornerRadius.TopRight + num3, baseRect.Location.Y, Math.Max(0.0, cornerRadius.TopRight - num3), Math.Max(0.0, cornerRadius.TopRight - num2));
-      Rect rect3 = new Rect(baseRect.Location.X + baseRect.Width - cornerRadius.BottomRight + num3, baseRect.Location.Y + baseRect.Height - cornerRadius.BottomRight + num4, Math.Max(0.0, cornerRadius.BottomRight - num3), Math.Max(0.0, cornerRadius.BottomRight - num4));
-      Rect rect4 = new Rect(baseRect.Location.X, baseRect.Location.Y + baseRect.Height - cornerRadius.BottomLeft + num4, Math.Max(0.0, cornerRadius.BottomLeft - num1), Math.Max(0.0, cornerRadius.BottomLeft - num4));
+      Rect rect1 = new Rect(baseRect.Location.X, baseRect.Location.Y, Math.Max(0.0, cornerRadius.TopLeft - halfLeft), Math.Max(0.0, cornerRadius.TopLeft - halfRight));
+      Rect rect2 = new Rect(baseRect.Location.X + baseRect.Width - cornerRadius.TopRight + halfRight, baseRect.Location.Y, Math.Max(0.0, cornerRadius.TopRight - halfRight), Math.Max(0.0, cornerRadius.TopRight - halfTop));
+      Rect rect3 = new Rect(baseRect.Location.X + baseRect.Width - cornerRadius.BottomRight + halfRight, baseRect.Location.Y + baseRect.Height - cornerRadius.BottomRight + halfBottom, Math.Max(0.0, cornerRadius.BottomRight - halfRight), Math.Max(0.0, cornerRadius.BottomRight - halfBottom));
+      Rect rect4 = new Rect(baseRect.Location.X, baseRect.Location.Y + baseRect.Height - cornerRadius.BottomLeft + halfBottom, Math.Max(0.0, cornerRadius.BottomLeft - halfLeft), Math.Max(0.0, cornerRadius.BottomLeft - halfBottom));
       // When neighbouring corners overlap, the side is split between them in proportion to their
       // sizes. Example: widths 30 and 10 on a 20-wide rect become 15 and 5.
       if (rect1.Right > rect2.Left) {
-        double num5 = rect1.Width / (rect1.Width + rect2.Width) * baseRect.Width;
-        rect1 = new Rect(rect1.Location.X, rect1.Location.Y, num5, rect1.Height);
-        rect2 = new Rect(baseRect.Left + num5, rect2.Location.Y, Math.Max(0.0, baseRect.Width - num5), rect2.Height);
+        double splitSize = rect1.Width / (rect1.Width + rect2.Width) * baseRect.Width;
+        rect1 = new Rect(rect1.Location.X, rect1.Location.Y, splitSize, rect1.Height);
+        rect2 = new Rect(baseRect.Left + splitSize, rect2.Location.Y, Math.Max(0.0, baseRect.Width - splitSize), rect2.Height);
       }
       if (rect2.Bottom > rect3.Top) {
-        double num5 = rect2.Height / (rect2.Height + rect3.Height) * baseRect.Height;
-        rect2 = new Rect(rect2.Location.X, rect2.Location.Y, rect2.Width, num5);
-        rect3 = new Rect(rect3.Location.X, baseRect.Top + num5, rect3.Width, Math.Max(0.0, baseRect.Height - num5));
+        double splitSize = rect2.Height / (rect2.Height + rect3.Height) * baseRect.Height;
+        rect2 = new Rect(rect2.Location.X, rect2.Location.Y, rect2.Width, splitSize);
+        rect3 = new Rect(rect3.Location.X, baseRect.Top + splitSize, rect3.Width, Math.Max(0.0, baseRect.Height - splitSize));
       }
       if (rect3.Left < rect4.Right) {
-        double num5 = rect4.Width / (rect4.Width + rect3.Width) * baseRect.Width;
-        rect4 = new Rect(rect4.Location.X, rect4.Location.Y, num5, rect4.Height);
-        rect3 = new Rect(baseRect.Left + num5, rect3.Location.Y, Math.Max(0.0, baseRect.Width - num5), rect3.Height);
+        double splitSize = rect4.Width / (rect4.Width + rect3.Width) * baseRect.Width;
+        rect4 = new Rect(rect4.Location.X, rect4.Location.Y, splitSize, rect4.Height);
+        rect3 = new Rect(baseRect.Left + splitSize, rect3.Location.Y, Math.Max(0.0, baseRect.Width - splitSize), rect3.Height);
       }
       if (rect4.Top < rect1.Bottom) {
-        double num5 = rect1.Height / (rect1.Height + rect4.Height) * baseRect.Height;
-        rect1 = new Rect(rect1.Location.X, rect1.Location.Y, rect1.Width, num5);
-        rect4 = new Rect(rect4.Location.X, baseRect.Top + num5, rect4.Width, Math.Max(0.0, baseRect.Height - num5));
+        double splitSize = rect1.Height / (rect1.Height + rect4.Height) * baseRect.Height;
+        rect1 = new Rect(rect1.Location.X, rect1.Location.Y, rect1.Width, splitSize);
+        rect4 = new Rect(rect4.Location.X, baseRect.Top + splitSize, rect4.Width, Math.Max(0.0, baseRect.Height - splitSize));
       }
       // The path starts at the bottom of the top-left arc and runs clockwise. Each ArcTo crosses
       // one corner rect diagonally and each LineTo draws one straight side.
@@ -76,7 +76,7 @@ namespace ixdeMex.Framework.WPF.Controls {
         geometryContext.LineTo(rect4.BottomRight, true, true);
         geometryContext.ArcTo(rect4.TopLeft, rect4.Size, 0.0, false, SweepDirection.Clockwise, true, true);
       }
-      return (Geometry) streamGeometry;
+      return streamGeometry;
     }
 
     /// <summary>
@@ -84,20 +84,20 @@ namespace ixdeMex.Framework.WPF.Controls {
     /// Example: size 10x4 and point offset (4,1) give 16/25 + 1/4 = 0.89, so the point is inside.
     /// </summary>
     public static bool InCircle(Point circleCenter, Size circleSize, Point hitTestPoint) {
-      double num1 = circleSize.Width / 2.0;
-      double num2 = circleSize.Height / 2.0;
-      double num3 = circleCenter.X - num1;
-      double num4 = circleCenter.X + num1;
-      double num5 = circleCenter.Y - num2;
-      double num6 = circleCenter.Y + num2;
-      double num7 = (num4 - num3) / 2.0;
-      double num8 = (num6 - num5) / 2.0;
-      double num9 = hitTestPoint.X - (num3 + num4) / 2.0;
-      double num10 = hitTestPoint.Y - (num5 + num6) / 2.0;
-      double num11 = num7 * num7;
-      double num12 = num8 * num8;
+      double halfWidth = circleSize.Width / 2.0;
+      double halfHeight = circleSize.Height / 2.0;
+      double left = circleCenter.X - halfWidth;
+      double right = circleCenter.X + halfWidth;
+      double top = circleCenter.Y - halfHeight;
+      double bottom = circleCenter.Y + halfHeight;
+      double radiusX = (right - left) / 2.0;
+      double radiusY = (bottom - top) / 2.0;
+      double offsetX = hitTestPoint.X - (left + right) / 2.0;
+      double offsetY = hitTestPoint.Y - (top + bottom) / 2.0;
+      double radiusXSquared = radiusX * radiusX;
+      double radiusYSquared = radiusY * radiusY;
       // A zero width or height makes a term infinite or NaN, so the result is then false.
-      return num9 * num9 / num11 + num10 * num10 / num12 <= 1.0;
+      return offsetX * offsetX / radiusXSquared + offsetY * offsetY / radiusYSquared <= 1.0;
     }
 
     /// <summary>

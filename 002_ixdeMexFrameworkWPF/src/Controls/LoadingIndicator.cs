@@ -74,13 +74,13 @@ namespace ixdeMex.Framework.WPF.Controls
         {
             switch (true)
             {
-                case var @case when ReferenceEquals(e.Property, ForegroundProperty):
-                case var case1 when ReferenceEquals(e.Property, BorderThicknessProperty):
-                case var case2 when ReferenceEquals(e.Property, BorderBrushProperty):
-                case var case3 when ReferenceEquals(e.Property, BackgroundProperty):
-                case var case4 when ReferenceEquals(e.Property, WidthProperty):
-                case var case5 when ReferenceEquals(e.Property, HeightProperty):
-                case var case6 when ReferenceEquals(e.Property, VisibilityProperty):
+                case var _ when ReferenceEquals(e.Property, ForegroundProperty):
+                case var _ when ReferenceEquals(e.Property, BorderThicknessProperty):
+                case var _ when ReferenceEquals(e.Property, BorderBrushProperty):
+                case var _ when ReferenceEquals(e.Property, BackgroundProperty):
+                case var _ when ReferenceEquals(e.Property, WidthProperty):
+                case var _ when ReferenceEquals(e.Property, HeightProperty):
+                case var _ when ReferenceEquals(e.Property, VisibilityProperty):
                     {
                         return true;
                     }

@@ -155,9 +155,7 @@ namespace ixdeMex.Framework.WPF.Controls
     private static void OnIsDraggingChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
     {
       TileViewItem tileViewItem = (TileViewItem) d;
-      int num = Conversions.ToBoolean(e.OldValue) ? 1 : 0;
-      int num1 = Conversions.ToBoolean(e.NewValue) ? 1 : 0;
-      tileViewItem.OnIsDraggingChanged(num != 0, num1 != 0);
+      tileViewItem.OnIsDraggingChanged(Conversions.ToBoolean(e.OldValue), Conversions.ToBoolean(e.NewValue));
     }
     /// <summary>
     /// Tells the panel and every other child tile, so siblings can react through IsSiblingDragging
@@ -458,11 +456,11 @@ namespace ixdeMex.Framework.WPF.Controls
     /// </summary>
     private bool IsDragGesture(Point initialPosition, Point currentPosition)
     {
-      bool num1 = Math.Abs(currentPosition.X - initialPosition.X) > SystemParameters.MinimumHorizontalDragDistance;
-      bool num2 = Math.Abs(currentPosition.Y - initialPosition.Y) > SystemParameters.MinimumVerticalDragDistance;
-      if (num1)
+      bool movedX = Math.Abs(currentPosition.X - initialPosition.X) > SystemParameters.MinimumHorizontalDragDistance;
+      bool movedY = Math.Abs(currentPosition.Y - initialPosition.Y) > SystemParameters.MinimumVerticalDragDistance;
+      if (movedX)
         return true;
-      return num2;
+      return movedY;
     }
     /// <summary>
     /// Returns true when there is no scroll viewer. Otherwise it returns true when any part of the

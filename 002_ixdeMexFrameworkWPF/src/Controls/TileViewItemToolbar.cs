@@ -121,7 +121,7 @@ namespace ixdeMex.Framework.WPF.Controls
             _Container = GetTemplateChild("container") as FrameworkElement;
             // A change in the container's size can change which corner fits, so the position is
             // recomputed.
-            _Container.SizeChanged += (a0, a1) => UpdatePosition();
+            _Container.SizeChanged += (s, e) => UpdatePosition();
         }
 
         private void OnLoaded(object sender, RoutedEventArgs e)

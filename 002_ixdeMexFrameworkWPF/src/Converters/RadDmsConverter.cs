@@ -50,35 +50,35 @@ namespace ixdeMex.Framework.WPF.Converters
 		/// </summary>
 		public static double DDtoDMS(double DD)
 		{
-			int num = 1;
+			int sign = 1;
 			if (DD < 0.0)
 			{
-				num = -1;
+				sign = -1;
 				DD = Math.Abs(DD);
 			}
-			double num2 = Math.Floor(DD);
-			double num3 = DD - num2;
-			double num4 = Math.Floor(num3 * 60.0);
-			double num5 = (num3 - num4 / 60.0) * 3600.0;
+			double degrees = Math.Floor(DD);
+			double fraction = DD - degrees;
+			double minutes = Math.Floor(fraction * 60.0);
+			double seconds = (fraction - minutes / 60.0) * 3600.0;
 			// Rounding absorbs floating error so that, for example, 59.9999999 seconds carries
 			// into the next minute.
-			num5 = Math.Round(num5, 8);
-			if (num5 >= 60.0)
+			seconds = Math.Round(seconds, 8);
+			if (seconds >= 60.0)
 			{
-				num5 -= 60.0;
-				num4 += 1.0;
+				seconds -= 60.0;
+				minutes += 1.0;
 			}
-			if (num4 >= 60.0)
+			if (minutes >= 60.0)
 			{
-				num4 -= 60.0;
-				num2 += 1.0;
+				minutes -= 60.0;
+				degrees += 1.0;
 			}
 			// Wraps a full circle only once; inputs of 720 degrees or more stay above 360.
-			if (num2 >= 360.0)
+			if (degrees >= 360.0)
 			{
-				num2 -= 360.0;
+				degrees -= 360.0;
 			}
-			return (double)num * (num2 + num4 / 100.0 + num5 / 10000.0);
+			return (double)sign * (degrees + minutes / 100.0 + seconds / 10000.0);
 		}
 
 		/// <summary>
@@ -87,44 +87,44 @@ namespace ixdeMex.Framework.WPF.Converters
 		/// </summary>
 		public static string SexiToFormatedDMS(double Sexi)
 		{
-			bool flag = false;
+			bool isNegative = false;
 			if (Sexi < 0.0)
 			{
-				flag = true;
+				isNegative = true;
 				Sexi = Math.Abs(Sexi);
 			}
 			string text = Sexi.ToString("0.0000", CultureInfo.InvariantCulture);
 			int startIndex = Strings.InStr(text, ".", CompareMethod.Text);
-			double num = Math.Floor(Sexi);
-			int num2 = Conversions.ToInteger(text.Substring(startIndex, 2));
-			int num3 = Conversions.ToInteger(text.Substring(startIndex + 2, 2));
-			if (num3 >= 60)
+			double degrees = Math.Floor(Sexi);
+			int minutes = Conversions.ToInteger(text.Substring(startIndex, 2));
+			int seconds = Conversions.ToInteger(text.Substring(startIndex + 2, 2));
+			if (seconds >= 60)
 			{
-				num3 -= 60;
-				num2++;
+				seconds -= 60;
+				minutes++;
 			}
-			if (num2 >= 60)
+			if (minutes >= 60)
 			{
-				num2 -= 60;
-				num += 1.0;
+				minutes -= 60;
+				degrees += 1.0;
 			}
-			if (num >= 360.0)
+			if (degrees >= 360.0)
 			{
-				num -= 360.0;
+				degrees -= 360.0;
 			}
-			string text2 = "";
-			if (flag)
+			string sign = "";
+			if (isNegative)
 			{
-				text2 = "-";
+				sign = "-";
 			}
 			return string.Concat(new string[]
 			{
-				text2,
-				num.ToString(),
+				sign,
+				degrees.ToString(),
 				"º ",
-				Strings.Format(num2, "00"),
+				Strings.Format(minutes, "00"),
 				"' ",
-				Strings.Format(num3, "00"),
+				Strings.Format(seconds, "00"),
 				"\""
 			});
 		}
@@ -181,12 +181,12 @@ namespace ixdeMex.Framework.WPF.Converters
 		{
 			string text = Math.Abs(dms).ToString("0.000000000000", CultureInfo.InvariantCulture);
 			int startIndex = Strings.InStr(text, ".", CompareMethod.Text);
-			double num = Conversion.Val(text.Substring(0, startIndex - 1));
-			double num2 = Conversion.Val(text.Substring(startIndex, 2));
-			string text2 = text.Substring(startIndex + 2);
-			text2 = text2.Substring(0, 2) + "." + text2.Substring(2);
-			double num3 = Conversion.Val(text2);
-			return Math.Sign(dms) * (num + num2 / 60.0 + num3 / 3600.0);
+			double degrees = Conversion.Val(text.Substring(0, startIndex - 1));
+			double minutes = Conversion.Val(text.Substring(startIndex, 2));
+			string secondsText = text.Substring(startIndex + 2);
+			secondsText = secondsText.Substring(0, 2) + "." + secondsText.Substring(2);
+			double seconds = Conversion.Val(secondsText);
+			return Math.Sign(dms) * (degrees + minutes / 60.0 + seconds / 3600.0);
 		}
 	}
 }

@@ -72,12 +72,12 @@ Public Class UDPServer : Implements ixdeMex.Framework.CommsV2.IConnection
 
     Public ReadOnly Property SerializedSettings As String Implements IConnection.SerializedSettings
         Get
-            Dim tmpcmp As New UDPServerSettings
+            Dim settings As New UDPServerSettings
 
-            tmpcmp.ListenPort = Me.ListenPort
+            settings.ListenPort = Me.ListenPort
 
             ' Only ListenPort is serialized; delimiters and the search are not saved.
-            Return tmpcmp.Serialize
+            Return settings.Serialize
         End Get
     End Property
 
@@ -331,9 +331,9 @@ Public Class UDPServerSettings
     End Sub
 
     Public Sub New(ByVal XMLSerializedObject As String)
-        Dim tmpcmp As UDPServerSettings = XMLSerialization.LoadFromXMLString(Of UDPServerSettings)(XMLSerializedObject)
+        Dim settings As UDPServerSettings = XMLSerialization.LoadFromXMLString(Of UDPServerSettings)(XMLSerializedObject)
 
-        Me.ListenPort = tmpcmp.ListenPort
+        Me.ListenPort = settings.ListenPort
     End Sub
 
 End Class
