@@ -84,10 +84,10 @@ Public Class NavigationTests
         Dim router As New NavigationRouter()
         Dim page As New SettingsPage()
 
-        Await router.RouteAsync(page, {CObj("alpha")})
+        Await router.RouteAsync(page, {"alpha"})
         Assert.Equal("name alpha", page.Received)
 
-        Await router.RouteAsync(page, {CObj(7)})
+        Await router.RouteAsync(page, {7})
         Assert.Equal("id 7", page.Received)
 
         Await router.RouteAsync(page, New Object() {})
@@ -96,7 +96,7 @@ Public Class NavigationTests
 
     <Fact>
     Public Async Function RouteAsync_WithAParameterNoPageTakesThrows() As Task
-        Await Assert.ThrowsAsync(Of NavigationException)(Function() New NavigationRouter().RouteAsync(New SettingsPage(), {CObj(2.5)}))
+        Await Assert.ThrowsAsync(Of NavigationException)(Function() New NavigationRouter().RouteAsync(New SettingsPage(), {2.5}))
     End Function
 
     <Fact>
@@ -123,7 +123,7 @@ Public Class NavigationTests
         Dim page As New SettingsPage() With {.FailWith = New InvalidOperationException("no server")}
         Dim router As New LoadableNavigationRouter(New NavigationRouter())
 
-        Await Assert.ThrowsAsync(Of InvalidOperationException)(Function() router.RouteAsync(page, {CObj("x")}))
+        Await Assert.ThrowsAsync(Of InvalidOperationException)(Function() router.RouteAsync(page, {"x"}))
 
         Assert.False(page.IsLoaded)
         Assert.False(page.IsLoading)

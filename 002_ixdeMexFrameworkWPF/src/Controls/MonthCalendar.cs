@@ -136,7 +136,7 @@ namespace ixdeMex.Framework.WPF.Controls
             if (SelectionMode == SelectionMode.Single)
             {
                 MonthCalendarButton button = e.OriginalSource as MonthCalendarButton;
-                if ((object)button != null)
+                if (button != null)
                     SelectedMonthRange = new MonthRange(DisplayYear, button.Month);
             }
         }
@@ -156,7 +156,7 @@ namespace ixdeMex.Framework.WPF.Controls
                 // The hit element may be content inside the button, so the search walks up to the
                 // enclosing MonthCalendarButton.
                 MonthCalendarButton button = source == null ? null : TreeHelper.FindParent<MonthCalendarButton>(source);
-                if ((object)button != null)
+                if (button != null)
                 {
                     _IsDragOperation = true;
                     Mouse.Capture(this, CaptureMode.SubTree);
@@ -174,7 +174,7 @@ namespace ixdeMex.Framework.WPF.Controls
             if (_IsDragOperation)
             {
                 MonthCalendarButton button = TreeHelper.FindParent<MonthCalendarButton>(e.OriginalSource as DependencyObject);
-                if ((object)button != null)
+                if (button != null)
                 {
                     SelectedMonthRange = SelectedMonthRange.Combine(DisplayYear, button.Month);
                 }

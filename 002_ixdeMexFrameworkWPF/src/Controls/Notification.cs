@@ -37,25 +37,25 @@ namespace ixdeMex.Framework.WPF.Controls
       Notification.CloseCommand = new RoutedCommand("Close", typeof (Notification));
       // Binds two-way by default, so a close that clears Message also writes null back to a bound
       // source.
-      Notification.MessageProperty = DependencyProperty.Register(nameof (Message), typeof (NotificationMessage), typeof (Notification), (PropertyMetadata) new FrameworkPropertyMetadata((object) null, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, new PropertyChangedCallback((d, e) => ((Notification) d).OnMessageChanged((NotificationMessage) e.OldValue, (NotificationMessage) e.NewValue))));
+      Notification.MessageProperty = DependencyProperty.Register(nameof (Message), typeof (NotificationMessage), typeof (Notification), new FrameworkPropertyMetadata(null, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, new PropertyChangedCallback((d, e) => ((Notification) d).OnMessageChanged((NotificationMessage) e.OldValue, (NotificationMessage) e.NewValue))));
       // Read-only properties derived from Message. The keys are protected so that only this class
       // and its subclasses can set them.
-      Notification.HasMessagePropertyKey = DependencyProperty.RegisterReadOnly("HasMessage", typeof (bool), typeof (Notification), (PropertyMetadata) new FrameworkPropertyMetadata((object) false));
+      Notification.HasMessagePropertyKey = DependencyProperty.RegisterReadOnly("HasMessage", typeof (bool), typeof (Notification), new FrameworkPropertyMetadata(false));
       Notification.HasMessageProperty = Notification.HasMessagePropertyKey.DependencyProperty;
-      Notification.MessageContentPropertyKey = DependencyProperty.RegisterReadOnly("MessageContent", typeof (string), typeof (Notification), (PropertyMetadata) new FrameworkPropertyMetadata((PropertyChangedCallback) null));
+      Notification.MessageContentPropertyKey = DependencyProperty.RegisterReadOnly("MessageContent", typeof (string), typeof (Notification), new FrameworkPropertyMetadata((PropertyChangedCallback) null));
       Notification.MessageContentProperty = Notification.MessageContentPropertyKey.DependencyProperty;
       // Success is the default type and also the type used once the message is cleared.
-      Notification.MessageTypePropertyKey = DependencyProperty.RegisterReadOnly(nameof (MessageType), typeof (NotificationMessageType), typeof (Notification), (PropertyMetadata) new FrameworkPropertyMetadata((object) NotificationMessageType.Success));
+      Notification.MessageTypePropertyKey = DependencyProperty.RegisterReadOnly(nameof (MessageType), typeof (NotificationMessageType), typeof (Notification), new FrameworkPropertyMetadata(NotificationMessageType.Success));
       Notification.MessageTypeProperty = Notification.MessageTypePropertyKey.DependencyProperty;
-      Notification.MessageDetailsPropertyKey = DependencyProperty.RegisterReadOnly(nameof (MessageDetails), typeof (string), typeof (Notification), (PropertyMetadata) new FrameworkPropertyMetadata((PropertyChangedCallback) null));
+      Notification.MessageDetailsPropertyKey = DependencyProperty.RegisterReadOnly(nameof (MessageDetails), typeof (string), typeof (Notification), new FrameworkPropertyMetadata((PropertyChangedCallback) null));
       Notification.MessageDetailsProperty = Notification.MessageDetailsPropertyKey.DependencyProperty;
-      Notification.ShowCopyButtonProperty = DependencyProperty.Register(nameof (ShowCopyButton), typeof (bool), typeof (Notification), (PropertyMetadata) new FrameworkPropertyMetadata((object) true));
-      Notification.ShowCloseButtonProperty = DependencyProperty.Register(nameof (ShowCloseButton), typeof (bool), typeof (Notification), (PropertyMetadata) new FrameworkPropertyMetadata((object) true));
-      Notification.CornerRadiusProperty = DependencyProperty.Register(nameof (CornerRadius), typeof (CornerRadius), typeof (Notification), (PropertyMetadata) new FrameworkPropertyMetadata((object) new CornerRadius(0.0)));
-      Notification.CommandProperty = DependencyProperty.Register(nameof (Command), typeof (ICommand), typeof (Notification), (PropertyMetadata) new FrameworkPropertyMetadata((PropertyChangedCallback) null));
-      Notification.CommandParameterProperty = DependencyProperty.Register(nameof (CommandParameter), typeof (object), typeof (Notification), (PropertyMetadata) new FrameworkPropertyMetadata((PropertyChangedCallback) null));
+      Notification.ShowCopyButtonProperty = DependencyProperty.Register(nameof (ShowCopyButton), typeof (bool), typeof (Notification), new FrameworkPropertyMetadata(true));
+      Notification.ShowCloseButtonProperty = DependencyProperty.Register(nameof (ShowCloseButton), typeof (bool), typeof (Notification), new FrameworkPropertyMetadata(true));
+      Notification.CornerRadiusProperty = DependencyProperty.Register(nameof (CornerRadius), typeof (CornerRadius), typeof (Notification), new FrameworkPropertyMetadata(new CornerRadius(0.0)));
+      Notification.CommandProperty = DependencyProperty.Register(nameof (Command), typeof (ICommand), typeof (Notification), new FrameworkPropertyMetadata((PropertyChangedCallback) null));
+      Notification.CommandParameterProperty = DependencyProperty.Register(nameof (CommandParameter), typeof (object), typeof (Notification), new FrameworkPropertyMetadata((PropertyChangedCallback) null));
       // Picks the default style for this type from theme resources.
-      FrameworkElement.DefaultStyleKeyProperty.OverrideMetadata(typeof (Notification), (PropertyMetadata) new FrameworkPropertyMetadata((object) typeof (Notification)));
+      FrameworkElement.DefaultStyleKeyProperty.OverrideMetadata(typeof (Notification), new FrameworkPropertyMetadata(typeof (Notification)));
       // Class-level bindings give every instance the Close and Copy handlers without per-instance
       // bindings.
       CommandManager.RegisterClassCommandBinding(typeof (Notification), new CommandBinding((ICommand) Notification.CloseCommand, new ExecutedRoutedEventHandler((s, e) => ((Notification) s).OnExecutedClose(e)), new CanExecuteRoutedEventHandler((s, e) => ((Notification) s).OnCanExecuteClose(e))));
@@ -67,7 +67,7 @@ namespace ixdeMex.Framework.WPF.Controls
     public NotificationMessage Message
     {
       get => (NotificationMessage) this.GetValue(Notification.MessageProperty);
-      set => this.SetValue(Notification.MessageProperty, (object) value);
+      set => this.SetValue(Notification.MessageProperty, value);
     }
 
     private void OnMessageChanged(NotificationMessage oldValue, NotificationMessage newValue)
@@ -86,49 +86,49 @@ namespace ixdeMex.Framework.WPF.Controls
     public bool HasMessage
     {
       get => Conversions.ToBoolean(this.GetValue(Notification.HasMessageProperty));
-      protected set => this.SetValue(Notification.HasMessagePropertyKey, (object) value);
+      protected set => this.SetValue(Notification.HasMessagePropertyKey, value);
     }
 
     public string MessageContent
     {
       get => Conversions.ToString(this.GetValue(Notification.MessageContentProperty));
-      protected set => this.SetValue(Notification.MessageContentPropertyKey, (object) value);
+      protected set => this.SetValue(Notification.MessageContentPropertyKey, value);
     }
 
     public NotificationMessageType MessageType
     {
       get => (NotificationMessageType) this.GetValue(Notification.MessageTypeProperty);
-      protected set => this.SetValue(Notification.MessageTypePropertyKey, (object) value);
+      protected set => this.SetValue(Notification.MessageTypePropertyKey, value);
     }
 
     public string MessageDetails
     {
       get => Conversions.ToString(this.GetValue(Notification.MessageDetailsProperty));
-      protected set => this.SetValue(Notification.MessageDetailsPropertyKey, (object) value);
+      protected set => this.SetValue(Notification.MessageDetailsPropertyKey, value);
     }
 
     public bool ShowCopyButton
     {
       get => Conversions.ToBoolean(this.GetValue(Notification.ShowCopyButtonProperty));
-      set => this.SetValue(Notification.ShowCopyButtonProperty, (object) value);
+      set => this.SetValue(Notification.ShowCopyButtonProperty, value);
     }
 
     public bool ShowCloseButton
     {
       get => Conversions.ToBoolean(this.GetValue(Notification.ShowCloseButtonProperty));
-      set => this.SetValue(Notification.ShowCloseButtonProperty, (object) value);
+      set => this.SetValue(Notification.ShowCloseButtonProperty, value);
     }
 
     public CornerRadius CornerRadius
     {
       get => (CornerRadius) this.GetValue(Notification.CornerRadiusProperty);
-      set => this.SetValue(Notification.CornerRadiusProperty, (object) value);
+      set => this.SetValue(Notification.CornerRadiusProperty, value);
     }
 
     public ICommand Command
     {
       get => (ICommand) this.GetValue(Notification.CommandProperty);
-      set => this.SetValue(Notification.CommandProperty, (object) value);
+      set => this.SetValue(Notification.CommandProperty, value);
     }
 
     public object CommandParameter
@@ -146,11 +146,11 @@ namespace ixdeMex.Framework.WPF.Controls
 
     protected virtual void OnClick()
     {
-      RoutedEventArgs args = new RoutedEventArgs(Notification.ClickEvent, (object) this);
+      RoutedEventArgs args = new RoutedEventArgs(Notification.ClickEvent, this);
       this.RaiseEvent(args);
       // Click is raised first and Command runs afterwards, even when a Click handler marked the
       // event handled.
-      CommandHelper.ExecuteCommand((object) this, this.Command, RuntimeHelpers.GetObjectValue(this.CommandParameter));
+      CommandHelper.ExecuteCommand(this, this.Command, RuntimeHelpers.GetObjectValue(this.CommandParameter));
     }
 
     protected virtual void OnCanExecuteClose(CanExecuteRoutedEventArgs e) => e.CanExecute = this.HasMessage;
@@ -170,7 +170,7 @@ namespace ixdeMex.Framework.WPF.Controls
         // Details go on a second line, and Trim drops the trailing line break when there are no
         // details. Example: "Saved" with null details copies "Saved". Any clipboard failure, such
         // as another process holding the clipboard, is ignored.
-        Clipboard.SetText(string.Format("{0}{1}{2}", (object) this.MessageContent, (object) "\r\n", (object) this.MessageDetails).Trim());
+        Clipboard.SetText(string.Format("{0}{1}{2}", this.MessageContent, "\r\n", this.MessageDetails).Trim());
       }
       catch (Exception)
       {

@@ -50,28 +50,28 @@ namespace ixdeMex.Framework.WPF.Controls
     {
       // The default size is 4 by 4 cells. The change callback converts cells to pixels through the
       // panel, so the pixel size is applied once the tile is hosted in a TilePanel.
-      TileViewItem.GridWidthProperty = DependencyProperty.Register("GridWidth", typeof (int), typeof (TileViewItem), (PropertyMetadata) new FrameworkPropertyMetadata((object) 4, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, new PropertyChangedCallback((d, e) => ((TileViewItem) d).OnGridWidthChanged(Conversions.ToInteger(e.OldValue), Conversions.ToInteger(e.NewValue)))));
-      TileViewItem.GridHeightProperty = DependencyProperty.Register("GridHeight", typeof (int), typeof (TileViewItem), (PropertyMetadata) new FrameworkPropertyMetadata((object) 4, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, new PropertyChangedCallback((d, e) => ((TileViewItem) d).OnGridHeightChanged(Conversions.ToInteger(e.OldValue), Conversions.ToInteger(e.NewValue)))));
+      TileViewItem.GridWidthProperty = DependencyProperty.Register("GridWidth", typeof (int), typeof (TileViewItem), new FrameworkPropertyMetadata(4, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, new PropertyChangedCallback((d, e) => ((TileViewItem) d).OnGridWidthChanged(Conversions.ToInteger(e.OldValue), Conversions.ToInteger(e.NewValue)))));
+      TileViewItem.GridHeightProperty = DependencyProperty.Register("GridHeight", typeof (int), typeof (TileViewItem), new FrameworkPropertyMetadata(4, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, new PropertyChangedCallback((d, e) => ((TileViewItem) d).OnGridHeightChanged(Conversions.ToInteger(e.OldValue), Conversions.ToInteger(e.NewValue)))));
       // A grid position change only asks the parent to arrange again. The panel does the
       // placement, not this control.
-      TileViewItem.GridXProperty = DependencyProperty.Register("GridX", typeof (int), typeof (TileViewItem), (PropertyMetadata) new FrameworkPropertyMetadata((object) 0, FrameworkPropertyMetadataOptions.AffectsParentArrange | FrameworkPropertyMetadataOptions.BindsTwoWayByDefault));
-      TileViewItem.GridYProperty = DependencyProperty.Register("GridY", typeof (int), typeof (TileViewItem), (PropertyMetadata) new FrameworkPropertyMetadata((object) 0, FrameworkPropertyMetadataOptions.AffectsParentArrange | FrameworkPropertyMetadataOptions.BindsTwoWayByDefault));
+      TileViewItem.GridXProperty = DependencyProperty.Register("GridX", typeof (int), typeof (TileViewItem), new FrameworkPropertyMetadata(0, FrameworkPropertyMetadataOptions.AffectsParentArrange | FrameworkPropertyMetadataOptions.BindsTwoWayByDefault));
+      TileViewItem.GridYProperty = DependencyProperty.Register("GridY", typeof (int), typeof (TileViewItem), new FrameworkPropertyMetadata(0, FrameworkPropertyMetadataOptions.AffectsParentArrange | FrameworkPropertyMetadataOptions.BindsTwoWayByDefault));
       // Read-only to callers. It changes only through UpdateDrag and CancelDrag, and the callback
       // passes the state on to the panel and sibling tiles.
-      TileViewItem.IsDraggingPropertyKey = DependencyProperty.RegisterReadOnly(nameof (IsDragging), typeof (bool), typeof (TileViewItem), (PropertyMetadata) new FrameworkPropertyMetadata((object) false, new PropertyChangedCallback(TileViewItem.OnIsDraggingChanged)));
+      TileViewItem.IsDraggingPropertyKey = DependencyProperty.RegisterReadOnly(nameof (IsDragging), typeof (bool), typeof (TileViewItem), new FrameworkPropertyMetadata(false, new PropertyChangedCallback(TileViewItem.OnIsDraggingChanged)));
       TileViewItem.IsDraggingProperty = TileViewItem.IsDraggingPropertyKey.DependencyProperty;
-      TileViewItem.IsSiblingDraggingPropertyKey = DependencyProperty.RegisterReadOnly("IsSiblingDragging", typeof (bool), typeof (TileViewItem), (PropertyMetadata) new FrameworkPropertyMetadata((object) false));
+      TileViewItem.IsSiblingDraggingPropertyKey = DependencyProperty.RegisterReadOnly("IsSiblingDragging", typeof (bool), typeof (TileViewItem), new FrameworkPropertyMetadata(false));
       TileViewItem.IsSiblingDraggingProperty = TileViewItem.IsSiblingDraggingPropertyKey.DependencyProperty;
-      TileViewItem.CanDragProperty = DependencyProperty.Register(nameof (CanDrag), typeof (bool), typeof (TileViewItem), new PropertyMetadata((object) false));
-      TileViewItem.CanResizeProperty = DependencyProperty.Register(nameof (CanResize), typeof (bool), typeof (TileViewItem), new PropertyMetadata((object) false));
-      TileViewItem.IsResizingPropertyKey = DependencyProperty.RegisterReadOnly(nameof (IsResizing), typeof (bool), typeof (TileViewItem), (PropertyMetadata) new FrameworkPropertyMetadata((object) false, new PropertyChangedCallback((d, e) => ((TileViewItem) d).OnIsResizingChanged(Conversions.ToBoolean(e.OldValue), Conversions.ToBoolean(e.NewValue)))));
+      TileViewItem.CanDragProperty = DependencyProperty.Register(nameof (CanDrag), typeof (bool), typeof (TileViewItem), new PropertyMetadata(false));
+      TileViewItem.CanResizeProperty = DependencyProperty.Register(nameof (CanResize), typeof (bool), typeof (TileViewItem), new PropertyMetadata(false));
+      TileViewItem.IsResizingPropertyKey = DependencyProperty.RegisterReadOnly(nameof (IsResizing), typeof (bool), typeof (TileViewItem), new FrameworkPropertyMetadata(false, new PropertyChangedCallback((d, e) => ((TileViewItem) d).OnIsResizingChanged(Conversions.ToBoolean(e.OldValue), Conversions.ToBoolean(e.NewValue)))));
       TileViewItem.IsResizingProperty = TileViewItem.IsResizingPropertyKey.DependencyProperty;
-      TileViewItem.CanClickProperty = DependencyProperty.Register(nameof (CanClick), typeof (bool), typeof (TileViewItem), new PropertyMetadata((object) false));
-      TileViewItem.IsEditingProperty = DependencyProperty.Register("IsEditing", typeof (bool), typeof (TileViewItem), new PropertyMetadata((object) false));
+      TileViewItem.CanClickProperty = DependencyProperty.Register(nameof (CanClick), typeof (bool), typeof (TileViewItem), new PropertyMetadata(false));
+      TileViewItem.IsEditingProperty = DependencyProperty.Register("IsEditing", typeof (bool), typeof (TileViewItem), new PropertyMetadata(false));
       // An attached marker. Only a mouse-down whose original source carries it can start a drag,
       // so a template can limit dragging to a handle.
-      TileViewItem.IsDragTargetProperty = DependencyProperty.RegisterAttached("IsDragTarget", typeof (bool), typeof (TileViewItem), new PropertyMetadata((object) false));
-      FrameworkElement.DefaultStyleKeyProperty.OverrideMetadata(typeof (TileViewItem), (PropertyMetadata) new FrameworkPropertyMetadata((object) typeof (TileViewItem)));
+      TileViewItem.IsDragTargetProperty = DependencyProperty.RegisterAttached("IsDragTarget", typeof (bool), typeof (TileViewItem), new PropertyMetadata(false));
+      FrameworkElement.DefaultStyleKeyProperty.OverrideMetadata(typeof (TileViewItem), new FrameworkPropertyMetadata(typeof (TileViewItem)));
     }
     public TileViewItem()
     {
@@ -87,7 +87,7 @@ namespace ixdeMex.Framework.WPF.Controls
       set
       {
         int newValue = value;
-        this.SetValue(TileViewItem.GridWidthProperty, (object) newValue);
+        this.SetValue(TileViewItem.GridWidthProperty, newValue);
       }
     }
     /// <summary>
@@ -108,7 +108,7 @@ namespace ixdeMex.Framework.WPF.Controls
       set
       {
         int newValue = value;
-        this.SetValue(TileViewItem.GridHeightProperty, (object) newValue);
+        this.SetValue(TileViewItem.GridHeightProperty, newValue);
       }
     }
     private void OnGridHeightChanged(int oldValue, int newValue)
@@ -126,7 +126,7 @@ namespace ixdeMex.Framework.WPF.Controls
       set
       {
         int newValue = value;
-        this.SetValue(TileViewItem.GridXProperty, (object) newValue);
+        this.SetValue(TileViewItem.GridXProperty, newValue);
       }
     }
     public int GridY
@@ -138,7 +138,7 @@ namespace ixdeMex.Framework.WPF.Controls
       set
       {
         int newValue = value;
-        this.SetValue(TileViewItem.GridYProperty, (object) newValue);
+        this.SetValue(TileViewItem.GridYProperty, newValue);
       }
     }
     public bool IsDragging
@@ -149,7 +149,7 @@ namespace ixdeMex.Framework.WPF.Controls
       }
       private set
       {
-        this.SetValue(TileViewItem.IsDraggingPropertyKey, (object) value);
+        this.SetValue(TileViewItem.IsDraggingPropertyKey, value);
       }
     }
     private static void OnIsDraggingChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
@@ -181,7 +181,7 @@ namespace ixdeMex.Framework.WPF.Controls
       }
       private set
       {
-        this.SetValue(TileViewItem.IsSiblingDraggingPropertyKey, (object) value);
+        this.SetValue(TileViewItem.IsSiblingDraggingPropertyKey, value);
       }
     }
     public bool CanDrag
@@ -192,7 +192,7 @@ namespace ixdeMex.Framework.WPF.Controls
       }
       set
       {
-        this.SetValue(TileViewItem.CanDragProperty, (object) value);
+        this.SetValue(TileViewItem.CanDragProperty, value);
       }
     }
     public bool CanResize
@@ -203,7 +203,7 @@ namespace ixdeMex.Framework.WPF.Controls
       }
       set
       {
-        this.SetValue(TileViewItem.CanResizeProperty, (object) value);
+        this.SetValue(TileViewItem.CanResizeProperty, value);
       }
     }
     public bool IsResizing
@@ -214,7 +214,7 @@ namespace ixdeMex.Framework.WPF.Controls
       }
       private set
       {
-        this.SetValue(TileViewItem.IsResizingPropertyKey, (object) value);
+        this.SetValue(TileViewItem.IsResizingPropertyKey, value);
       }
     }
     protected virtual void OnIsResizingChanged(bool oldValue, bool newValue)
@@ -228,7 +228,7 @@ namespace ixdeMex.Framework.WPF.Controls
       }
       set
       {
-        this.SetValue(TileViewItem.CanClickProperty, (object) value);
+        this.SetValue(TileViewItem.CanClickProperty, value);
       }
     }
     public bool IsEditing
@@ -239,7 +239,7 @@ namespace ixdeMex.Framework.WPF.Controls
       }
       set
       {
-        this.SetValue(TileViewItem.IsEditingProperty, (object) value);
+        this.SetValue(TileViewItem.IsEditingProperty, value);
       }
     }
     public static bool GetIsDragTarget(DependencyObject target)
@@ -248,7 +248,7 @@ namespace ixdeMex.Framework.WPF.Controls
     }
     public static void SetIsDragTarget(DependencyObject target, bool value)
     {
-      target.SetValue(TileViewItem.IsDragTargetProperty, (object) value);
+      target.SetValue(TileViewItem.IsDragTargetProperty, value);
     }
     /// <summary>
     /// Selecting a tile also focuses it, unless CanClick is set. The flag stops the focus change
@@ -290,7 +290,7 @@ namespace ixdeMex.Framework.WPF.Controls
       if (this._IsUpdatingFocus)
         return;
       bool flag = this.IsFocused || this.IsKeyboardFocusWithin;
-      this.SetCurrentValue(ListBoxItem.IsSelectedProperty, (object) flag);
+      this.SetCurrentValue(ListBoxItem.IsSelectedProperty, flag);
     }
     /// <summary>
     /// This only records the start point in panel coordinates and captures the mouse. IsDragging

@@ -39,7 +39,7 @@ namespace ixdeMex.Framework.WPF.Controls
       set
       {
         ResizePosition newValue = value;
-        this.SetValue(TileViewItemResizeThumb.PositionProperty, (object) newValue);
+        this.SetValue(TileViewItemResizeThumb.PositionProperty, newValue);
       }
     }
     public TileViewItemResizeThumb()
@@ -48,8 +48,8 @@ namespace ixdeMex.Framework.WPF.Controls
     }
     static TileViewItemResizeThumb()
     {
-      TileViewItemResizeThumb.PositionProperty = DependencyProperty.Register(nameof (Position), typeof (ResizePosition), typeof (TileViewItemResizeThumb), (PropertyMetadata) new FrameworkPropertyMetadata((object) ResizePosition.TopLeft));
-      FrameworkElement.DefaultStyleKeyProperty.OverrideMetadata(typeof (TileViewItemResizeThumb), (PropertyMetadata) new FrameworkPropertyMetadata((object) typeof (TileViewItemResizeThumb)));
+      TileViewItemResizeThumb.PositionProperty = DependencyProperty.Register(nameof (Position), typeof (ResizePosition), typeof (TileViewItemResizeThumb), new FrameworkPropertyMetadata(ResizePosition.TopLeft));
+      FrameworkElement.DefaultStyleKeyProperty.OverrideMetadata(typeof (TileViewItemResizeThumb), new FrameworkPropertyMetadata(typeof (TileViewItemResizeThumb)));
     }
     /// <summary>
     /// Starts each resize with no offset and hands the shared transform to the owner. This replaces
