@@ -269,6 +269,7 @@ Namespace Charting
             Dim spacing = NiceNum(range / safeMax, True)
             Dim newMin = Math.Floor(min / spacing) * spacing
             Dim newMax = Math.Ceiling(max / spacing) * spacing
+            If newMax <= newMin Then newMax = newMin + spacing
 
             Dim extents As New AxisBounds(newMin, newMax, spacing)
             Return extents
