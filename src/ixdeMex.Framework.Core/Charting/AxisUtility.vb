@@ -112,6 +112,8 @@ Namespace Charting
                 stepMod = currentMax Mod stepSize
                 If stepMod > 0 Then
                     stepMod = stepSize - stepMod
+                ElseIf stepMod < 0 Then
+                    stepMod = -stepMod
                 End If
 
                 currentMax += stepMod
