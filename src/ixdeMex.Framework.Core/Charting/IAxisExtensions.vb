@@ -116,7 +116,7 @@ Namespace Charting
 
         <Extension()>
         Public Sub ZoomAtCenter(axis As IAxis, scale As Double)
-            axis.Zoom(axis.CurrentExtents.Min * scale, axis.CurrentExtents.Max * scale)
+            axis.ZoomAt(scale, (axis.CurrentExtents.Min + axis.CurrentExtents.Max) / 2)
         End Sub
 
         <Extension()>
