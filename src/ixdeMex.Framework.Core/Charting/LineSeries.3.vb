@@ -66,6 +66,12 @@ Partial Public Class LineSeries
             ' All offsets use the current first point. With XYAxes, first (1, 3) and point (4, 8)
             ' show as (3, 5).
             Dim firstValue = Points.First
+            If (e.Action = NotifyCollectionChangedAction.Add AndAlso e.NewStartingIndex = 0) OrElse
+               (e.Action = NotifyCollectionChangedAction.Remove AndAlso e.OldStartingIndex = 0) Then
+                ' The first point changed, so every displayed point is rebuilt from the new one.
+                Call (From point In Points Select GetRelativePoint(firstValue, point, RelativeMode)).PopulateCollection(_ActualPointsInternal)
+                Return
+            End If
             Select Case e.Action
                 Case NotifyCollectionChangedAction.Add
                     Dim newItems = e.NewItems.Cast(Of DataPoint)().Select(Function(x) GetRelativePoint(firstValue, x, RelativeMode))
