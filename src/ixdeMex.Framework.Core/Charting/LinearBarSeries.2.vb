@@ -91,20 +91,30 @@ Partial Public Class LinearBarSeries
             Dim firstValue = Points.First
             Select Case e.Action
                 Case NotifyCollectionChangedAction.Add
-                    Dim newItems = e.NewItems.Cast(Of DataPoint)().Select(Function(x) GetRelativePoint(firstValue, x, RelativeMode))
-                    Using _ActualPointsInternal.SuspendNotifications
-                        _ActualPointsInternal.InsertRange(newItems, e.NewStartingIndex)
-                    End Using
+                    If e.NewStartingIndex = 0 Then
+                        ' A new first point changes the offset, so every point is recomputed.
+                        Call (From point In Points Select GetRelativePoint(firstValue, point, RelativeMode)).PopulateCollection(_ActualPointsInternal)
+                    Else
+                        Dim newItems = e.NewItems.Cast(Of DataPoint)().Select(Function(x) GetRelativePoint(firstValue, x, RelativeMode))
+                        Using _ActualPointsInternal.SuspendNotifications
+                            _ActualPointsInternal.InsertRange(newItems, e.NewStartingIndex)
+                        End Using
+                    End If
                 Case NotifyCollectionChangedAction.Move
                     Throw New NotImplementedException("ToDo")
                 Case NotifyCollectionChangedAction.Remove
-                    Using _ActualPointsInternal.SuspendNotifications
-                        ' Removes from the highest index downward so that each removal leaves the
-                        ' indices still to be removed unchanged.
-                        For i = (e.OldStartingIndex + e.OldItems.Count - 1) To e.OldStartingIndex Step -1
-                            _ActualPointsInternal.RemoveAt(i)
-                        Next
-                    End Using
+                    If e.OldStartingIndex = 0 Then
+                        ' Removing the first point changes the offset, so every point is recomputed.
+                        Call (From point In Points Select GetRelativePoint(firstValue, point, RelativeMode)).PopulateCollection(_ActualPointsInternal)
+                    Else
+                        Using _ActualPointsInternal.SuspendNotifications
+                            ' Removes from the highest index downward so that each removal leaves the
+                            ' indices still to be removed unchanged.
+                            For i = (e.OldStartingIndex + e.OldItems.Count - 1) To e.OldStartingIndex Step -1
+                                _ActualPointsInternal.RemoveAt(i)
+                            Next
+                        End Using
+                    End If
                 Case NotifyCollectionChangedAction.Replace
                     Throw New NotImplementedException("ToDo")
                 Case NotifyCollectionChangedAction.Reset
