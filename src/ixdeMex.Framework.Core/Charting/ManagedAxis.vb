@@ -36,7 +36,7 @@ Public Class ManagedAxis
             If CalculatedIntervals.IsValid Then
                 'figure out a format 
                 Dim formatter = AxisUtility.GetFormatter(CalculatedIntervals.StepSize, Me.DecimalSeparator)
-                Return Function(x) x.ToString("F4")
+                Return Function(x) x.ToString(formatter)
             End If
 
             'default formatter
