@@ -111,11 +111,12 @@ Namespace Charting
         End Sub
 
         ''' <summary>
-        ''' Clear empties the data only. HasData, RadialRange, ValueRange and Gradient keep their
-        ''' last values.
+        ''' Clear empties the data and sets HasData to False. RadialRange, ValueRange and Gradient
+        ''' keep their last values.
         ''' </summary>
         Public Sub Clear()
             _dataInternal.Clear()
+            Me.HasData = False
         End Sub
 
 #End Region
