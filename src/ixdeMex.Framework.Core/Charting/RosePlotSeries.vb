@@ -234,7 +234,7 @@ Public Class RosePlotSeries
         End Using
 
         'Having fully populated the segments it is now possible to determine the radial range
-        Dim tmaxRadialPercent As Double = If(Segments.Count = 0, 0, Segments.Select(Function(x) x.Data.Count / Data.Count).Max)
+        Dim tmaxRadialPercent As Double = If(Segments.Count = 0 OrElse Data.Count = 0, 0, Segments.Select(Function(x) x.Data.Count / Data.Count).Max)
         ' The radial axis spans 0 to the largest share of all points found in one slice. With 25
         ' of 100 points in the busiest slice, it ends at 0.25.
         RadialRange = New DataRange(0, tmaxRadialPercent)
