@@ -12,7 +12,7 @@ Imports DynamicData.Binding
 
 Namespace Charting
     ''' <summary>
-    ''' Trend line drawn from another series' points. It is recalculated when Type changes, when the
+    ''' Trend line drawn from another series' points. It is recalculated when Type or Axis changes, when the
     ''' source collection changes, and when Period changes while the type uses a period. Results are
     ''' copied into Points on the given scheduler.
     ''' </summary>
@@ -53,11 +53,12 @@ Namespace Charting
             Else
                 collectionChanged = Observable.Empty(Of Unit)()
             End If
-            Dim recalculate = Observable.Merge(typeChanged.ToUnit(), collectionChanged)
+            Dim axisChanged = Me.WhenValueChanged(Function(x) x.Axis, False).ToUnit()
+            Dim recalculate = Observable.Merge(typeChanged.ToUnit(), collectionChanged, axisChanged)
             ' Period changes are ignored for types without a period (CumulativeAverage, Linear).
             Dim periodChanged = Me.WhenPropertyChanged(Function(x) x.Period, True).Where(Function(__) HasPeriod).ToUnit()
             Dim recalculateOrPeriodChanged = Observable.Merge(recalculate, periodChanged).StartWithUnit()
-            Dim reload = recalculateOrPeriodChanged.Select(Function(__) SourcePoints).SelectMany(AddressOf CalculatePointsAsync)
+            Dim reload = recalculateOrPeriodChanged.Select(Function(__) Observable.FromAsync(Function(ct) CalculatePointsAsync(SourcePoints, ct))).Switch()
             ' A result of Nothing (cancelled, or a linear fit of fewer than 2 points) is dropped,
             ' and the previous points stay in place.
             reload.Where(Function(x) x IsNot Nothing).ObserveOn(scheduler).Subscribe(Sub(x) x.PopulateCollection(DirectCast(Me._ActualPointsInternal, IObservableCollection(Of DataPoint))))
@@ -229,7 +230,8 @@ Namespace Charting
                 Case TrendLineType.WeightedAverage
                     averages = TrendCalculators.WMA(numbers, periodLength)
                 Case Else
-                    Throw New NotImplementedException("TrendLine type not supported")
+                    ' Type changed to a non-average type after this run started; a newer run replaces it.
+                    Return Nothing
             End Select
             Dim result As New List(Of DataPoint)()
             ' Each point is paired with the next average in order, so the average sequence must be
@@ -238,7 +240,7 @@ Namespace Charting
                 For Each pt In dataPoints
                     enumerator.MoveNext()
                     Dim avg = enumerator.Current
-                    Dim newPoint As DataPoint = If(Me.Axis = TrendLineAxis.XAxis, New DataPoint(avg, pt.Y, Nothing), New DataPoint(pt.X, avg, Nothing))
+                    Dim newPoint As DataPoint = If(trendAxis = TrendLineAxis.XAxis, New DataPoint(avg, pt.Y, Nothing), New DataPoint(pt.X, avg, Nothing))
                     If cancelToken.IsCancellationRequested Then Return Nothing
                     result.Add(newPoint)
                 Next
