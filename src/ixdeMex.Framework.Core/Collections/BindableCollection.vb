@@ -225,8 +225,11 @@ Namespace Collections
             For Each item As T In collection
                 ' Items.Remove drops only the first equal occurrence and does nothing if the item
                 ' is absent.
-                Items.Remove(item)
-                AfterRemoveItem(item)
+                If Items.Contains(item) Then
+                    BeforeRemoveItem(item)
+                    Items.Remove(item)
+                    AfterRemoveItem(item)
+                End If
             Next
             OnCollectionChanged(New NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Reset))
             Me.RaisePropertyChanged("Count")
