@@ -143,10 +143,15 @@ Public Class DerivedCollection(Of TSource, TValue)
 
                 If flag AndAlso Not flag2 Then
                     ' should be in but isn't.
-                    AddItems({sender}, sIndex)
+                    Dim value = _Selector.Invoke(item)
+                    Dim dIndex = PositionForNewItem(sIndex, value)
+                    _Map.Insert(dIndex, sIndex)
+                    _Items.Insert(dIndex, value)
                 ElseIf Not flag AndAlso flag2 Then
                     ' should not be in but is.
-                    RemoveItems({sender}, sIndex)
+                    Dim dIndex = _Map.GetIndexFromSourceIndex(sIndex)
+                    _Map.RemoveAt(dIndex)
+                    _Items.RemoveAt(dIndex)
                 End If
             Next
         End If
