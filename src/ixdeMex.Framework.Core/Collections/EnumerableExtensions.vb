@@ -295,6 +295,8 @@ Public Module EnumerableExtensions
 
 #Region " LINQ-LIKE "
 
+    Private ReadOnly _rand As New Random()
+
     ''' <summary>
     ''' Returns a random item in the <see cref="IList(Of T)"/>.
     ''' </summary>
@@ -302,10 +304,11 @@ Public Module EnumerableExtensions
     ''' <returns>The random item.</returns>
     <Runtime.CompilerServices.Extension> _
     Public Function GetRandom(Of T)(ByVal items As IList(Of T)) As T
-        Dim rand As New Random()
         ' Next(Count) returns 0 to Count - 1; on an empty list it returns 0 and the indexer
         ' throws.
-        Return items(rand.Next(items.Count))
+        SyncLock _rand
+            Return items(_rand.Next(items.Count))
+        End SyncLock
     End Function
 
 #End Region
@@ -623,7 +626,7 @@ Public Module EnumerableExtensions
     Public Function WhenItemPropertyChanged(Of T As INotifyPropertyChanged)(ByVal source As DynamicData.Binding.IObservableCollection(Of T), ByVal ParamArray propertyExpression As Expression(Of Func(Of T, Object))()) As IObservable(Of T)
         ' Each collection change rebuilds the item subscriptions from the current items. Switch
         ' drops the old ones, and each emission is the item whose property changed.
-        Return WhenCollectionChanged(source).Select(Function(__) (From x As T In source Select x.WhenAnyPropertyChanged(propertyExpression).Select(Function(___) x)).Merge()) _
+        Return WhenCollectionChanged(source, True).Select(Function(__) (From x As T In source Select x.WhenAnyPropertyChanged(propertyExpression).Select(Function(___) x)).Merge()) _
                                            .Switch()
     End Function
 
@@ -909,7 +912,7 @@ Public Module EnumerableExtensions
         ' four times.
         Dim propertyObs As IObservable(Of IEnumerable(Of T)) = source.WhenPropertyCollectionChanged.EnsureCollection
 
-        Return propertyObs.Merge(propertyObs.WhenItemPropertyChanged())
+        Return propertyObs.Merge(propertyObs.WhenItemPropertyChanged(propertyExpression))
     End Function
 
     ''' <summary>
