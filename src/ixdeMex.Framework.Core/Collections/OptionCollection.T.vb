@@ -181,7 +181,7 @@ Namespace Collections
           Return Object.Equals(_Source.SelectedValue, item)
         End Get
         Set(value As Boolean)
-          If Not Object.Equals(_Source.SelectedValue, value) OrElse _Source.SelectedItem Is Nothing Then
+          If value AndAlso (Not Object.Equals(_Source.SelectedValue, item) OrElse _Source.SelectedItem Is Nothing) Then
             _Source.SelectedValue = item
             ' "Item[]" is the name binding engines use to refresh every indexer binding on this
             ' object.
