@@ -25,7 +25,7 @@ Public Class ReadOnlyArray(Of T)
             ' The mask keeps the hash within 0..Int32.MaxValue, so the multiply never overflows a
             ' Long and the final narrowing fits. Example: length 2 with element hashes 5 and 7
             ' gives 2*397 Xor 5 = 799, then 799*397 Xor 7 = 317204.
-            hashCode = ((hashCode * 397) Xor elements(i).GetHashCode()) And &H7FFFFFFFL
+            hashCode = ((hashCode * 397) Xor EqualityComparer(Of T).Default.GetHashCode(elements(i))) And &H7FFFFFFFL
         Next
         _HashCode = hashCode.ToUncheckedInteger
     End Sub
@@ -47,6 +47,9 @@ Public Class ReadOnlyArray(Of T)
     End Function
 
     Public Overloads Function Equals(other As ReadOnlyArray(Of T)) As Boolean Implements IEquatable(Of ReadOnlyArray(Of T)).Equals
+        If other Is Nothing Then
+            Return False
+        End If
         ' Unequal cached hashes reject early, before any element is compared.
         If _HashCode <> other._HashCode Then
             Return False
