@@ -67,8 +67,8 @@ Public Class DMSValue
                 Dim minutes As Integer
                 Integer.TryParse(values(1), minutes)
                 Dim seconds As Double
-                ' Parsed with the current culture, so the decimal separator follows it.
-                Double.TryParse(values(2), seconds)
+                ' Parsed with the invariant culture, so the decimal separator is always '.'.
+                Double.TryParse(values(2), Global.System.Globalization.NumberStyles.Float Or Global.System.Globalization.NumberStyles.AllowThousands, Global.System.Globalization.CultureInfo.InvariantCulture, seconds)
                 ' Only upper bounds are checked. Degrees 0..359, minutes 0..59, seconds below 60.
                 If (degrees >= 360) OrElse (minutes >= 60) OrElse (seconds >= 60) Then
                     'if any one is invalid, possible illegal values
