@@ -76,12 +76,12 @@ Public Structure DateRange
     End Operator
 
     Public Function Contains(targetDate As Date) As Boolean
-        ' Both ends are inclusive and full times are compared. 23:59:59.5 on the end date is
-        ' outside.
+        ' Both ends are inclusive. The start compares full times, the end compares dates only, so
+        ' 23:59:59.5 on the end date is inside.
         If targetDate < StartDate Then
             Return False
         End If
-        If targetDate > EndDate Then
+        If targetDate.Date > EndDate.Date Then
             Return False
         End If
         Return True
