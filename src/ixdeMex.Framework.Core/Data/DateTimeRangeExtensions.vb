@@ -26,9 +26,9 @@ Public Module DateTimeRangeExtensions
                     ' Fields are set directly, so no reordering takes place.
                     minMax.StartDateTime = range.StartDateTime
                 End If
-                ' Date.MaxValue ends are skipped unless already held. Otherwise the largest end
+                ' Date.MaxValue ends are taken only while no real end is held. Otherwise the largest end
                 ' wins. Example: 08:00–10:00 and 07:00–09:00 give 07:00–10:00.
-                If minMax.EndDateTime = Date.MaxValue OrElse
+                If minMax.EndDateTime = Date.MaxValue OrElse minMax.EndDateTime = Date.MinValue OrElse
                     (range.EndDateTime <> Date.MaxValue AndAlso range.EndDateTime > minMax.EndDateTime) Then
                     minMax.EndDateTime = range.EndDateTime
                 End If
