@@ -67,7 +67,7 @@ Public Class ColumnHeaderNameMapping(Of TEntity, TProperty)
     End Sub
 
     Protected Sub MapRow(ByRef entity As TEntity, ByRef row As TokenizedRow) Implements IRowMapping(Of TEntity).MapRow
-        If row.Tokens.Length() < ColumnIndex Then Throw New ArgumentOutOfRangeException("ColumnIndex", "tokens must be greater than length of column index")
+        If ColumnIndex < 0 OrElse row.Tokens.Length() <= ColumnIndex Then Throw New ArgumentOutOfRangeException("ColumnIndex", "tokens must be greater than length of column index")
         ' Relies on ProcessHeader having already run on the header row.
         Dim token = row.Tokens(ColumnIndex)
         Dim value = _Converter.Convert(token)
