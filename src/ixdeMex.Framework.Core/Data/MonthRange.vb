@@ -122,7 +122,7 @@ Public Structure MonthRange
     ' '' </summary>
     ' '' <returns></returns>
     Public Overrides Function GetHashCode() As Integer
-        Return StartMonth.GetHashCode Xor EndMonth.GetHashCode
+        Return StartMonth.Date.GetHashCode Xor EndMonth.Date.GetHashCode
     End Function
 
     Public Shared Operator =(x As MonthRange, y As MonthRange) As Boolean
