@@ -97,12 +97,24 @@ Public Module StringExtensions
 
                 Dim toStringMethods = memberType.GetTypeInfo.DeclaredMethods.Where(Function(x) x.Name = "ToString")
 
-                ' Only ToString overloads declared on the member's own type are considered. With a
-                ' format, the two-parameter (format, provider) overload is called.
-                If (memberFormat = String.Empty) Then
-                    formatedMemberValue = TryCast(toStringMethods.Where(Function(x) x.GetParameters.Length = 0).FirstOrDefault.Invoke(memberValue, Nothing), String)
+                ' ToString overloads declared on the member's own type are preferred. With a
+                ' format, the two-parameter (format, provider) overload is called. A Nothing value
+                ' gives empty text, and a type without a matching overload falls back to the value's
+                ' own ToString.
+                If (memberValue Is Nothing) Then
+                    formatedMemberValue = String.Empty
+                ElseIf (memberFormat = String.Empty) Then
+                    Dim plainMethod = toStringMethods.Where(Function(x) x.GetParameters.Length = 0).FirstOrDefault
+                    formatedMemberValue = If(plainMethod Is Nothing, memberValue.ToString, TryCast(plainMethod.Invoke(memberValue, Nothing), String))
                 Else
-                    formatedMemberValue = TryCast(toStringMethods.Where(Function(x) x.GetParameters.Length = 2).FirstOrDefault.Invoke(memberValue, New Object() {memberFormat, formatProvider}), String)
+                    Dim formatMethod = toStringMethods.Where(Function(x) x.GetParameters.Length = 2).FirstOrDefault
+                    If (formatMethod IsNot Nothing) Then
+                        formatedMemberValue = TryCast(formatMethod.Invoke(memberValue, New Object() {memberFormat, formatProvider}), String)
+                    ElseIf (TypeOf memberValue Is IFormattable) Then
+                        formatedMemberValue = DirectCast(memberValue, IFormattable).ToString(memberFormat, formatProvider)
+                    Else
+                        formatedMemberValue = memberValue.ToString
+                    End If
                 End If
 
                 destination.Append(formatedMemberValue)
