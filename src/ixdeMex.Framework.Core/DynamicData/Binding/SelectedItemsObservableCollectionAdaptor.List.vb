@@ -25,9 +25,9 @@ Namespace Global.DynamicData.Binding
             ' The selection's count notifications stay suspended for the whole swap, so the remove
             ' and re-add happen as one batch.
             Using _SelectedItems.SuspendCount()
-                ' Only AddRange changes whose previous value is currently selected count as
+                ' Only Replace changes whose previous value is currently selected count as
                 ' replacements. They are collected before the collection is updated.
-                Dim replacedItems = changes.Where(Function(x) x.Reason = ListChangeReason.AddRange AndAlso _SelectedItems.Contains(x.Item.Previous.Value)).ToArray()
+                Dim replacedItems = changes.Where(Function(x) x.Reason = ListChangeReason.Replace AndAlso _SelectedItems.Contains(x.Item.Previous.Value)).ToArray()
 
                 If replacedItems.Length > 0 Then
                     _SelectedItems.RemoveMany(replacedItems.Select(Function(x) x.Item.Previous.Value))
