@@ -29,7 +29,11 @@ Public Class ConfirmationPageViewModel
 
         Me.Progress.IsBusy = True
 
-        Await Me.TaskFactory.Invoke()
+        Try
+            Await Me.TaskFactory.Invoke()
+        Finally
+            Me.Progress.IsBusy = False
+        End Try
 
         ' Closes only when the task left no notification, so an error message shown by the task
         ' keeps the page open.
