@@ -43,7 +43,7 @@ Namespace MVVM
             ' Both command conditions are re-evaluated only when Current changes, so history must
             ' be updated before Current is assigned.
             _BackCommand = ObservableCommand.Create(AddressOf Back,
-                                                    HasHistoryObservable.Select(Function(x) _History.Count >= 2)).DisposeWith(Me)
+                                                    HasHistoryObservable.Select(Function(x) _History.IndexOf(x) > 0)).DisposeWith(Me)
             ' Forward is available while Current is not the newest entry.
             _ForwardCommand = ObservableCommand.Create(AddressOf Forward, HasHistoryObservable.Select(Function(x) x IsNot _History.LastOrDefault)).DisposeWith(Me)
 
@@ -171,9 +171,10 @@ Namespace MVVM
         End Sub
 
         Private Sub Back()
-            ' History is not trimmed here, so Forward can return. Needs at least two entries,
-            ' matching BackCommand's condition.
-            Current = _History(_History.Count - 2)
+            ' History is not trimmed here, so Forward can return. Needs Current to be present and
+            ' not first, matching BackCommand's condition.
+            Dim i = _History.IndexOf(Current)
+            Current = _History(i - 1)
         End Sub
         Private Sub Forward()
             Dim i = _History.IndexOf(Current)
