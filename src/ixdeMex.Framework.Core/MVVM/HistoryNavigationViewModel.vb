@@ -89,9 +89,9 @@ Public Class HistoryNavigationViewModel(Of T As Class)
 		End If
 		Dim existing = _HistoryInternal.IndexOf(item)
 		If existing >= 0 Then
-			' Removes from the end down to and including the chosen entry. With history A, B, C,
-			' ViewItem(B) leaves A, so Current becomes A, and C and B are reported removed.
-			For i = _HistoryInternal.Count - 1 To existing Step -1
+			' Removes from the end down to, but not including, the chosen entry. With history A, B, C,
+			' ViewItem(B) leaves A, B, so Current becomes B, and C is reported removed.
+			For i = _HistoryInternal.Count - 1 To existing + 1 Step -1
 				Dim fromHistory = _HistoryInternal(i)
 				_HistoryInternal.RemoveAt(i)
 				_ItemsInternal.Remove(fromHistory)
