@@ -165,6 +165,7 @@ Namespace MVVM
             Do While Me._HistoryInternal.Count >= 1
                 Dim item = Me._HistoryInternal(Me._HistoryInternal.Count - 1)
                 Me._HistoryInternal.Remove(item)
+                Me._ItemsInternal.Remove(item)
                 Me.Remove(item)
             Loop
         End Sub
