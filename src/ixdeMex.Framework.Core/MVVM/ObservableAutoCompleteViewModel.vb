@@ -121,7 +121,7 @@ Namespace MVVM
                 .Publish _
                 .AutoConnect).DisposeWith(Me)
 
-            Me.WhenValueChanged(Function(x) x.IsLoading) _
+            Me.WhenValueChanged(Function(x) x.IsEnabled) _
                 .Where(Function(x) x) _
                 .Subscribe(Sub(__) LoadCommand.TryExecute(Nothing)) _
                 .DisposeWith(Me)
