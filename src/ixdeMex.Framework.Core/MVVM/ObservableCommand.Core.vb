@@ -202,8 +202,13 @@ Namespace MVVM
          _CancellationTokenSource = cts
 
          ' The delegate is started before the Try, so the Try only observes the returned task;
-         ' exceptions inside the async lambdas end up in the task rather than being thrown here.
-         Dim task = _Execute.Invoke(parameter, cts.Token)
+         ' a synchronous throw from the delegate is turned into a faulted task here.
+         Dim task As System.Threading.Tasks.Task
+         Try
+            task = _Execute.Invoke(parameter, cts.Token)
+         Catch ex As Exception
+            task = System.Threading.Tasks.Task.FromException(ex)
+         End Try
 
          ' Exceptions are swallowed here on purpose: the outcome is read back from the task's
          ' state below, so a failed run never throws to the caller.
@@ -213,7 +218,7 @@ Namespace MVVM
          End Try
 
          ' Cancel after the run has finished is a no-op.
-         _CancellationTokenSource = Nothing
+         Interlocked.CompareExchange(_CancellationTokenSource, Nothing, cts)
 
          cts.Dispose()
 
