@@ -88,7 +88,7 @@ Partial Public MustInherit Class PageViewModel
     End Property
 
     Public Sub RequestClose()
-        Me.Notification.Clear()
+        Me.ClearNotificationMessage()
 
         ' Emits only when the subject was created, meaning only when some caller has read
         ' WhenCloseRequested.
@@ -173,9 +173,10 @@ Partial Public MustInherit Class PageViewModel
             current.IsLoading = True
             Await current.OnNavigate()
             current.IsLoaded = True
+            current.IsActive = True
 
         Catch ex As Exception
-            current.Notification.Display(ex.Message, NotificationMessageType.Error)
+            current.DisplayNotificationMessage(ex.Message, NotificationMessageType.Error)
             current.IsLoaded = False
         Finally
             current.IsLoading = False
@@ -205,7 +206,7 @@ Partial Public MustInherit Class PageViewModel
             ' inactive.
             current.IsActive = True
         Catch ex As Exception
-            current.Notification.Display(ex.Message, NotificationMessageType.Error)
+            current.DisplayNotificationMessage(ex.Message, NotificationMessageType.Error)
             current.IsLoaded = False
         Finally
             current.IsLoading = False
