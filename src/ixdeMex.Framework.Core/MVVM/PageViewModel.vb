@@ -52,10 +52,10 @@ Namespace MVVM
         End Property
 
         ''' <summary>
-        ''' This source is never replaced. After OnNavigatedFrom cancels it, CancelToken stays
-        ''' cancelled for the rest of this instance's life, even if the page is shown again.
+        ''' OnNavigatedFrom cancels this source and then replaces it, so CancelToken is live again
+        ''' when the page is shown again.
         ''' </summary>
-        Private ReadOnly _cancelTokenSource As New CancellationTokenSource
+        Private _cancelTokenSource As New CancellationTokenSource
         Protected ReadOnly Property CancelToken As CancellationToken
             Get
                 Return _cancelTokenSource.Token
@@ -241,6 +241,7 @@ Namespace MVVM
             ' Without this, anything registered after a reopen would be added to a disposed
             ' composite.
             _OnCloseDisposables = Nothing
+            _cancelTokenSource = New CancellationTokenSource
         End Sub
         Protected Overridable Sub OnClose()
 
