@@ -19,8 +19,8 @@ Public NotInheritable Class ColorConverter
         ' Six digits are read as RRGGBB and made fully opaque.
         [cStr] = String.Format("FF{0}", [cStr])
       ElseIf [cStr].Length = 4 Then
-        ' Four digits become one byte each, with a leading zero: "ABCD" gives "0A0B0C0D".
-        [cStr] = String.Format("0{0}0{1}0{2}0{3}", [cStr].Substring(0, 1), [cStr].Substring(1, 1), [cStr].Substring(2, 1), [cStr].Substring(3, 1))
+        ' Four digits become one byte each, with each digit doubled: "ABCD" gives "AABBCCDD".
+        [cStr] = String.Format("{0}{0}{1}{1}{2}{2}{3}{3}", [cStr].Substring(0, 1), [cStr].Substring(1, 1), [cStr].Substring(2, 1), [cStr].Substring(3, 1))
       ElseIf [cStr].Length = 3 Then
         Dim r As String = [cStr].Substring(0, 1)
         Dim g As String = [cStr].Substring(1, 1)
