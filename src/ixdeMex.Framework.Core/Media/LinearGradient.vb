@@ -86,11 +86,16 @@ Public Class LinearGradient
   End Function
 
   Public Overrides Function GetHashCode() As Integer
-    Return _Stops.GetHashCode()
+    Dim hash As Long = 17
+    For Each gradientStop In _Stops
+      hash = (hash * 31 + EqualityComparer(Of GradientStop).Default.GetHashCode(gradientStop)) And &H7FFFFFFFL
+    Next
+    Return CInt(hash)
   End Function
 
   Public Shared Operator =(x As LinearGradient, y As LinearGradient) As Boolean
     ' The comparison runs over the sorted stops, so the same stops given in any order are equal.
+    If x Is Nothing OrElse y Is Nothing Then Return x Is y
     Return CType(x, IEnumerable(Of GradientStop)).SequenceEqual(y)
   End Operator
 
