@@ -37,7 +37,7 @@ Public Structure PageSize
     Public Shared Property RA2 As PageSize = New PageSize(1219D, 1729D)
     Public Shared Property RA3 As PageSize = New PageSize(865D, 1219D)
     Public Shared Property RA4 As PageSize = New PageSize(609D, 865D)
-    Public Shared Property RA5 As PageSize = New PageSize(343D, 609D)
+    Public Shared Property RA5 As PageSize = New PageSize(431D, 609D)
 
     ''' <summary>
     ''' ISO 216 1,414 mm x 1,000 mm </summary>
