@@ -62,7 +62,7 @@ Namespace Navigation
 
             ' Buffer(2, 1) pairs each item with the one before it, so nothing is emitted until the
             ' second item. For items A, B, C it yields (A,B), then (B,C).
-            Return target.Buffer(2, 1).Select( _
+            Return target.Buffer(2, 1).Where(Function(x) x.Count = 2).Select( _
                 Function(x) New With {.Previous = x(0), .Current = x(1)}) _
                     .SelectMany(Async Function(x)
                                     Dim successfullynavigated As Boolean = True
