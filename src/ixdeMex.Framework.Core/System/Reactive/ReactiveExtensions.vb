@@ -191,8 +191,8 @@ Public Module ReactiveExtensions
     ''' <returns></returns>
     <Runtime.CompilerServices.Extension()>
     Public Function SelectPrevious(Of TSource)(ByVal source As IObservable(Of TSource)) As IObservable(Of TSource)
-        ' Buffer(1, 1) emits each element as a one-item list, so x.Item(0) is that same element.
-        Return source.Buffer(1, 1).Select(Function(x) x.Item(0))
+        ' Buffer(2, 1) pairs each element with its successor, so x.Item(0) is the previous element.
+        Return source.Buffer(2, 1).Where(Function(x) x.Count = 2).Select(Function(x) x.Item(0))
     End Function
 
 
@@ -285,6 +285,7 @@ Public Module ReactiveExtensions
                                                  Dim currentTask As Task(Of TResult) = Nothing
                                                  Dim pending As TSource = Nothing
                                                  Dim pendingQueued As Boolean = False
+                                                 Dim sourceCompleted As Boolean = False
 
                                                  ' Runs for every source item and again for the
                                                  ' queued item once a task finishes. There is at most
@@ -334,6 +335,7 @@ Public Module ReactiveExtensions
 
                                                                                                     Dim pending_ As TSource = Nothing
                                                                                                     Dim pendingQueued_ As Boolean = False
+                                                                                                    Dim completeNow As Boolean = False
 
                                                                                                     SyncLock lockObj
                                                                                                         ' Clearing the task and taking the pending item
@@ -348,7 +350,9 @@ Public Module ReactiveExtensions
 
                                                                                                         pending = Nothing
                                                                                                         pendingQueued = False
+                                                                                                        completeNow = sourceCompleted AndAlso Not pendingQueued_
                                                                                                     End SyncLock
+                                                                                                    If completeNow Then obs.OnCompleted()
                                                                                                     If pendingQueued_ Then
                                                                                                         ' This re-enters the same action, so the queued item
                                                                                                         ' takes the normal path and becomes the next single
@@ -375,12 +379,23 @@ Public Module ReactiveExtensions
                                                              deferredDisposable.Dispose()
                                                          End Sub
 
+                                                 ' Completion waits for the task in flight and the
+                                                 ' queued item.
+                                                 Dim onCompleted = Sub()
+                                                                       Dim completeNow As Boolean
+                                                                       SyncLock lockObj
+                                                                           sourceCompleted = True
+                                                                           completeNow = currentTask Is Nothing
+                                                                       End SyncLock
+                                                                       If completeNow Then obs.OnCompleted()
+                                                                   End Sub
+
                                                  ' Disposing cts cancels the token handed to the
                                                  ' running task, and disposing the subscription stops
                                                  ' further items.
                                                  Dim disposables = New CompositeDisposable(New IDisposable() {
                                                                                 cts,
-                                                                                source.Subscribe(continueWithAction)
+                                                                                source.Subscribe(continueWithAction, AddressOf obs.OnError, onCompleted)
                                                                                    })
                                                  ' t dereferences deferredDisposable, so it is only
                                                  ' registered when one was supplied.
