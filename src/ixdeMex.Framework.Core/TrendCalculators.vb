@@ -170,11 +170,16 @@ Public Class TrendCalculators
     Public Shared Iterator Function STDEV(sequence As IEnumerable(Of Double), period As Integer) As IEnumerable(Of Double)
         ' The sequence is enumerated twice here, so it must yield the same values on each
         ' pass.
-        Dim subEnumerator As IEnumerator(Of Double) = TrendCalculators.SMA(sequence, period).GetEnumerator()
-        Dim enum0 As IEnumerator(Of Double) = sequence.GetEnumerator()
+        Using subEnumerator As IEnumerator(Of Double) = TrendCalculators.SMA(sequence, period).GetEnumerator(), enum0 As IEnumerator(Of Double) = sequence.GetEnumerator()
         Dim buffer As Double() = New Double(period - 1) {}
         Dim idx As Integer = 0
+        Dim lastDev As Double = Double.NaN
         Do While (enum0.MoveNext() AndAlso subEnumerator.MoveNext())
+            If (Double.IsNaN(enum0.Current)) Then
+                Yield lastDev
+                Continue Do
+            End If
+
             buffer(idx Mod period) = enum0.Current
             idx += 1
             Dim sum As Double = 0
@@ -187,15 +192,18 @@ Public Class TrendCalculators
                 Next
                 ' Population deviation, dividing by the count: values 1,3 with mean 2 give
                 ' sqrt(2/2) = 1.
-                Yield Math.Sqrt(sum / idx2)
+                lastDev = Math.Sqrt(sum / idx2)
+                Yield lastDev
             Else
                 For i As Integer = 0 To period - 1
                     Dim diff As Double = subEnumerator.Current - buffer(i)
                     sum += diff * diff
                 Next
-                Yield Math.Sqrt(sum / period)
+                lastDev = Math.Sqrt(sum / period)
+                Yield lastDev
             End If
         Loop
+        End Using
     End Function
 
 #End Region
