@@ -48,7 +48,7 @@ Namespace Utilities
         ''' <summary>
         ''' Compares two double precision floating point numbers using the epsilon value.
         ''' </summary>
-        Public Function LessThan(ByVal value1 As Double, ByVal value2 As Double) As Boolean
+        Public Shared Function LessThan(ByVal value1 As Double, ByVal value2 As Double) As Boolean
             ' Values within the AreClose tolerance are never less or greater than each other, only
             ' close.
             Return (value1 < value2) AndAlso Not AreClose(value1, value2)
