@@ -163,9 +163,9 @@ Namespace Utilities
                 Throw New InvalidOperationException([String].Format("Cannot interpret member from {0}", expression))
             End If
 
-            ' This passes True, so a boxed member always gives the compound path: x =>
-            ' CObj(x.A.Count) gives "A.Count" even when compound is False.
-            Return GetMemberName(unaryExpression.Operand, True)
+            ' This passes compound on, so x => CObj(x.A.Count) gives "Count", or "A.Count" when
+            ' compound is True.
+            Return GetMemberName(unaryExpression.Operand, compound)
         End Function
 
         ''' <summary>
@@ -201,9 +201,9 @@ Namespace Utilities
         End Function
 
         ''' <summary>
-        ''' For () =&gt; Me.A.B the result is (Me, Me.A, "B"). Target is the first member under the
-        ''' constant, so for () =&gt; Me.A.B.C it is still Me.A, not Me.A.B. The member right under
-        ''' the constant must be a property for GetValue to be read.
+        ''' For () =&gt; Me.A.B the result is (Me, Me.A, "B"). Target is the object that holds the
+        ''' last member, so for () =&gt; Me.A.B.C it is Me.A.B. Every member before the last must be
+        ''' a property for GetValue to be read.
         ''' </summary>
         Public Shared Function ExtractLastPropertyTarget(Of T)(propertyExpression As Expression(Of Func(Of T))) As PropertyTarget
             Dim ex As MemberExpression = TryCast(propertyExpression.Body, MemberExpression)
@@ -235,7 +235,7 @@ Namespace Utilities
                 targetProperty = targetObject
             Else
                 'might still be compiling a parent object's property, let's get that
-                targetProperty = TryCast(ex.Member, PropertyInfo).GetValue(targetObject)
+                targetProperty = GetChainValue(DirectCast(propertyExpression.Body, MemberExpression).Expression, targetObject)
             End If
 
             Return New PropertyTarget(targetObject, targetProperty, propName)
@@ -265,10 +265,21 @@ Namespace Utilities
                 targetProperty = source
             Else
                 'might still be compiling a parent object's property, let's get that
-                targetProperty = TryCast(ex.Member, PropertyInfo).GetValue(source)
+                targetProperty = GetChainValue(DirectCast(propertyExpression.Body, MemberExpression).Expression, source)
             End If
 
             Return New PropertyTarget(source, targetProperty, propName)
+        End Function
+
+        ''' <summary>
+        ''' Reads the value of a member chain, with root standing for the chain's first node.
+        ''' </summary>
+        Private Shared Function GetChainValue(expression As Expression, root As Object) As Object
+            Dim member As MemberExpression = TryCast(expression, MemberExpression)
+            If member Is Nothing Then
+                Return root
+            End If
+            Return TryCast(member.Member, PropertyInfo).GetValue(GetChainValue(member.Expression, root))
         End Function
 
         ''' <summary>
@@ -405,7 +416,8 @@ Namespace Utilities
         ''' Gets the setter of given propertyExpression
         ''' </summary>
         Public Shared Function GetValueSetter(Of T, TProperty)(propertyExpression As Expression(Of Func(Of T, TProperty))) As Action(Of T, TProperty)
-            Return GetValueSetter(Of T)(PropertyHelper.ExtractPropertyInfo(Of T, TProperty)(propertyExpression))
+            Dim setter As Action(Of T, Object) = GetValueSetter(Of T)(PropertyHelper.ExtractPropertyInfo(Of T, TProperty)(propertyExpression))
+            Return Sub(target As T, value As TProperty) setter(target, value)
         End Function
 
         ''' <summary>
