@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports ixdeMex.Launcher.Services.Internal
 
 Namespace ixdeMex.Launcher.Services
@@ -66,10 +67,10 @@ Public NotInheritable Class ClientArguments
                     ' IndexOutOfRangeException.
                     Dim parts = arg.RemoveKey(KeyWindow).Split(","c)
                     result.WindowState = parts(0).ConvertTo(Of WindowState)()
-                    result.WindowLeft = parts(1).ConvertTo(Of Double)()
-                    result.WindowTop = parts(2).ConvertTo(Of Double)()
-                    result.WindowWidth = parts(3).ConvertTo(Of Double)()
-                    result.WindowHeight = parts(4).ConvertTo(Of Double)()
+                    result.WindowLeft = Double.Parse(parts(1), CultureInfo.InvariantCulture)
+                    result.WindowTop = Double.Parse(parts(2), CultureInfo.InvariantCulture)
+                    result.WindowWidth = Double.Parse(parts(3), CultureInfo.InvariantCulture)
+                    result.WindowHeight = Double.Parse(parts(4), CultureInfo.InvariantCulture)
                 Case arg.StartsWith(KeyUsername)
                     result.Username = arg.RemoveKey(KeyUsername)
                 Case arg.StartsWith(KeyPasswordHash)
@@ -106,10 +107,11 @@ Public NotInheritable Class ClientArguments
         ElseIf (Me.SessionVersion = 2) Then
             session = $"{KeySessionV2}{Me.SessionID} "
         End If
+        Dim animation As String = If(Me.DisableAnimation, $" {KeyDisableAnimation}", String.Empty)
 
         Return $"{session}{KeySessionVersion}{Me.SessionVersion} {KeyUsername}{Me.Username} {KeyPasswordHash}{Me.PasswordHash} {KeyHost}{Me.Host} {KeyProxyMode}{Me.ProxyMode} {KeyProxyHost}{Me.ProxyHost} " +
             $"{KeyProxyUsername}{Me.ProxyUsername} {KeyProxyPassword}{Me.ProxyPassword} {KeyProxyProjectGUID}{Me.ProxyProjectGUID} {KeyProjectID}{Me.ProjectID} " +
-            $"{KeyWindow}{Me.WindowState},{Me.WindowLeft},{Me.WindowTop},{Me.WindowWidth},{Me.WindowHeight}"
+            $"{KeyWindow}{Me.WindowState},{Me.WindowLeft.ToString(CultureInfo.InvariantCulture)},{Me.WindowTop.ToString(CultureInfo.InvariantCulture)},{Me.WindowWidth.ToString(CultureInfo.InvariantCulture)},{Me.WindowHeight.ToString(CultureInfo.InvariantCulture)}{animation}"
     End Function
 End Class
 End Namespace
