@@ -1,3 +1,4 @@
+Imports System.Linq
 Imports DynamicData
 Imports NHibernate
 Imports NHibernate.Linq
@@ -57,6 +58,15 @@ Implements IDisposable,
             ' the ID key selector.
             Me._Dashboards?.Remove(theDashboard)
         End Using
+        ' Tiles and smart searches deleted together with the dashboard leave their caches too.
+        If Me._Tiles IsNot Nothing Then
+            Dim theTileIDs = (Await GetItemsAsync(Of DashboardTile)()).Select(Function(x) x.ID).ToList()
+            Me._Tiles.Remove(Me._Tiles.Keys.Where(Function(k) Not theTileIDs.Contains(k)).ToList())
+        End If
+        If Me._SmartSearches IsNot Nothing Then
+            Dim theSearchIDs = (Await GetItemsAsync(Of DashboardSmartSearch)()).Select(Function(x) x.ID).ToList()
+            Me._SmartSearches.Remove(Me._SmartSearches.Keys.Where(Function(k) Not theSearchIDs.Contains(k)).ToList())
+        End If
     End Function
 
 
