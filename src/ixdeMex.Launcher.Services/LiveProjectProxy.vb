@@ -163,7 +163,7 @@ Namespace ixdeMex.Launcher.Services
 
             Next
             'complete progress indication (just required for the last block to show 1.0)
-            progress.Report(1.0, $"{blocksDownloaded}/{allRemoteFiles.Count}")
+            progress?.Report(1.0, $"{blocksDownloaded}/{allRemoteFiles.Count}")
 
             'tell the version service to copy the location to appdata
             _VersionService.AddVersion(version, plearningPath)
@@ -201,7 +201,7 @@ Namespace ixdeMex.Launcher.Services
                 Dim cacheFile = _FileCacheService.GetFile(info.Hash, version)
 
                 If cacheFile IsNot Nothing Then
-                    progress.Report((fileIndex * percentPerFile) + percentPerFile)
+                    progress?.Report((fileIndex * percentPerFile) + percentPerFile)
                     result = cacheFile.Data
                 Else
                     Dim data = DownloadFileBytes(info, progress, percentPerFile, fileIndex)
@@ -231,7 +231,7 @@ Namespace ixdeMex.Launcher.Services
 
                 Dim progstat As Double = ((CType(i, Double)) / (CType(info.BlockCount, Double))) * percentPerFile
 
-                progress.Report((fileIndex * percentPerFile) + progstat)
+                progress?.Report((fileIndex * percentPerFile) + progstat)
 
             Next
 
@@ -331,11 +331,15 @@ Namespace ixdeMex.Launcher.Services
 
             proc.EnableRaisingEvents = True
 
-            _ProcessSubscription.Disposable =
+            _ProcessSubscription.Disposable = New CompositeDisposable(proc,
             Observable.FromEventPattern(Of EventHandler, EventArgs)(Sub(h) AddHandler proc.Exited, h, Sub(h) RemoveHandler proc.Exited, h) _
                        .Take(1) _
                        .ObserveOn(SynchronizationContext.Current) _
-                       .Subscribe(Async Sub(x) Await HandleExplorerExitAsync(proc.ExitCode, session.ID))
+                       .Subscribe(Async Sub(x)
+                                      Dim exitCode = proc.ExitCode
+                                      proc.Dispose()
+                                      Await HandleExplorerExitAsync(exitCode, session.ID)
+                                  End Sub))
 
             proc.Start()
 
