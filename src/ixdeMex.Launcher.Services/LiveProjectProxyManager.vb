@@ -65,7 +65,17 @@ Public Class LiveProjectProxyManager
             ' same proxy, possibly before Connect has run.
             _LiveProjects.Item(projectID) = liveProject
 
-            Dim p = Await GetProjectAsync(projectID)
+            Dim p As Project
+            Try
+                p = Await GetProjectAsync(projectID)
+            Catch
+                Dim current As IConnectableLiveProjectProxy = Nothing
+                If _LiveProjects.TryGetValue(projectID, current) AndAlso current Is liveProject Then
+                    _LiveProjects.Remove(projectID)
+                    liveProject.Dispose()
+                End If
+                Throw
+            End Try
 
             liveProject.Connect(New LiveProjectProxyConnectionSettings(
                                         p.Host,
