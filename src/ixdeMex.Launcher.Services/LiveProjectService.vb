@@ -151,7 +151,7 @@ Implements ILiveProjectService
             End If
         Next
 
-        progress.Report(1, $"{currentFileIndex}/{serverFileList.Count}")
+        If (Not progress Is Nothing) Then progress.Report(1, $"{currentFileIndex}/{serverFileList.Count}")
         _VersionService.AddVersion(version, tempPath)
     End Sub
 
@@ -172,7 +172,7 @@ Implements ILiveProjectService
         Dim cacheFile = _FileCacheService.GetFile(info.Hash, version)
         If (Not cacheFile Is Nothing) Then
             'It was cached. Just report the file percent and we are done
-            progress.Report(fileIndex * percentPerFile + percentPerFile)
+            If (Not progress Is Nothing) Then progress.Report(fileIndex * percentPerFile + percentPerFile)
             Return cacheFile.Data
         End If
 
@@ -196,7 +196,7 @@ Implements ILiveProjectService
 
             'Report progress
             Dim blockPercent = (currentBlock / info.BlockCount) * percentPerFile
-            progress.Report(fileIndex * percentPerFile + blockPercent)
+            If (Not progress Is Nothing) Then progress.Report(fileIndex * percentPerFile + blockPercent)
         Next
 
         Return fileBytes.ToArray
