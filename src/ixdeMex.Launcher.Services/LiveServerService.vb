@@ -23,9 +23,9 @@ Public Class LiveServerService
     If server Is Nothing Then Throw New ArgumentNullException("server")
     Return Task.Run(Of IEnumerable(Of LauncherProjectSummaryDTO))(Function()
                       _Proxy.Connect(server.Host, server.ProxyMode, server.ProxyHost, server.ProxyUsername, server.ProxyPassword, True)
-                      ' Relay setup follows Connect and comes before GetProjects.
-                      If server.ProxyMode = ProxyMode.Relay Then _Proxy.InitializeRelay(server.ProxyProjectGUID)
                       Try
+                        ' Relay setup follows Connect and comes before GetProjects.
+                        If server.ProxyMode = ProxyMode.Relay Then _Proxy.InitializeRelay(server.ProxyProjectGUID)
                         Return _Proxy.GetProjects(server.DefaultUsername, server.DefaultPasswordHash)
                       Finally
                         Try
@@ -42,8 +42,8 @@ Public Class LiveServerService
     If project Is Nothing Then Throw New ArgumentNullException("project")
     Return Task.Run(Of IEnumerable(Of LauncherProjectSummaryDTO))(Function()
                       _Proxy.Connect(project.Host, project.ProxyMode, project.ProxyHost, project.ProxyUsername, project.ProxyPassword, True)
-                      If project.ProxyMode = ProxyMode.Relay Then _Proxy.InitializeRelay(project.ProxyProjectGUID)
                       Try
+                        If project.ProxyMode = ProxyMode.Relay Then _Proxy.InitializeRelay(project.ProxyProjectGUID)
                         ' Unlike the Server overload, this uses the project's own credentials.
                         Return _Proxy.GetProjects(project.Username, project.PasswordHash)
                       Finally
