@@ -8,6 +8,10 @@ Public Class ProjectFolderMapping
         Id(Of Long)(Function(p) p.ID, Sub(x) x.Generator(Generators.Identity))
         [Property](Of String)(Function(p) p.Name)
         [Property](Of Integer)(Function(p) p.Order)
+        Bag(Function(p) p.Projects, Sub(c)
+                                        c.Key(Sub(k) k.Column("FolderID"))
+                                        c.Inverse(True)
+                                    End Sub, Sub(r) r.OneToMany())
     End Sub
 End Class
 End Namespace
