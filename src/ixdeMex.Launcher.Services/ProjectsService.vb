@@ -39,13 +39,22 @@ Public Class ProjectsService
 
             _Folders = New SourceCache(Of ProjectFolder, Long)(Function(x) x.ID)
 
-            Using Session = _SessionFactory.Create()
+            Try
 
-                Dim Folders = Await Session.Query(Of ProjectFolder).ToListAsync()
+                Using Session = _SessionFactory.Create()
 
-                _Folders.AddOrUpdate(Folders)
+                    Dim Folders = Await Session.Query(Of ProjectFolder).ToListAsync()
 
-            End Using
+                    _Folders.AddOrUpdate(Folders)
+
+                End Using
+
+            Catch
+
+                _Folders = Nothing
+                Throw
+
+            End Try
 
         End If
 
@@ -147,13 +156,22 @@ Public Class ProjectsService
 
             _Projects = New SourceCache(Of Project, Long)(Function(x) x.ID)
 
-            Using Session = _SessionFactory.Create()
+            Try
 
-                Dim Projects = Await Session.Query(Of Project).ToListAsync()
+                Using Session = _SessionFactory.Create()
 
-                _Projects.AddOrUpdate(Projects)
+                    Dim Projects = Await Session.Query(Of Project).ToListAsync()
 
-            End Using
+                    _Projects.AddOrUpdate(Projects)
+
+                End Using
+
+            Catch
+
+                _Projects = Nothing
+                Throw
+
+            End Try
 
         End If
 
