@@ -134,17 +134,26 @@ Namespace ixdeMex.Launcher.Services
 
         _Items = New SourceCache(Of VersionInfo, Long)(Function(x) x.ID)
 
-        Using session = _SessionFactory.Create
+        Try
 
-          Dim all = Await session.Query(Of ApplicationVersion)().ToListAsync()
+          Using session = _SessionFactory.Create
 
-          ' Rows whose folder is missing are left out of the cache but stay in the database.
-          _Items.AddOrUpdate(all.
-                               Select(Function(x) (Item1:=x, Item2:=GetVersionDirectoryPath(x.Version))).
-                               Where(Function(x) Directory.Exists(x.Item2)).
-                               Select(Function(x) New VersionInfo(x.Item1.ID, x.Item1.Version, x.Item2)))
+            Dim all = Await session.Query(Of ApplicationVersion)().ToListAsync()
 
-        End Using
+            ' Rows whose folder is missing are left out of the cache but stay in the database.
+            _Items.AddOrUpdate(all.
+                                 Select(Function(x) (Item1:=x, Item2:=GetVersionDirectoryPath(x.Version))).
+                                 Where(Function(x) Directory.Exists(x.Item2)).
+                                 Select(Function(x) New VersionInfo(x.Item1.ID, x.Item1.Version, x.Item2)))
+
+          End Using
+
+        Catch
+
+          _Items = Nothing
+          Throw
+
+        End Try
 
       End If
 
