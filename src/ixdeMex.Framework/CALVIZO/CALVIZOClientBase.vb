@@ -172,7 +172,8 @@ Public Class CALVIZOClientBase
 			End SyncLock
 
 			'Increment counters because we are calling
-            TransactionCounter += 1
+			Interlocked.Increment(_TransactionCounter)
+			RaiseEvent TransactionCountChanged(Me)
 
 			'Generate the actual string
 			Dim NewDataString As String = ">->" & ParentName & "|!!|" & NewTransactionID.ToString & DataToSendStr & "<-<"
@@ -208,15 +209,19 @@ Public Class CALVIZOClientBase
 					Else
 
 						'Everything ok
+						Dim ReplyState As String = CStr(NewRPC.StateObject)
+						NewRPC.Dispose()
 						NewRPC.FunctionName = Nothing
 						NewRPC.ResetEvent = Nothing
 
 						' DeserializeParameter throws CALVIZODataException if the sent type cannot be
 						' assigned to T.
-						Return DirectCast(DeserializeParameter(CStr(NewRPC.StateObject), GetType(T)), T)
+						Return DirectCast(DeserializeParameter(ReplyState, GetType(T)), T)
 					End If
 				Else
-					Throw NewRPC.RPCException
+					Dim RPCError As Exception = NewRPC.RPCException
+					NewRPC.Dispose()
+					Throw RPCError
 				End If
 			End If
 
@@ -332,7 +337,8 @@ Public Class CALVIZOClientBase
 				End If
 
 				'Increment counters because we received something on this connection
-                TransactionCounter += 1
+				Interlocked.Increment(_TransactionCounter)
+				RaiseEvent TransactionCountChanged(Me)
 
 				If MessageHeader = MessageType.FunctionReply_ServerToClient Then
 					'The reply is deserialized by the caller, which knows the expected type
@@ -448,7 +454,11 @@ Public Class CALVIZOClientBase
 			For Each itm As [Delegate] In EventDelegate.GetInvocationList
 				' Arguments must match each handler's parameters in count and type, or Invoke
 				' throws on this thread.
-				itm.Method.Invoke(itm.Target, EventArguments)
+				Try
+					itm.Method.Invoke(itm.Target, EventArguments)
+				Catch ex As Exception
+
+				End Try
 			Next
 		End If
 
@@ -511,7 +521,7 @@ Public Class CALVIZOClientBase
 		Dim ParentName As String = (New System.Diagnostics.StackTrace).GetFrame(1).GetMethod.Name
 		' Frame 1 is the calling method, so the caller must be named after the remote function,
 		' with or without a leading "Async".
-		If ParentName.Substring(0, 5) = "Async" Then ParentName = ParentName.Substring(5)
+		If ParentName.StartsWith("Async", StringComparison.Ordinal) Then ParentName = ParentName.Substring(5)
 
 		'Call async version of call
 		AsyncRemoteFunction(ParentName, callback, Params)
