@@ -121,6 +121,7 @@ Namespace CALVIZO
 
                     'Call and continue
                     MethodResponse = GenericMethod.Invoke(Me, Args)
+                    LocalMethod = GenericMethod
 
 
                 End If
@@ -145,6 +146,9 @@ Namespace CALVIZO
                     Dim MethodName As String = SentenceComponents(0)
                     Dim TransactionID As Int64 = CType(SentenceComponents(1), Int64)
                     Dim LocalMethod As MethodInfo = Me.GetType.GetMethod(MethodName, BindingFlags.Instance Or BindingFlags.Public)
+                    If LocalMethod.ContainsGenericParameters Then
+                        LocalMethod = LocalMethod.MakeGenericMethod(New Object().GetType)
+                    End If
                     Dim ReturnValueTypeName As String = LocalMethod.ReturnType.AssemblyQualifiedName
 
                     Using Writer As StringWriter = New StringWriter(New StringBuilder)
@@ -176,6 +180,8 @@ Namespace CALVIZO
                 Dim SubscriptionList As List(Of String) = TryCast(Connection.Tag, List(Of String))
                 If SubscriptionList Is Nothing Then
                     SubscriptionList = New List(Of String)
+                Else
+                    SubscriptionList = New List(Of String)(SubscriptionList)
                 End If
                 If SubscriptionList.Contains(OptionalEventName) = False Then
                     SubscriptionList.Add(OptionalEventName)
@@ -199,6 +205,7 @@ Namespace CALVIZO
                 If SubscriptionList.Contains(OptionalEventName) = False Then
                     Throw New Exception("Subscription wasn't active")
                 End If
+                SubscriptionList = New List(Of String)(SubscriptionList)
                 SubscriptionList.Remove(OptionalEventName)
                 Connection.Tag = SubscriptionList
 
