@@ -279,8 +279,10 @@ Namespace CGCFv2
                     PendingRemoteFunctionCalls.Add(NewInfo)
                 End SyncLock
 
-                TransactionCount += 1
-                BytesSent += FunctionCall.Count
+                SyncLock TransactionIDLocker
+                    TransactionCount += 1
+                    BytesSent += FunctionCall.Count
+                End SyncLock
                 ClientConnection.Send(FunctionCall.ToArray)
 
                 If NewInfo.ResetEvent.WaitOne(CallTimeout, False) = False Then
@@ -356,6 +358,7 @@ Namespace CGCFv2
         End Sub
 
         Private Sub NewDataReceived(ByVal Sender As CommsV2.IConnection, ByVal NewDataBytes() As Byte) Handles _ClientConnection.NewDataReceived
+            Dim ReplyTransactionID As Int64? = Nothing
             Try
                 BytesReceived += NewDataBytes.Length
                 ' Need to validate we pass what version of message this it
@@ -363,6 +366,7 @@ Namespace CGCFv2
                 Dim PayloadFormat As PayloadFormat = NewDataBytes(4)
                 Dim DataPayLoadLength As UInt32 = CType(System.BitConverter.ToUInt32(NewDataBytes, 5), UInt32)
                 Dim TransactionID As Int64 = CType(System.BitConverter.ToInt64(NewDataBytes, 9), Int64)
+                If MessageType = CGCFv2.MessageType.FunctionReply_ServerToClient Then ReplyTransactionID = TransactionID
 
                 Dim DataPosition As Integer = 4 + 8 + 1 + 4 + 16
                 Dim BufferLength As Long = NewDataBytes.Length
@@ -536,7 +540,17 @@ Namespace CGCFv2
                     End If
                 End If
             Catch ex As Exception
-
+                If ReplyTransactionID.HasValue Then
+                    SyncLock PendingRemoteFunctionCalls
+                        For Each x As RPCInfo In PendingRemoteFunctionCalls
+                            If x.TransactionID = ReplyTransactionID.Value Then
+                                x.RPCException = New CALVIZOGeneralException("A remote procedure call reply could not be read: " & ex.Message)
+                                x.ResetEvent.Set()
+                                Exit For
+                            End If
+                        Next
+                    End SyncLock
+                End If
             End Try
 
         End Sub
