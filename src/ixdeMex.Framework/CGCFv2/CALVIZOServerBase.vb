@@ -218,6 +218,7 @@ Public MustInherit Class CALVIZOServerBase
                         If aPayloadType Is Nothing Then
                             'Try the default load
                             aPayloadType = Type.GetType(TypeName)
+                            If aPayloadType IsNot Nothing AndAlso Not IsDeclaredParameterType(FunctionName, aPayloadType) Then aPayloadType = Nothing
                         End If
 
                         If aPayloadType Is Nothing Then
@@ -542,7 +543,10 @@ Public MustInherit Class CALVIZOServerBase
         Dim Listeners() As [Delegate] = Delegates.GetInvocationList()
 
         For Each [Delegate] As [Delegate] In Listeners
-            [Delegate].Method.Invoke([Delegate].Target, objects)
+            Try
+                [Delegate].Method.Invoke([Delegate].Target, objects)
+            Catch ex As Exception
+            End Try
         Next
     End Sub
 
@@ -634,6 +638,15 @@ Public MustInherit Class CALVIZOServerBase
             Dim Key As Byte() = System.Text.Encoding.ASCII.GetBytes("REPLACE_WITH_24_BYTE_KEY")
             Dim IV As Byte() = System.Text.Encoding.ASCII.GetBytes("IV_VALUE")
             Payload = Encryption.TripleDES.Encrypt(Payload.ToArray, Key, IV).ToList
+        ElseIf MinimumPayloadMode = PayloadFormat.GZip Then
+            Using msInputBuffer As New System.IO.MemoryStream(Payload.ToArray)
+                Using msOutputBuffer As New System.IO.MemoryStream()
+                    Using gZip As New System.IO.Compression.GZipStream(msOutputBuffer, IO.Compression.CompressionMode.Compress)
+                        msInputBuffer.CopyTo(gZip)
+                    End Using
+                    Payload = msOutputBuffer.ToArray.ToList
+                End Using
+            End Using
         End If
 
 
@@ -662,6 +675,14 @@ Public MustInherit Class CALVIZOServerBase
         'Just pass it up the chain
         RaiseEvent SendBandwidthUsageUpdated(Me, NewBandwidth)
     End Sub
+
+    Private Function IsDeclaredParameterType(MemberName As String, aType As Type) As Boolean
+        Dim theMethods As New List(Of MethodInfo)(From x In AvailableMethods Where x.Name = MemberName)
+        Dim theEvent = Me.GetType.GetEvent(MemberName, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic)
+        If theEvent IsNot Nothing Then theMethods.Add(theEvent.EventHandlerType.GetMethod("Invoke"))
+        If theMethods.Count = 0 Then Throw New Exception("A local (server side) method could not be found for the remotely called method. Method name: " & MemberName)
+        Return theMethods.Any(Function(m) m.GetParameters.Any(Function(p) p.ParameterType.IsAssignableFrom(aType)))
+    End Function
 
 #Region "Parsing"
     '<NEW FOR CGCFv2>
