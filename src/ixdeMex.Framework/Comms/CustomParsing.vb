@@ -65,6 +65,7 @@ Public Class CustomParsing
             End If
         Next
 
+        If Not StartByteFound AndAlso EndByteFound Then Buffer.RemoveRange(0, EndByteSearchIndex + 1)
         If Not StartByteFound Or Not EndByteFound Then Return Nothing
 
         'Both end and beginning sentence bytes were located, now identify specific sentence matches
@@ -103,7 +104,13 @@ Public Class CustomParsing
                         Dim newLocation As New AcceptedMatchLocation
                         newLocation.StartIndex = startbyteLocation
                         newLocation.EndIndex = I
-                        AcceptedLocations.Add(newLocation)
+                        If AcceptedLocations.Count > 0 AndAlso startbyteLocation < AcceptedLocations(AcceptedLocations.Count - 1).EndIndex + EndBytes.Length + TrailingBytesToRetrieve Then
+                            If startbyteLocation < AcceptedLocations(AcceptedLocations.Count - 1).EndIndex Then
+                                AcceptedLocations(AcceptedLocations.Count - 1) = newLocation
+                            End If
+                        Else
+                            AcceptedLocations.Add(newLocation)
+                        End If
                         Exit For
                     End If
                 End If
