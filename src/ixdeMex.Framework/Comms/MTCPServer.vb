@@ -244,7 +244,9 @@ Public MustInherit Class MTCPServer
                 newConnection.StartReceivingData()
 
                 'Add the new connection to the servers connection collection
-                Connections.Add(newConnection)
+                SyncLock Connections
+                    Connections.Add(newConnection)
+                End SyncLock
 
                 ' Put a new accept to the listen socket since we moved on for the next connection as soon as possible. This is here because if this code fails the connection is simply dropped which is OK in most cases.
                 TCPListener.BeginAccept(AddressOf AcceptCallback, TCPListener)
@@ -257,6 +259,11 @@ Public MustInherit Class MTCPServer
                 ' Since we have maxed out, disconnect the client
                 DeviceSocket.Shutdown(System.Net.Sockets.SocketShutdown.Both)
                 Console.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " - New connection rejected on " & ListenerSocket.LocalEndPoint.ToString() & " from " & DeviceSocket.RemoteEndPoint.ToString() & ". Max connections reached. Total Connections: " & Connections.Count)
+                DeviceSocket.Close()
+                DeviceSocket = Nothing
+
+                ' Put a new accept to the listen socket so later connections are still accepted.
+                TCPListener.BeginAccept(AddressOf AcceptCallback, TCPListener)
             End If
 
 
@@ -304,16 +311,24 @@ Public MustInherit Class MTCPServer
                 For Each aConnection In Connections
 
                     If DateDiff(DateInterval.Second, aConnection.LastDataReceiptEpoch, Now.ToUniversalTime) > InactivitySecondsAllowed Then
-                        Dim SocketInfo As String = aConnection.Socket.RemoteEndPoint.ToString()
-                        Console.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " - Connection from " & SocketInfo & " detected as inactive. It will now be closed.")
                         TCPConnectionsToClose.Add(aConnection)
+                        Try
+                            Dim SocketInfo As String = aConnection.Socket.RemoteEndPoint.ToString()
+                            Console.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " - Connection from " & SocketInfo & " detected as inactive. It will now be closed.")
+                        Catch exInfo As Exception
+                            Console.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " - An inactive connection was detected. It will now be closed. " & exInfo.Message)
+                        End Try
                     End If
 
                 Next
 
                 'Close those with expired last receive date.
                 While TCPConnectionsToClose.Count > 0
-                    HandleFaultedConnection(TCPConnectionsToClose(0))
+                    Try
+                        HandleFaultedConnection(TCPConnectionsToClose(0))
+                    Catch exClose As Exception
+                        Console.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " - An error occured while closing an inactive connection: " & exClose.Message)
+                    End Try
                     TCPConnectionsToClose.Remove(TCPConnectionsToClose(0))
 
                 End While
@@ -322,7 +337,7 @@ Public MustInherit Class MTCPServer
 
 
         Catch ex As Exception
-
+            Console.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " - An error occured while checking for inactive connections: " & ex.Message)
         End Try
 
 
