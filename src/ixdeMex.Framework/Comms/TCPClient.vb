@@ -197,8 +197,8 @@ Public Class SATCPClient
             End If
             Socket = New Net.Sockets.Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
             If LocalConnectionSettings.ConnectSynchronously = False Then
-                Socket.BeginConnect(ClientSettings.RemoteEndPoint, AddressOf ConnectCallback, Nothing)
                 SetStatus(ConnectionStatus.Connecting)
+                Socket.BeginConnect(ClientSettings.RemoteEndPoint, AddressOf ConnectCallback, Nothing)
             Else
                 Socket.Connect(ClientSettings.RemoteEndPoint)
                 SetStatus(ConnectionStatus.Connected)
@@ -217,7 +217,9 @@ Public Class SATCPClient
     ''' <remarks></remarks>
     Public Sub Close() Implements IClientConnection.Close
         ShutdownByUser = True
-        Socket.Shutdown(SocketShutdown.Both)
+        If Socket IsNot Nothing AndAlso Socket.Connected Then
+            Socket.Shutdown(SocketShutdown.Both)
+        End If
     End Sub
 
     ''' <summary>
@@ -268,9 +270,11 @@ Public Class SATCPClient
             Socket.BeginReceive(beginReceiveBuffer, 0, beginReceiveBuffer.Length, SocketFlags.None, AddressOf ReceiveCallback, beginReceiveBuffer)
         Catch ex As Exception
             SetStatus(ConnectionStatus.OnError)
-            Thread.Sleep(5000)
-            Socket.BeginConnect(ClientSettings.RemoteEndPoint, AddressOf ConnectCallback, Nothing)
-            SetStatus(ConnectionStatus.Connecting)
+            If ShutdownByUser = False Then
+                Thread.Sleep(5000)
+                SetStatus(ConnectionStatus.Connecting)
+                Socket.BeginConnect(ClientSettings.RemoteEndPoint, AddressOf ConnectCallback, Nothing)
+            End If
         End Try 'Termination for the try connect
 
     End Sub
@@ -287,11 +291,12 @@ Public Class SATCPClient
                 ' Should be an indication that the conneciton has been closed. Catch otherwise may be thrown.
                 Socket.Close()
                 Socket = Nothing
+                SetStatus(ConnectionStatus.Closed)
             Else
                 Dim Ticks As New Stopwatch
                 Ticks.Start()
                 Dim rxBuffer() As Byte = CType(ar.AsyncState, Byte())
-                If CustomDelimiters IsNot Nothing Then
+                If CustomDelimiters IsNot Nothing AndAlso CustomDelimiters.NumOfCharsAfterEndToRetrieve = 0 Then
                     ' Processes start/end delimited sentences
                     Dim TempString As String
                     TempString = BitConverter.ToString(rxBuffer, 0, rxBytes)
@@ -306,7 +311,7 @@ Public Class SATCPClient
 
                     ' Check if the end delimeter is reached. If so, process. else, just leave it to store
                     Dim EndDelimString As String = BitConverter.ToString(CustomDelimiters.EndBytes)
-                    If TempString.IndexOf(EndDelimString) >= 0 Then
+                    If PendingReceivedData.IndexOf(EndDelimString) >= 0 Then
                         ' At least one complete sentence may be received as a result of this newly received data
 
                         ' Loop through this dataset and extract any possible sentence
@@ -354,12 +359,14 @@ Public Class SATCPClient
                     UnusedBuffer.AddRange(TrimmedArray)
                     ' Search this buffer for complete sentences
                     Dim CustomSentenceData As BufferSearchReturnData = myCustomSencenceSearch(UnusedBuffer)
-                    ' Pass over any complete sentences which were found
-                    For Each NewCustomSentence As Byte() In CustomSentenceData.FoundStrings
-                        RaiseEvent NewDataReceived(Me, NewCustomSentence)
-                    Next
-                    ' Save the remaining buffer including new data plus any possible left over old data
-                    UnusedBuffer = CustomSentenceData.RemainingBuffer
+                    If CustomSentenceData IsNot Nothing Then
+                        ' Pass over any complete sentences which were found
+                        For Each NewCustomSentence As Byte() In CustomSentenceData.FoundStrings
+                            RaiseEvent NewDataReceived(Me, NewCustomSentence)
+                        Next
+                        ' Save the remaining buffer including new data plus any possible left over old data
+                        UnusedBuffer = CustomSentenceData.RemainingBuffer
+                    End If
                 Else
                     ' Need to strip the buffer down to the exact size of data recieved and push that out
                     Dim raw_result() As Byte = New Byte(rxBytes - 1) {}
@@ -378,7 +385,8 @@ Public Class SATCPClient
             ' Bypass errors and force reconnection if the socket wasnt actually closed but there is an error sending (otherwise the connection will just remain closed)
             SetStatus(ConnectionStatus.OnError)
             If Socket IsNot Nothing Then
-                Socket.Disconnect(True)
+                Socket.Close()
+                Socket = New Net.Sockets.Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
                 Thread.Sleep(5000)
                 Socket.BeginConnect(ClientSettings.RemoteEndPoint, AddressOf ConnectCallback, Nothing)
             End If
