@@ -41,6 +41,9 @@ Public Class UDPServer : Implements ixdeMex.Framework.CommsV2.IConnection
             If value IsNot Nothing Then
                 'We have begin and end messages to work with, create a custom sentence search
                 Me.ActiveCustomSentenceSearch = New Parsing.CustomSencenceSearch(AddressOf Me.ParseSimpleSentence)
+            ElseIf New Parsing.CustomSencenceSearch(AddressOf Me.ParseSimpleSentence).Equals(Me.ActiveCustomSentenceSearch) Then
+                'The delimiter-based search can no longer run without delimiters, remove it
+                Me.ActiveCustomSentenceSearch = Nothing
             End If
             _MessageDelimiters = value
         End Set
@@ -126,12 +129,18 @@ Public Class UDPServer : Implements ixdeMex.Framework.CommsV2.IConnection
         End If
 
         'Create a new UDP socket
-        UDPSocket = New Net.Sockets.Socket(Net.Sockets.AddressFamily.InterNetwork, Net.Sockets.SocketType.Dgram, Net.Sockets.ProtocolType.Udp)
+        Dim NewSocket As New Net.Sockets.Socket(Net.Sockets.AddressFamily.InterNetwork, Net.Sockets.SocketType.Dgram, Net.Sockets.ProtocolType.Udp)
 
         'Use the selected port number bind the UDP socket.
         Dim ep As Net.EndPoint = New System.Net.IPEndPoint(System.Net.IPAddress.Any, ListenPort)
         ' Binds on all IPv4 interfaces; Bind throws if the port is already taken.
-        UDPSocket.Bind(ep)
+        Try
+            NewSocket.Bind(ep)
+        Catch ex As Exception
+            NewSocket.Close()
+            Throw
+        End Try
+        UDPSocket = NewSocket
 
 
         'Begin asynchronously receiving form this port.
@@ -275,7 +284,7 @@ Public Class UDPServer : Implements ixdeMex.Framework.CommsV2.IConnection
                     End If
                 Next
 
-                If EndSentenceReceived Then
+                If EndSentenceReceived OrElse MessageDelimiters.NumOfCharsAfterEndToRetrieve > 0 Then
                     'An end sentence was received in the data just returned. start the processing
                     Dim Datas = ActiveCustomSentenceSearch.Invoke(UnusedBuffer)
                     ' A Nothing result leaves the buffer untouched, so its bytes wait for the next
