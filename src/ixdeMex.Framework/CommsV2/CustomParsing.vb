@@ -50,7 +50,7 @@ Public Class CustomParsing
         For Index = Buffer.Count - 1 To 0 Step -1
 
             'The start-present condition is not needed here, the start bytes are checked before the end bytes anyway.
-            If Buffer.Item(Index) = EndBytes(EndBytes.Length - 1) AndAlso Index >= StartBytes.Length Then
+            If Buffer.Item(Index) = EndBytes(EndBytes.Length - 1) AndAlso Index >= StartBytes.Length AndAlso Index >= EndBytes.Length - 1 Then
                 Dim EndBytesCount As Boolean = True
 
                 For Counter As Integer = 0 To EndBytes.Length - 1
@@ -103,6 +103,9 @@ Public Class CustomParsing
         'Start looking for the end indicating sentence
         Dim AcceptedMatches As List(Of AcceptedMatchLocation) = New List(Of AcceptedMatchLocation)
         For Each StartIndex As Integer In StartLocation
+            If AcceptedMatches.Count > 0 AndAlso StartIndex < AcceptedMatches(AcceptedMatches.Count - 1).EndIndex + EndBytes.Length + TrailingBytesToRetrieve Then
+                Continue For
+            End If
 
             For Index As Integer = StartIndex + StartBytes.Length To Buffer.Count - 1
                 If Buffer.Item(Index).Equals(EndBytes(0)) And Buffer.Count >= Index + (EndBytes.Length + TrailingBytesToRetrieve) Then
