@@ -150,7 +150,7 @@ Public Class SerialClient
         Try
             ActiveComPort.Write(BytesToSend, 0, BytesToSend.Length)
         Catch ex As Exception
-
+            Status = ConnectionStatus.OnError
         End Try
     End Sub
 
@@ -215,6 +215,7 @@ Public Class SerialClient
             RemoveHandler ActiveComPort.ErrorReceived, AddressOf ErrorReceivedHandler
 
             ActiveComPort.Close()
+            ActiveComPort = Nothing
         End If
 
     End Sub
@@ -228,7 +229,8 @@ Public Class SerialClient
         Dim incomingData(incomingSerialPort.BytesToRead - 1) As Byte
 
         ' BytesToRead of 0 gives a zero-length array, so both events can fire with no bytes.
-        incomingSerialPort.Read(incomingData, 0, incomingData.Length)
+        Dim bytesRead As Integer = incomingSerialPort.Read(incomingData, 0, incomingData.Length)
+        ReDim Preserve incomingData(bytesRead - 1)
 
         ' Fires for every chunk, before and regardless of any sentence search.
         RaiseEvent RawDataReceived(Me, incomingData)
