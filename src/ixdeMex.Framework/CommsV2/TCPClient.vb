@@ -263,8 +263,9 @@ Namespace CommsV2
         End Function
         Protected Sub ProcessHTTPNegotiationResponse(ByVal response() As Byte)
             Dim _ResponseString As String = System.Text.Encoding.ASCII.GetString(response)
-            'Should read: "HTTP/1.0 200 Connection established"
-            If _ResponseString.Contains("Connection established") Then
+            'Typically reads: "HTTP/1.0 200 Connection established"
+            Dim _StatusParts() As String = _ResponseString.Split(New Char() {" "c, ControlChars.Cr, ControlChars.Lf})
+            If _StatusParts.Length > 1 AndAlso _StatusParts(0).StartsWith("HTTP/", StringComparison.OrdinalIgnoreCase) AndAlso _StatusParts(1) = "200" Then
                 Me.CurrentProxyState = ProxyState.Open
                 Me.Status = ConnectionStatus.Connected
             Else
@@ -286,6 +287,7 @@ Namespace CommsV2
             End If
             If ConnectSynchronously = True Then
                 Dim SocketToBind As New Net.Sockets.Socket(Net.Sockets.AddressFamily.InterNetwork, Net.Sockets.SocketType.Stream, Net.Sockets.ProtocolType.Tcp)
+                Try
                 If ProxyServer Is Nothing Then
                     SocketToBind.Connect(RemoteEndPoint)
                     Status = ConnectionStatus.Connected
@@ -307,7 +309,7 @@ Namespace CommsV2
                         End If
                         ' The buffer is sized to the bytes available at this moment.
                         Dim _Buffer(SocketToBind.Available - 1) As Byte
-                        SocketToBind.Receive(_Buffer, 0, SocketToBind.Available, SocketFlags.None)
+                        SocketToBind.Receive(_Buffer, 0, _Buffer.Length, SocketFlags.None)
                         ProcessSOCKS5NegotiationResponse(SocketToBind, _Buffer)
                         'If the return value is auth, get a response.
                         If CurrentProxyState = ProxyState.Authenticating Then
@@ -320,7 +322,7 @@ Namespace CommsV2
                                 Throw New Exception("No reponse from proxy server.")
                             End If
                             Dim _ResponseBuffer(SocketToBind.Available - 1) As Byte
-                            SocketToBind.Receive(_ResponseBuffer, 0, SocketToBind.Available, SocketFlags.None)
+                            SocketToBind.Receive(_ResponseBuffer, 0, _ResponseBuffer.Length, SocketFlags.None)
                             ProcessSOCKS5AuthenticationResponse(SocketToBind, _ResponseBuffer)
                         End If
                         'If everything is OK, we should get the final response here.
@@ -333,7 +335,7 @@ Namespace CommsV2
                             Throw New Exception("No reponse from proxy server.")
                         End If
                         Dim _ConnectionResponseBuffer(SocketToBind.Available - 1) As Byte
-                        SocketToBind.Receive(_ConnectionResponseBuffer, 0, SocketToBind.Available, SocketFlags.None)
+                        SocketToBind.Receive(_ConnectionResponseBuffer, 0, _ConnectionResponseBuffer.Length, SocketFlags.None)
                         ProcessSOCKS5ConnectionResponse(_ConnectionResponseBuffer)
                     ElseIf Me.ProxyServer.ServerType = ProxyServerType.HTTP Then
                         ' This throws with the socket already connected to the proxy.
@@ -341,6 +343,10 @@ Namespace CommsV2
                     End If
 
                 End If
+                Catch
+                    SocketToBind.Close()
+                    Throw
+                End Try
                 ' ActiveSocket is assigned before the first receive is armed.
                 Me.ActiveSocket = SocketToBind
                 SocketToBind.BeginReceive(ReceiveBuffer, 0, ReceiveBuffer.Length, SocketFlags.None, AddressOf ReceiveCallback, SocketToBind)
@@ -367,6 +373,7 @@ Namespace CommsV2
                 Try
                     ' Only exceptions from starting the send are handled here. Failures after that
                     ' arrive in SendCallback.
+                    If BytesToSend.Length = 0 Then Exit Sub
                     ActiveSocket.BeginSend(BytesToSend, 0, BytesToSend.Length, SocketFlags.None, AddressOf SendCallback, ActiveSocket)
                 Catch ex As Exception
                     ShutdownBadSocket(ActiveSocket)
@@ -387,6 +394,7 @@ Namespace CommsV2
 
         Private Sub ConnectCallback(ByVal ar As IAsyncResult)
             If IsShutdown = True Then
+                DirectCast(ar.AsyncState, Net.Sockets.Socket).Close()
                 Exit Sub
             End If
             Dim SocketBoundToEvent As Net.Sockets.Socket = Nothing
@@ -476,6 +484,11 @@ Namespace CommsV2
                     ActiveSocket.BeginReceive(ReceiveBuffer, 0, 1024, SocketFlags.None, AddressOf ReceiveCallback, ActiveSocket)
                 End If
             Catch ex As Exception
+                If SocketBoundToEvent IsNot Nothing AndAlso ActiveSocket IsNot Nothing AndAlso ActiveSocket IsNot SocketBoundToEvent Then
+                    'A socket from an earlier connection; the current connection is unaffected.
+                    SocketBoundToEvent.Close()
+                    Exit Sub
+                End If
                 'If Fail shutdown the bad socket and restart
                 ShutdownBadSocket(SocketBoundToEvent)
                 'Now we restart
@@ -543,7 +556,7 @@ Namespace CommsV2
         Private Sub ReconnectNow()
             Dim RetryCount As Integer = 0
             Dim LaunchesSuccessful As Boolean = False
-            While RetryCount < 5 And LaunchesSuccessful = False
+            While RetryCount < 5 And LaunchesSuccessful = False And IsShutdown = False
                 RetryCount += 1
                 Status = ConnectionStatus.Connecting
                 Dim ReconnectSocket As New Net.Sockets.Socket(System.Net.Sockets.AddressFamily.InterNetwork, System.Net.Sockets.SocketType.Stream, System.Net.Sockets.ProtocolType.Tcp)
@@ -556,6 +569,7 @@ Namespace CommsV2
 
                     LaunchesSuccessful = True
                 Catch ex As Exception
+                    ReconnectSocket.Close()
                     'probably host or network down. Wait, then try again
                     Threading.Thread.Sleep(2500)
                 End Try
