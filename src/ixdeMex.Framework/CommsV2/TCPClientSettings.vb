@@ -29,11 +29,12 @@ Public Class TCPClientSettings
     End Sub
 
     Public Sub New(XMLSerializedObject As String)
-        ' Only RemoteHost and RemotePort are copied from the XML. ConnectSynchronously and
-        ' ProxyServer keep their defaults here.
+        ' RemoteHost, RemotePort, ConnectSynchronously and ProxyServer are copied from the XML.
         Dim oClientSettins = Serialization.XMLSerialization.LoadFromXMLString(Of TCPClientSettings)(XMLSerializedObject)
         Me.RemoteHost = oClientSettins.RemoteHost
         Me.RemotePort = oClientSettins.RemotePort
+        Me.ConnectSynchronously = oClientSettins.ConnectSynchronously
+        Me.ProxyServer = oClientSettins.ProxyServer
     End Sub
 
 #End Region
