@@ -143,11 +143,15 @@ Public Class TCPMiniClient
         Dim NewSocket As New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
 
         ' Blocks the calling thread until connected. A failure throws out of Start.
-        NewSocket.Connect(RemoteEndPoint)
-        ' StatusChanged fires before ActiveSocket is assigned, so handlers see IPAddress as "" and
-        ' Send does nothing.
-        Status = ConnectionStatus.Connected
+        Try
+            NewSocket.Connect(RemoteEndPoint)
+        Catch
+            NewSocket.Close()
+            Throw
+        End Try
+        ' ActiveSocket is assigned before StatusChanged fires, so handlers can Send and read IPAddress.
         ActiveSocket = NewSocket
+        Status = ConnectionStatus.Connected
 
         ' Start listening for data ASAP 
         NewSocket.BeginReceive(ReceiveBuffer, 0, ReceiveBuffer.Length, SocketFlags.None, AddressOf ReceiveCallback, NewSocket)
@@ -293,10 +297,9 @@ Public Class TCPMiniClient
                 While intIndex >= 0
                     ' Only the new chunk is scanned. With EndBytes {13, 10}, a chunk ending 13, 10
                     ' matches. A chunk ending in a lone 13 followed by a chunk starting with 10
-                    ' also matches, through index 0. EndBytes needs at least two bytes once a
-                    ' match occurs past index 0.
+                    ' also matches, through index 0. A single end byte matches wherever it occurs.
                     If NewBytes(intIndex) = MessageDelimiters.EndBytes(MessageDelimiters.EndBytes.Length - 1) Then
-                        If intIndex >= 1 AndAlso NewBytes(intIndex - 1) = MessageDelimiters.EndBytes(MessageDelimiters.EndBytes.Length - 2) Then
+                        If intIndex >= 1 AndAlso (MessageDelimiters.EndBytes.Length = 1 OrElse NewBytes(intIndex - 1) = MessageDelimiters.EndBytes(MessageDelimiters.EndBytes.Length - 2)) Then
                             FullStringReceived = True
                         ElseIf intIndex = 0 Then
                             FullStringReceived = True
