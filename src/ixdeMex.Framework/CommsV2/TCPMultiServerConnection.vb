@@ -77,6 +77,12 @@ Namespace CommsV2
             'Stop the receive and send callbacks from processing any further data.
             IsShutdown = True
 
+            'Stop the inactivity timer.
+            If InactivityTimer IsNot Nothing Then
+                InactivityTimer.Dispose()
+                InactivityTimer = Nothing
+            End If
+
             'Shut down the active socket.
             If ActiveSocket IsNot Nothing Then
                 If ActiveSocket.Connected Then
