@@ -241,8 +241,8 @@ Public Class TCPServer
         ' Up to 5 pending connections queue until AcceptCallback takes them. While a client is
         ' active, each one taken is rejected.
         Listener.Listen(5)
-        ' Every failure path calls BeginAccept again, so the server keeps listening after a client
-        ' is lost.
+        ' AcceptCallback calls BeginAccept again after each accept, so one accept stays pending and
+        ' the server keeps listening after a client is lost.
         Listener.BeginAccept(AddressOf AcceptCallback, Nothing)
         Status = ConnectionStatus.Listening
 
@@ -272,7 +272,7 @@ Public Class TCPServer
             Listener = Nothing
 
             'stop the inactivity timer
-            If InactivityTimerActive = True Then
+            If InactivityTimer IsNot Nothing Then
                 InactivityTimer.Dispose()
                 InactivityTimer = Nothing
             End If
@@ -303,7 +303,6 @@ Public Class TCPServer
                 ActiveSocket = Nothing
             End If
             Status = ConnectionStatus.Listening
-            Listener.BeginAccept(AddressOf AcceptCallback, Nothing)
         End Try
     End Sub
 
@@ -340,12 +339,13 @@ Public Class TCPServer
                 Status = ConnectionStatus.Connected
             Else
                 'already connected, drop the connection and shame on the connector.
+                Dim RejectedEndPoint As System.Net.IPEndPoint = DirectCast(TempSocket.RemoteEndPoint, System.Net.IPEndPoint)
                 If TempSocket.Connected Then
                     TempSocket.Shutdown(SocketShutdown.Both)
                 End If
                 TempSocket.Close()
                 TempSocket.Dispose()
-                RaiseEvent NewConnectionRejected(DirectCast(TempSocket.RemoteEndPoint, System.Net.IPEndPoint), "A connection is already active with: " & ActiveSocket.RemoteEndPoint.ToString)
+                RaiseEvent NewConnectionRejected(RejectedEndPoint, "A connection is already active with: " & ActiveSocket.RemoteEndPoint.ToString)
             End If
 
             'get the next connection coming in (after a drop or a rejected connection)
@@ -413,7 +413,6 @@ Public Class TCPServer
                 TempSocket.Dispose()
             End If
             Status = ConnectionStatus.Listening
-            Listener.BeginAccept(AddressOf AcceptCallback, Nothing)
         End Try
     End Sub
 
@@ -443,7 +442,6 @@ Public Class TCPServer
                     TempSocket.Dispose()
                 End If
                 Status = ConnectionStatus.Listening
-                Listener.BeginAccept(AddressOf AcceptCallback, Nothing)
             Else
                 'save the most recent data receive event
                 LastDataEpoch = Date.Now
@@ -463,6 +461,7 @@ Public Class TCPServer
                 RaiseEvent RawDataReceived(Me, ResultBytes)
 
                 'restart receive
+                If IsShutdown Then Exit Sub
                 ActiveSocket.BeginReceive(ReceiveBuffer, 0, ReceiveBuffer.Length, SocketFlags.None, AddressOf ReceiveCallback, ActiveSocket)
 
             End If
@@ -481,7 +480,6 @@ Public Class TCPServer
                 TempSocket.Dispose()
             End If
             Status = ConnectionStatus.Listening
-            Listener.BeginAccept(AddressOf AcceptCallback, Nothing)
         End Try
     End Sub
 
@@ -511,7 +509,7 @@ Public Class TCPServer
                 ' daylight-saving change does not trigger a drop. With a cutoff of 60 and a tick
                 ' every 5 s, a drop comes just over 60 s after the last activity plus up to one
                 ' tick.
-                If DateDiff(DateInterval.Second, LastDataReceiptEpoch, Date.Now.ToUniversalTime) > InactivityCutoff Then
+                If ActiveSocket IsNot Nothing AndAlso DateDiff(DateInterval.Second, LastDataReceiptEpoch, Date.Now.ToUniversalTime) > InactivityCutoff Then
 
                     'close the port
                     Status = ConnectionStatus.Closed
@@ -524,7 +522,6 @@ Public Class TCPServer
                         ActiveSocket = Nothing
                     End If
                     Status = ConnectionStatus.Listening
-                    Listener.BeginAccept(AddressOf AcceptCallback, Nothing)
 
                 End If
 
