@@ -11,15 +11,19 @@ Public Class Helpers
         Try
             'This query works for laptops over rated with multiple network adapters in Windows 7. 
             'The query used in the CodeProject Article results in grabbing the wrong IP address.
-            Dim oSearcher As New Management.ManagementObjectSearcher("SELECT * FROM Win32_NetworkAdapterConfiguration")
-            Dim oCol As Management.ManagementObjectCollection = oSearcher.Get()
+            Using oSearcher As New Management.ManagementObjectSearcher("SELECT * FROM Win32_NetworkAdapterConfiguration")
+            Using oCol As Management.ManagementObjectCollection = oSearcher.Get()
             For Each oReturn As Management.ManagementBaseObject In oCol
+                Using oReturn
                 ' The first IP-enabled adapter wins, and its first listed address is returned. Any
                 ' WMI failure, or no enabled adapter, gives an empty string.
                 If CBool(oReturn("IPEnabled")) Then
                     Return CType(oReturn("IPAddress"), String())(0)
                 End If
+                End Using
             Next
+            End Using
+            End Using
             Return ""
         Catch
             Return ""
