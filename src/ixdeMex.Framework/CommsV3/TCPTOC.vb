@@ -124,19 +124,26 @@ Public MustInherit Class TCPServer
     ''' <param name="port">The port to listen on</param>
     ''' <remarks></remarks>
     Public Sub Start(ByVal port As Integer)
-        ' Check if data had previously been set up
-        _ListenPort = port
-
         ' Ensure that a duplicate start is not attempted
         If ListenerSocket IsNot Nothing Then
             Throw New Exception("Error: Duplicate startup. Please call shutdown before calling start again.")
         End If
 
+        ' Check if data had previously been set up
+        _ListenPort = port
+
         ' Set up a new listen socket
         ListenerSocket = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
-        ListenerSocket.Bind(New IPEndPoint(System.Net.IPAddress.Any, ListenPort))
-        ListenerSocket.Listen(5)
-        ListenerSocket.BeginAccept(AddressOf AcceptCallback, Nothing)
+        Try
+            ListenerSocket.Bind(New IPEndPoint(System.Net.IPAddress.Any, ListenPort))
+            ListenerSocket.Listen(5)
+            ListenerSocket.BeginAccept(AddressOf AcceptCallback, Nothing)
+        Catch
+            ListenerSocket.Close()
+            ListenerSocket = Nothing
+            _ListenPort = 0
+            Throw
+        End Try
         Status = ConnectionStatus.Listening
 
     End Sub
