@@ -119,9 +119,14 @@ Public Module TypeConverter
         Dim addMethod As Reflection.MethodInfo = destinationType.GetMethod("Add")
 
         For Each sourceObject As Object In sourceCollection
-            ' The element type is the first generic argument, e.g. List(Of B) gives B. Each
-            ' element is converted through Convert, so B needs a parameterless constructor.
-            Dim convertedObject As Object = Convert(sourceObject, destinationType.GetGenericArguments().First())
+            ' The element type is the first generic argument, e.g. List(Of B) gives B. Primitive and
+            ' String elements are copied directly; other elements are converted through Convert, so
+            ' B needs a parameterless constructor.
+            Dim elementType As Type = destinationType.GetGenericArguments().First()
+            Dim convertedObject As Object = sourceObject
+            If Not (elementType.IsPrimitive OrElse elementType Is GetType(String)) Then
+                convertedObject = Convert(sourceObject, elementType)
+            End If
             addMethod.Invoke(destinationCollection, New Object() {convertedObject})
         Next
     End Sub
