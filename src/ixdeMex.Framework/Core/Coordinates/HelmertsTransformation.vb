@@ -211,7 +211,7 @@ Namespace Core.Coordinates
                     Next
 
                     'Remove the outliers if required
-                    If Math.Abs(LargestOutlier.ResidX) > RejectXResidualThreshold Or Math.Abs(LargestOutlier.ResidY) > RejectYResidualThreshold Or Math.Abs(LargestOutlier.ResidZ) > RejectZResidualThreshold Then
+                    If LargestOutlier IsNot Nothing AndAlso (Math.Abs(LargestOutlier.ResidX) > RejectXResidualThreshold Or Math.Abs(LargestOutlier.ResidY) > RejectYResidualThreshold Or Math.Abs(LargestOutlier.ResidZ) > RejectZResidualThreshold) Then
                         'This point exceeds the allowed threshold
                         CopyOfCoordPairs.Remove(LargestOutlier.InputPair)
                         FoundInvalidPoint = True
