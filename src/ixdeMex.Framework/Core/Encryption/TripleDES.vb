@@ -100,24 +100,29 @@ Namespace Core.Encryption
 
       Public Shared Function Decrypt(ByVal InputBytes() As Byte, ByVal Key As Byte(), ByVal IV As Byte()) As Byte()
 
-         ' Create a crypto-transform object for decrypting.
-         Dim tripleDESDecrypt As ICryptoTransform = (New TripleDESCryptoServiceProvider).CreateDecryptor(Key, IV)
-         ' We need an output stream.
-         Dim output As New System.IO.MemoryStream
-         ' This will do the decrypting while it writes to the output stream.
-         Dim cryptostream As New CryptoStream(output, tripleDESDecrypt, CryptoStreamMode.Write)
-         ' Write the encrypted data to the output stream.
-         cryptostream.Write(InputBytes, 0, InputBytes.Length)
-         ' Signal the processing is complete
-         cryptostream.FlushFinalBlock()
-         ' Reset the output stream for reading.
-         output.Position = 0
-         Dim bytes As Byte()
-         ReDim bytes(CInt(output.Length) - 1)
-         ' Read the data from the output stream into the bytes array.
-         output.Read(bytes, 0, CInt(output.Length))
-         cryptostream.Close()
-         Return bytes
+         Using provider As New TripleDESCryptoServiceProvider
+            ' Create a crypto-transform object for decrypting.
+            Using tripleDESDecrypt As ICryptoTransform = provider.CreateDecryptor(Key, IV)
+               ' We need an output stream.
+               Using output As New System.IO.MemoryStream
+                  ' This will do the decrypting while it writes to the output stream.
+                  Using cryptostream As New CryptoStream(output, tripleDESDecrypt, CryptoStreamMode.Write)
+                     ' Write the encrypted data to the output stream.
+                     cryptostream.Write(InputBytes, 0, InputBytes.Length)
+                     ' Signal the processing is complete
+                     cryptostream.FlushFinalBlock()
+                     ' Reset the output stream for reading.
+                     output.Position = 0
+                     Dim bytes As Byte()
+                     ReDim bytes(CInt(output.Length) - 1)
+                     ' Read the data from the output stream into the bytes array.
+                     output.Read(bytes, 0, CInt(output.Length))
+                     cryptostream.Close()
+                     Return bytes
+                  End Using
+               End Using
+            End Using
+         End Using
       End Function
 
    End Class
