@@ -68,17 +68,23 @@ Namespace Core.HTML
                   Dim DefaultHdr As String = CStr(k.GetValue("header"))
                   Dim DefaultFtr As String = CStr(k.GetValue("footer"))
 
-                  k.SetValue("header", "")
-                  k.SetValue("footer", "")
+                  Try
+                     k.SetValue("header", "")
+                     k.SetValue("footer", "")
 
-                  _CurrentAction.Invoke()
-
-                  If Not DefaultHdr Is Nothing Then
-                     k.SetValue("header", DefaultHdr)
-                  End If
-                  If Not DefaultFtr Is Nothing Then
-                     k.SetValue("footer", DefaultFtr)
-                  End If
+                     _CurrentAction.Invoke()
+                  Finally
+                     If Not DefaultHdr Is Nothing Then
+                        k.SetValue("header", DefaultHdr)
+                     Else
+                        k.DeleteValue("header", False)
+                     End If
+                     If Not DefaultFtr Is Nothing Then
+                        k.SetValue("footer", DefaultFtr)
+                     Else
+                        k.DeleteValue("footer", False)
+                     End If
+                  End Try
                Else
                   Console.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " - HTMLPrinter: Could Not Remove Header and Footer")
                   _CurrentAction.Invoke()
