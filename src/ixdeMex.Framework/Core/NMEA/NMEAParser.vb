@@ -32,6 +32,7 @@ Public Class NMEAParser
             checksum = checksum Xor nmeaBytes(i)
         Next
 
+        If nmeaMessage.Length < 4 Then Return False
         Dim HexChecksum = nmeaMessage.Substring(nmeaMessage.Length - 4, 2)
         ' BitConverter gives two uppercase hex digits, so a lowercase checksum never matches.
         Dim ComputedChecksum = BitConverter.ToString(New Byte() {checksum})
