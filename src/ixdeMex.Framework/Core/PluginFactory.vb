@@ -36,6 +36,7 @@ Public Class PluginFactory
             ' whose path contains it lets every DLL through.
             For Each f As IO.FileInfo In BaseDir.GetFiles("*.dll", IO.SearchOption.AllDirectories)
                 If InStr(f.FullName, "ixdeMex", CompareMethod.Text) > 0 Then
+                    Try
                     ' An assembly loaded with LoadFrom stays loaded for the life of the AppDomain.
                     Dim _Asm As Reflection.Assembly = Reflection.Assembly.LoadFrom(f.FullName)
 
@@ -52,6 +53,8 @@ Public Class PluginFactory
                         End If
 
                     Next
+                    Catch ex As Exception
+                    End Try
                 End If
             Next
         Catch ex As Exception
@@ -94,9 +97,9 @@ Public Class PluginFactory
         End If
         Dim AppDirectory As New IO.DirectoryInfo(BaseDirectoryPath)
         Dim Results As New List(Of String)
-        ' There is no Try here. A DLL that fails to load or enumerate its types throws to the
-        ' caller.
+        ' The Try is per file, so a DLL that fails to load or enumerate its types is skipped.
         For Each f As IO.FileInfo In AppDirectory.GetFiles("*.dll", IO.SearchOption.AllDirectories)
+            Try
             For Each _type As Type In Assembly.LoadFrom(f.FullName).GetTypes()
                 ' The interface is matched by name, e.g. "IcGeoTarget". A class found in several
                 ' DLLs is listed more than once.
@@ -106,6 +109,8 @@ Public Class PluginFactory
                     End If
                 End If
             Next
+            Catch ex As Exception
+            End Try
         Next
         Return Results
     End Function
