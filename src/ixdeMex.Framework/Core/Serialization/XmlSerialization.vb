@@ -21,9 +21,12 @@ Public Class XMLSerialization
     Dim serializer As New XmlSerializer(GetType(T))
     Dim ObjectReturned As T
     Dim reader As TextReader = New StreamReader(FileNameToOpen)
-    ObjectReturned = CType(serializer.Deserialize(reader), T)
-    reader.Close()
-    reader.Dispose()
+    Try
+      ObjectReturned = CType(serializer.Deserialize(reader), T)
+    Finally
+      reader.Close()
+      reader.Dispose()
+    End Try
     Return ObjectReturned
 
   End Function
@@ -43,15 +46,18 @@ Public Class XMLSerialization
       strDir = strDir & srArray(cnter) & "\"
     Next
 
-    If Not Directory.Exists(strDir) Then
+    If strDir <> "" AndAlso Not Directory.Exists(strDir) Then
       MkDir(strDir)
     End If
 
     Dim serializer As New XmlSerializer(GetType(ObjectType))
     Dim writer As TextWriter = New StreamWriter(FileNameToSave)
-    serializer.Serialize(writer, ObjectToSave)
-    writer.Close()
-    writer.Dispose()
+    Try
+      serializer.Serialize(writer, ObjectToSave)
+    Finally
+      writer.Close()
+      writer.Dispose()
+    End Try
 
   End Sub
 
