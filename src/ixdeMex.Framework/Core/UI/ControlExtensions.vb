@@ -20,8 +20,10 @@ Public Module ControlHelper
 
     Dim controlOutput As New List(Of Control)
     For Each cntrl In form.Controls
-      controlOutput.AddRange(GetControls(CType(cntrl, Control)))
-      controlOutput.Add(CType(cntrl, Control))
+      controlOutput.AddRange(GetControls(CType(cntrl, Control), limitByType))
+      If limitByType Is Nothing OrElse limitByType.IsInstanceOfType(cntrl) Then
+        controlOutput.Add(CType(cntrl, Control))
+      End If
     Next
     Return controlOutput
 
