@@ -52,7 +52,7 @@ Public Module Binary
     If sentCount < 8 Then
       Do Until sentCount >= 8
         sentCount += 1
-        processingByte <<= 1
+        processingByte >>= 1
       Loop
       byteList.Add(processingByte)
     End If
