@@ -36,7 +36,7 @@ Public Class Modbus
         End If
 
         'Build a request:
-        Me.TransactionID += 1US
+        Me.TransactionID = CUShort((CInt(Me.TransactionID) + 1) And &HFFFF)
         Dim requestBytes() As Byte = Me.BuildRequest(Me.TransactionID, slaveAddress, functionCode, registerAddress, registersRequired)
 
         'Build a transaction record to keep track of request/response:
@@ -47,7 +47,11 @@ Public Class Modbus
         newTransaction.CompletionSource = New TaskCompletionSource(Of ModbusResponse)
         Me.PendingTransactions.Add(newTransaction)
         'Remove any orphaned requests from the pending transaction list:
-        Me.PendingTransactions.RemoveAll(Function(x) Now.ToUniversalTime.Subtract(x.RequestEpoch).Ticks >= (TimeSpan.TicksPerSecond * 60))
+        Dim sweepTime As DateTime = Now.ToUniversalTime
+        For Each orphan As ModbusTransaction In Me.PendingTransactions.Where(Function(x) sweepTime.Subtract(x.RequestEpoch).Ticks >= (TimeSpan.TicksPerSecond * 60)).ToList()
+            orphan.CompletionSource.TrySetException(New ModbusException("Error: Modbus request timed out."))
+        Next
+        Me.PendingTransactions.RemoveAll(Function(x) sweepTime.Subtract(x.RequestEpoch).Ticks >= (TimeSpan.TicksPerSecond * 60))
 
         'bang it out:
         currConn.Send(requestBytes)
@@ -94,7 +98,14 @@ Public Class Modbus
             End If
 
         Catch ex As Exception
-
+            If newData IsNot Nothing AndAlso newData.Length >= 2 Then
+                Dim failedID As UInt16 = BitConverter.ToUInt16({newData(1), newData(0)}, 0)
+                Dim failedTrans As ModbusTransaction = Me.PendingTransactions.Where(Function(x) x.TransactionID = failedID).FirstOrDefault
+                If failedTrans IsNot Nothing Then
+                    failedTrans.CompletionSource.TrySetException(ex)
+                    Me.PendingTransactions.Remove(failedTrans)
+                End If
+            End If
         End Try
     End Sub
 
