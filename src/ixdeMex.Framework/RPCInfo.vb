@@ -62,6 +62,7 @@ Public Class RPCInfo
 	End Sub
     Public Sub Dispose()
       Me.FunctionName = Nothing
+      If Me.ResetEvent IsNot Nothing Then Me.ResetEvent.Close()
       Me.ResetEvent = Nothing
       Me.StateObject = Nothing
     End Sub
