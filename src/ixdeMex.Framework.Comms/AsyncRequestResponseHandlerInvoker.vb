@@ -18,11 +18,11 @@ Public Class AsyncRequestResponseHandlerInvoker
             ' synchronization context while this thread waits on it.
             Return CType(handler, IAsyncRequestResponseHandler).GetResponseAsync(request).ConfigureAwait(False).GetAwaiter.GetResult
         Catch ex As Exception
-            ' An exception that has an inner exception is rethrown as that inner exception.
+            ' An exception that has an inner exception is rethrown as it is, inner exception included.
             If ex.InnerException Is Nothing Then
                 Throw ex
             Else
-                Throw ex.InnerException
+                Throw
             End If
         End Try
     End Function
