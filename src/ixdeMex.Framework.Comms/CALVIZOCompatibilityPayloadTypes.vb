@@ -11,7 +11,7 @@ Public Class CALVIZOCompatibilityPayloadTypes
         If targetType.IsGenericType Then
             Dim iBrace As Integer = name.IndexOf("["c)
             If iBrace <= 0 Then Return name
-            Dim totalGenerics As String = String.Join(",", targetType.GetGenericArguments().Select(Function(x) x.FullName))
+            Dim totalGenerics As String = String.Join(":", targetType.GetGenericArguments().Select(Function(x) x.FullName))
             name = String.Format("{0}:{1}", name.Substring(0, iBrace), totalGenerics)
         End If
         Return name
