@@ -106,7 +106,7 @@ Public Class CALVIZOPayloadFormatter
 
 #Region " Helper methods... "
     Private Sub AddMethodName(ByVal payloadBytes As List(Of Byte), ByVal methodName As String)
-        Dim lenFunctionName As Byte = methodName.Length
+        Dim lenFunctionName As Byte = Text.Encoding.UTF8.GetByteCount(methodName)
         payloadBytes.Add(lenFunctionName)
         payloadBytes.AddRange(Text.Encoding.UTF8.GetBytes(methodName))
     End Sub
