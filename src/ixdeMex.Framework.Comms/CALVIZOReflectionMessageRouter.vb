@@ -82,7 +82,7 @@ Public Class CALVIZOReflectionMessageRouter
         _target = target
         _targetType = target.GetType()
 
-        Dim methods = _targetType.GetMethods(BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+        Dim methods = _targetType.GetMethods(BindingFlags.Instance Or BindingFlags.Public)
         _availableMethods = methods.GroupBy(Function(x) x.Name).ToDictionary(Function(x) x.Key, Function(x) x.Select(Function(y) New MethodDescriptor(y)).ToList())
 
         Dim fields = _targetType.GetFields(BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
