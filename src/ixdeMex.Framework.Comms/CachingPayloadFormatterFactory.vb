@@ -16,11 +16,13 @@ Public Class CachingPayloadFormatterFactory
         Dim result As IPayloadFormatter = Nothing
 
         '' try to get from cache...
+        SyncLock _Cache
         If (_Cache.TryGetValue(format, result) = False) Then
             '' cache miss....create using source and store in cache....
             result = _SourceFactory.Create(format)
             _Cache(format) = result
         End If
+        End SyncLock
 
         Return result
     End Function
