@@ -7,7 +7,7 @@ Public Module CustomParsing
         Dim Bytesremove As Integer = 0
 
         'First find Start bytes (Faster than finding End bytes and probably more accurate)
-        Dim SentenceStartIndex As Integer = -1
+        Dim SentenceStartIndex As Integer = If(StartBytes Is Nothing OrElse StartBytes.Count = 0, 0, -1)
         If StartBytes IsNot Nothing Then
             If StartBytes.Count > 0 Then
                 SentenceStartIndex = LocalBuffer _
@@ -20,6 +20,7 @@ Public Module CustomParsing
         'Now find End bytes
         Dim SentenceEndIndex As Integer = LocalBuffer _
                     .FindAllIndexOf(EndBytes) _
+                    .Where(Function(i) i >= SentenceStartIndex) _
                     .DefaultIfEmpty(-1) _
                     .First()
 
@@ -27,7 +28,7 @@ Public Module CustomParsing
             'At least a partial or full sentence has been found
             If SentenceEndIndex > -1 Then
                 'A full sentence has been found
-                Dim SubBuff As List(Of Byte) = LocalBuffer.SubList(SentenceStartIndex, SentenceEndIndex + NumOfCharsAfterEndToRetrieve)
+                Dim SubBuff As List(Of Byte) = LocalBuffer.SubList(SentenceStartIndex, SentenceEndIndex - SentenceStartIndex + EndBytes.Length + NumOfCharsAfterEndToRetrieve)
                 Dim FoundString As Byte() = SubBuff.ToArray
                 FoundStrings.Add(FoundString)
                 Bytesremove = SentenceEndIndex + EndBytes.Length + NumOfCharsAfterEndToRetrieve
@@ -37,7 +38,7 @@ Public Module CustomParsing
             End If
         Else
             'No start of sentence found, ignore the full sentence and remove the end bytes index
-            Bytesremove = SentenceEndIndex + EndBytes.Length + NumOfCharsAfterEndToRetrieve
+            Bytesremove = If(SentenceEndIndex > -1, SentenceEndIndex + EndBytes.Length + NumOfCharsAfterEndToRetrieve, 0)
         End If
 
         Dim RemainingBuffer As List(Of Byte) = If(Bytesremove <= 0, LocalBuffer, LocalBuffer.SubList(Bytesremove))
