@@ -46,7 +46,7 @@ Public Class CustomParsing
 		' Scans backward for the last complete end marker whose final byte has at least
 		' StartBytes.Length bytes before it.
 		For CheckEndByte = Buffer.Count - 1 To 0 Step -1
-			If Buffer(CheckEndByte).Equals(EndBytes(EndBytes.Length - 1)) AndAlso CheckEndByte >= StartBytes.Length Then 'If our selected character is the end of a potential end string AND we have enough characters before it to form a full start string in this point then lets check the rest of the possible string
+			If Buffer(CheckEndByte).Equals(EndBytes(EndBytes.Length - 1)) AndAlso CheckEndByte >= StartBytes.Length AndAlso CheckEndByte >= EndBytes.Length - 1 Then 'If our selected character is the end of a potential end string AND we have enough characters before it to form a full start string in this point then lets check the rest of the possible string
 				Dim MatchFound As Boolean = True
 				Dim CheckCharacter As Integer = 0
 				For CheckCharacter = 0 To EndBytes.Length - 1
