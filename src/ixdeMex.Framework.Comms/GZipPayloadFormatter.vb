@@ -30,17 +30,18 @@ Public Class GZipPayloadFormatter
     End Function
 
     Public Function UnformatPayload(ByVal payloadTypes As IPayloadTypes, ByVal serializer As IPayloadSerializer, ByVal bytes As Byte()) As RpcContext Implements IPayloadFormatter.UnformatPayload
+        Dim uncompressedByteArray As Byte() = Nothing
         Try
             Using ms As New MemoryStream(bytes)
                 Using msunCompressed As New MemoryStream()
                     Using gzip As New GZipStream(ms, CompressionMode.Decompress)
                         gzip.CopyTo(msunCompressed)
                     End Using
-                    Dim uncompressedByteArray As Byte() = msunCompressed.ToArray()
+                    uncompressedByteArray = msunCompressed.ToArray()
                     Return _InnerFormatter.UnformatPayload(payloadTypes, serializer, uncompressedByteArray)
                 End Using
             End Using
-        Catch ex As Exception
+        Catch ex As Exception When uncompressedByteArray Is Nothing
             Return _InnerFormatter.UnformatPayload(payloadTypes, serializer, bytes)
         End Try
 
