@@ -146,6 +146,7 @@ Public Class PayloadTypes
 
         Dim baseGenericTypeName As String = fullname.Substring(0, indexOfGeneric + 2)
         Dim payloadType As Type = GetTypeMapOrCoreTypeByName(baseGenericTypeName)
+        If payloadType Is Nothing Then Return Nothing
 
         Dim numGenerics As Integer = fullname.Substring(indexOfGeneric + 1, 1)
         Dim genericArguments(numGenerics - 1) As Type
