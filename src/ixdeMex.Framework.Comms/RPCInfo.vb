@@ -17,6 +17,7 @@ Public Class RPCInfo
 #Region " Clean Up "
     Public Sub Dispose()
         FunctionName = Nothing
+        If ResetEvent IsNot Nothing Then ResetEvent.Dispose()
         ResetEvent = Nothing
         StateObject = Nothing
     End Sub
