@@ -112,7 +112,7 @@ Public Class RequestRouter
         Dim response As IResponse =
             DirectCast(responseType.GetTypeInfo() _
                         .DeclaredConstructors _
-                        .FirstOrDefault(Function(x) x.GetParameters().Length = 0) _
+                        .FirstOrDefault(Function(x) Not x.IsStatic AndAlso x.GetParameters().Length = 0) _
                         .Invoke(Nothing), IResponse)
 
         response.Exception = New CommsException(ex)
