@@ -105,10 +105,10 @@ Public Class RpcClient
 
     Private Sub ProcessReceivedData(newDataBytes() As Byte)
         Dim pFrame As ProtocolFrame = Me._protocol.DecodeFrame(newDataBytes)
-        Me._payloadFormatterService.UnformatPayload(pFrame.PayloadFormat, pFrame.Payload)
-        If (pFrame.MessageType = MessageType.FunctionCall_ClientToServer OrElse pFrame.MessageType = MessageType.MethodCall_ClientToServer) Then
+        Dim rpcContext As RpcContext = Me._payloadFormatterService.UnformatPayload(pFrame.PayloadFormat, pFrame.Payload)
+        If (pFrame.MessageType = MessageType.FunctionReply_ServerToClient) Then
             Dim ptran As New RCPClientTransaction
-            Me._pendingTransactions.TryGetValue(pFrame.TransactionID, ptran)
+            If Me._pendingTransactions.TryRemove(pFrame.TransactionID, ptran) Then ptran.SetComplete(If(rpcContext.Parameters Is Nothing OrElse rpcContext.Parameters.Length = 0, Nothing, rpcContext.Parameters(0)))
 
         End If
     End Sub
@@ -122,18 +122,23 @@ Public Class RpcClient
         Dim transactID As Long = Interlocked.Increment(Me._transactionID)
         Dim tcs As New TaskCompletionSource(Of T)
         ' The reply value is cast to T only when the transaction is completed.
-        Dim tran As New RCPClientTransaction(transactID, DateTime.Now, Sub(value) tcs.SetResult(DirectCast(value, T)))
+        Dim tran As New RCPClientTransaction(transactID, DateTime.Now, Sub(value) tcs.TrySetResult(DirectCast(value, T)))
         Await Task.Run(Sub()
                            Dim context As New RpcContext(methodName, parameters)
                            Dim payload As Byte() = Me._payloadFormatterService.FormatPayload(Me._payloadFormat, context)
-                           Dim pFrame As New ProtocolFrame(MessageType.FunctionReply_ServerToClient, Me._payloadFormat, transactID, payload)
+                           Dim pFrame As New ProtocolFrame(MessageType.FunctionCall_ClientToServer, Me._payloadFormat, transactID, payload)
                            Dim encodeFrame As Byte() = Me._protocol.EncodeFrame(pFrame)
                            ' Registered before Send so a reply arriving at once finds its
                            ' transaction. An entry with the same number is replaced.
                            Me._pendingTransactions.AddOrUpdate(transactID, tran, Function(id, existing) tran)
                            Me._client.Send(encodeFrame)
                        End Sub, cancelToken)
-        Return Await tcs.Task
+        Using registration = cancelToken.Register(Sub()
+                                                      Me._pendingTransactions.TryRemove(transactID, Nothing)
+                                                      tcs.TrySetCanceled()
+                                                  End Sub)
+            Return Await tcs.Task
+        End Using
     End Function
 
 #End Region
