@@ -102,10 +102,15 @@ Public Class TCPMiniClient
 		' Connect blocks until it succeeds or throws. On failure no status is raised and
 		' ActiveSocket is left as it was.
 		If ProxyServer Is Nothing Then
-			ConnectedSocket.Connect(RemoteEndPoint)
-		Else
-			ConnectedSocket.Connect(ProxyEndPoint)
 			Try
+				ConnectedSocket.Connect(RemoteEndPoint)
+			Catch
+				ConnectedSocket.Close()
+				Throw
+			End Try
+		Else
+			Try
+				ConnectedSocket.Connect(ProxyEndPoint)
 				NegotiateSOCKS5Proxy(ConnectedSocket)
 			Catch
 				ConnectedSocket.Close()
@@ -115,7 +120,9 @@ Public Class TCPMiniClient
 		' The status is raised before ActiveSocket is assigned, so a StatusChanged handler that
 		' calls Send here does not reach the new socket.
 		Status = ConnectionStatus.Connected
+		Dim PreviousSocket As Socket = ActiveSocket
 		ActiveSocket = ConnectedSocket
+		If PreviousSocket IsNot Nothing Then PreviousSocket.Close()
 		' The socket is passed as state so the callback ends the receive on the socket it began
 		' on.
 		ConnectedSocket.BeginReceive(ReceiveBuffer, 0, ReceiveBuffer.Length, SocketFlags.None, AddressOf ReceiveCallback, ConnectedSocket)
@@ -154,6 +161,7 @@ Public Class TCPMiniClient
 		Dim TargetSocket As Socket = Nothing
 		Try
 			TargetSocket = ar.AsyncState
+			If ActiveSocket IsNot Nothing AndAlso TargetSocket IsNot ActiveSocket Then Exit Sub
 			Dim NumOfBytesRead As Integer = TargetSocket.EndReceive(ar)
 			' Zero bytes read means the remote side closed the connection.
 			If NumOfBytesRead = 0 Then
@@ -173,7 +181,8 @@ Public Class TCPMiniClient
 
 			' The next read is only issued after all handlers return, so slow handlers delay
 			' reception.
-			ActiveSocket.BeginReceive(ReceiveBuffer, 0, 1024, SocketFlags.None, AddressOf ReceiveCallback, ActiveSocket)
+			If IsShutdown OrElse TargetSocket IsNot ActiveSocket Then Exit Sub
+			TargetSocket.BeginReceive(ReceiveBuffer, 0, 1024, SocketFlags.None, AddressOf ReceiveCallback, TargetSocket)
 		Catch ex As Exception
 			ShutdownBadSocket(TargetSocket, 5000)
 		End Try
@@ -193,6 +202,7 @@ Public Class TCPMiniClient
 				ShutdownBadSocket(TargetSocket, 5000)
 			End If
 		Catch ex As Exception
+			If ActiveSocket IsNot Nothing AndAlso TargetSocket IsNot ActiveSocket Then Exit Sub
 			ShutdownBadSocket(TargetSocket, 5000, True)
 		End Try
 	End Sub
