@@ -17,7 +17,11 @@ Public Class TCPMultiServerConnection
     End Property
     Public ReadOnly Property IsRemote As Boolean Implements IServerConnection.IsRemote
         Get
-            Return IPAddress <> "127.0.0.1"
+            Dim Addr As System.Net.IPAddress = Nothing
+            If Not System.Net.IPAddress.TryParse(IPAddress, Addr) Then Addr = InitialRemoteAddress
+            If Addr Is Nothing Then Return True
+            If Addr.IsIPv4MappedToIPv6 Then Addr = Addr.MapToIPv4()
+            Return Not System.Net.IPAddress.IsLoopback(Addr)
         End Get
     End Property
     Public Property ActiveSocket As Socket = Nothing
@@ -26,6 +30,7 @@ Public Class TCPMultiServerConnection
     Public Property MessageDelimiters As ComDelimiters
     Public Property EventCounter As Long = 0
     Private InactivityTimer As Timer
+    Private InitialRemoteAddress As System.Net.IPAddress = Nothing
     Private ReceiveBuffer(10240 - 1) As Byte
     Public ReadOnly Property IPAddress As String
         Get
@@ -53,6 +58,12 @@ Public Class TCPMultiServerConnection
     End Property
     Sub New(newSocket As Socket)
         ActiveSocket = newSocket
+        Try
+            Dim EP As IPEndPoint = TryCast(newSocket.RemoteEndPoint, IPEndPoint)
+            If EP IsNot Nothing Then InitialRemoteAddress = EP.Address
+        Catch ex As Exception
+
+        End Try
     End Sub
     Public Sub Start()
         IsShutdown = False
@@ -66,6 +77,10 @@ Public Class TCPMultiServerConnection
     End Sub
     Public Sub Shutdown()
         IsShutdown = True
+        If InactivityTimer IsNot Nothing Then
+            InactivityTimer.Dispose()
+            InactivityTimer = Nothing
+        End If
         If ActiveSocket IsNot Nothing Then
             If ActiveSocket.Connected Then
                 ActiveSocket.Shutdown(SocketShutdown.Both)
