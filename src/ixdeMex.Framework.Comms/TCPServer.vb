@@ -35,6 +35,9 @@ Public Class TCPServer
                 'set custom sentence search to our simple sentence parser based on the encapsulation strings provided.
                 Me.ActiveCustomSentenceSearch = AddressOf ParseSimpleSentence
 
+            ElseIf Me.ActiveCustomSentenceSearch IsNot Nothing AndAlso Me.ActiveCustomSentenceSearch.Equals(New Func(Of List(Of Byte), BufferSearchReturnData)(AddressOf ParseSimpleSentence)) Then
+                'the simple sentence parser needs delimiters, so stop using it when they are cleared
+                Me.ActiveCustomSentenceSearch = Nothing
             End If
             Me._MessageDelimiters = value
         End Set
@@ -171,7 +174,7 @@ Public Class TCPServer
             Listener = Nothing
 
             'and close the inactivity timer (if ti exists)
-            If InactivityTimerActive Then
+            If InactivityTimer IsNot Nothing Then
                 InactivityTimer.Dispose()
                 InactivityTimer = Nothing
             End If
@@ -206,11 +209,8 @@ Public Class TCPServer
                 ActiveSocket = Nothing
             End If
 
-            'and immediatley retry to connect, keeping the connection open
+            'the accept re-armed in AcceptCallback stays pending, keeping the server listening
             Me.Status = ConnectionStatus.Listening
-            Listener.BeginAccept(
-                New AsyncCallback(AddressOf AcceptCallback),
-                Nothing)
         End Try
     End Sub
 
@@ -245,8 +245,8 @@ Public Class TCPServer
                 If ActiveSocket Is Nothing Then
 
                     'fire in the data received event
-                    NewSocket.BeginReceive(ReceiveBuffer, 0, ReceiveBuffer.Length, 0, New AsyncCallback(AddressOf ReceiveCallback), NewSocket)
                     Me.ActiveSocket = NewSocket
+                    NewSocket.BeginReceive(ReceiveBuffer, 0, ReceiveBuffer.Length, 0, New AsyncCallback(AddressOf ReceiveCallback), NewSocket)
 
                     'alert our users
                     RaiseEvent NewConnectionReceived(ActiveSocket.RemoteEndPoint)
@@ -281,7 +281,7 @@ Public Class TCPServer
                 Me.Status = ConnectionStatus.OnError
 
                 'close and dispose of the socket
-                Me.ActiveSocket = Nothing
+                If Me.ActiveSocket Is NewSocket Then Me.ActiveSocket = Nothing
                 If NewSocket IsNot Nothing Then
                     If NewSocket.Connected Then
                         Try
@@ -332,7 +332,7 @@ Public Class TCPServer
                 Me.Status = ConnectionStatus.OnError
 
                 'close and dispose of the socket
-                Me.ActiveSocket = Nothing
+                If Me.ActiveSocket Is NewSocket Then Me.ActiveSocket = Nothing
                 If NewSocket IsNot Nothing Then
                     If NewSocket.Connected Then
                         Try
@@ -347,11 +347,8 @@ Public Class TCPServer
                     NewSocket.Dispose()
                 End If
 
-                'and immediatley retry to connect, keeping the connection open
+                'the accept re-armed in AcceptCallback stays pending, keeping the server listening
                 Me.Status = ConnectionStatus.Listening
-                Listener.BeginAccept(
-                    New AsyncCallback(AddressOf AcceptCallback),
-                    Nothing)
 
             End Try
         End If
@@ -378,7 +375,7 @@ Public Class TCPServer
 
                 If BytesRead = 0 Then
                     ' Connection has been closed
-                    Me.ActiveSocket = Nothing
+                    If Me.ActiveSocket Is NewSocket Then Me.ActiveSocket = Nothing
                     'close and dispose of the socket
                     If NewSocket IsNot Nothing Then
                         If NewSocket.Connected Then
@@ -389,11 +386,8 @@ Public Class TCPServer
                         NewSocket.Dispose()
                     End If
 
-                    'and immediatley retry to connect, keeping the connection open
+                    'the accept re-armed in AcceptCallback stays pending, keeping the server listening
                     Me.Status = ConnectionStatus.Listening
-                    Listener.BeginAccept(
-                        New AsyncCallback(AddressOf AcceptCallback),
-                        Nothing)
 
                 Else
                     'assign the last know time a message of some kind (change doesn't matter) occured on the socket
@@ -409,7 +403,7 @@ Public Class TCPServer
                     RaiseEvent RawDataReceived(Me, NewBufferForUser)
 
                     ' Get the rest of the data.  
-                    ActiveSocket.BeginReceive(ReceiveBuffer, 0, ReceiveBuffer.Length, 0, New AsyncCallback(AddressOf ReceiveCallback), ActiveSocket)
+                    NewSocket.BeginReceive(ReceiveBuffer, 0, ReceiveBuffer.Length, 0, New AsyncCallback(AddressOf ReceiveCallback), NewSocket)
                 End If
 
             Catch ex As Exception
@@ -417,7 +411,7 @@ Public Class TCPServer
                 Me.Status = ConnectionStatus.OnError
 
                 'close and dispose of the socket
-                Me.ActiveSocket = Nothing
+                If Me.ActiveSocket Is NewSocket Then Me.ActiveSocket = Nothing
                 If NewSocket IsNot Nothing Then
                     If NewSocket.Connected Then
                         Try
@@ -432,11 +426,8 @@ Public Class TCPServer
                     NewSocket.Dispose()
                 End If
 
-                'and immediatley retry to connect, keeping the connection open
+                'the accept re-armed in AcceptCallback stays pending, keeping the server listening
                 Me.Status = ConnectionStatus.Listening
-                Listener.BeginAccept(
-                    New AsyncCallback(AddressOf AcceptCallback),
-                    Nothing)
 
             End Try
         End If
@@ -453,7 +444,12 @@ Public Class TCPServer
         If InactivityTimerActive Then
 
             'disable the timer while this thing runs
-            InactivityTimer.Change(Threading.Timeout.Infinite, Threading.Timeout.Infinite)
+            Dim ThisTimer As System.Threading.Timer = InactivityTimer
+            Try
+                If ThisTimer IsNot Nothing Then ThisTimer.Change(Threading.Timeout.Infinite, Threading.Timeout.Infinite)
+            Catch ex As ObjectDisposedException
+                Return
+            End Try
 
             Try
 
@@ -486,11 +482,10 @@ Public Class TCPServer
                         ActiveSocket = Nothing
                     End If
 
-                    'and immediatley retry to connect, keeping the connection open
+                    'the accept re-armed in AcceptCallback stays pending, keeping the server listening
                     Me.Status = ConnectionStatus.Listening
-                    Listener.BeginAccept(
-                        New AsyncCallback(AddressOf AcceptCallback),
-                        Nothing)
+                    'restart the inactivity count so this check waits for a full cutoff again
+                    Me.LastDataReceiptEpoch = ThisEpoch
 
                 End If
             Catch ex As Exception
@@ -498,7 +493,10 @@ Public Class TCPServer
             End Try
 
             'and re-enable the timer
-            InactivityTimer.Change(5000, 5000)
+            Try
+                If ThisTimer IsNot Nothing Then ThisTimer.Change(5000, 5000)
+            Catch ex As ObjectDisposedException
+            End Try
 
         End If
 
