@@ -125,7 +125,13 @@ Public Class TCPServer
 
             ' Can't bind to 127.0.0.1 as what we get (OS launched based on OS) will be sent 
             'instead, use System.Net.IPAddress.Any
-            Listener.Bind(New IPEndPoint(System.Net.IPAddress.Any, Me.ListenPort))
+            Try
+                Listener.Bind(New IPEndPoint(System.Net.IPAddress.Any, Me.ListenPort))
+            Catch
+                Listener.Close()
+                Listener = Nothing
+                Throw
+            End Try
         Else
             'if the old listener was not closed, then we're attempting to enture an unsupported state, throw an exception here.
             Throw New Exception("A TCPServer can only be started once. Dispose of the old server and create a new one.")

@@ -233,7 +233,13 @@ Public Class TCPServer
             Listener = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
             ' IPAddress.Any accepts on every local IPv4 interface. A port already in use makes
             ' Bind throw before listening starts.
-            Listener.Bind(New IPEndPoint(System.Net.IPAddress.Any, ListenPort))
+            Try
+                Listener.Bind(New IPEndPoint(System.Net.IPAddress.Any, ListenPort))
+            Catch
+                Listener.Close()
+                Listener = Nothing
+                Throw
+            End Try
         Else
             Throw New Exception("A TCPServer can only be started once. Dispose of the old server and create a new one.")
         End If
