@@ -143,6 +143,7 @@ Public Class TCPMiniClient
 		If IsShutdown Then Exit Sub
 		If ActiveSocket Is Nothing Then Exit Sub
 		Try
+			If BytesToSend.Length = 0 Then Exit Sub
 			ActiveSocket.BeginSend(BytesToSend, 0, BytesToSend.Length, SocketFlags.None, AddressOf SendCallback, ActiveSocket)
 		Catch ex As Exception
 			' A failed BeginSend closes the socket and blocks the caller for 5 seconds.

@@ -94,6 +94,7 @@ Public Class TCPMultiServerConnection
     Public Sub Send(bytes As Byte()) Implements IServerConnection.Send
         If IsShutdown Or ActiveSocket Is Nothing Then Exit Sub
         Try
+            If bytes.Length = 0 Then Exit Sub
             ActiveSocket.BeginSend(bytes, 0, bytes.Length, SocketFlags.None, New AsyncCallback(AddressOf SendCallback), ActiveSocket)
         Catch ex As Exception
             Try

@@ -229,6 +229,7 @@ Public Class SATCPClient
     ''' <remarks></remarks>
     Public Sub Send(ByVal BytesToSend() As Byte) Implements IClientConnection.Send
         Try
+            If BytesToSend.Length = 0 Then Exit Sub
             Socket.BeginSend(BytesToSend, 0, BytesToSend.Length, SocketFlags.None, AddressOf SendCallback, Nothing)
         Catch ex As Exception
             SetStatus(ConnectionStatus.OnError)

@@ -177,6 +177,7 @@ Public Class TCPMiniClient
         Try
             ' Completion is checked in SendCallback. Here only a failure to begin the send is
             ' caught, and that also blocks this caller for 5 seconds.
+            If BytesToSend.Length = 0 Then Exit Sub
             ActiveSocket.BeginSend(BytesToSend, 0, BytesToSend.Length, SocketFlags.None, AddressOf SendCallback, ActiveSocket)
         Catch ex As Exception
             ' Instruct this socket to shutdown and wait a favourite 5 seconds to restart

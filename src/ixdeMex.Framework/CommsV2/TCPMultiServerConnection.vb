@@ -107,6 +107,7 @@ Namespace CommsV2
         Public Sub Send(BytesToSend As Byte())
             If IsShutdown = False And ActiveSocket IsNot Nothing Then
                 Try
+                    If BytesToSend.Length = 0 Then Exit Sub
                     ActiveSocket.BeginSend(BytesToSend, 0, BytesToSend.Length, Net.Sockets.SocketFlags.None, AddressOf SendCallback, ActiveSocket)
                 Catch ex As Exception
                     Try

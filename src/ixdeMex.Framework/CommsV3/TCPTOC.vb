@@ -198,6 +198,7 @@ Public MustInherit Class TCPServer
         If ActiveSocket IsNot Nothing AndAlso ActiveSocket.Connected Then
             Try
                 ' Send the data
+                If BytesToSend.Length = 0 Then Exit Sub
                 ActiveSocket.BeginSend(BytesToSend, 0, BytesToSend.Length, SocketFlags.None, AddressOf SendCallback, ActiveSocket)
             Catch ex As Exception
                 ' Close the connection
