@@ -117,12 +117,12 @@ Public Class TCPMiniClient
 				Throw
 			End Try
 		End If
-		' The status is raised before ActiveSocket is assigned, so a StatusChanged handler that
-		' calls Send here does not reach the new socket.
-		Status = ConnectionStatus.Connected
 		Dim PreviousSocket As Socket = ActiveSocket
 		ActiveSocket = ConnectedSocket
 		If PreviousSocket IsNot Nothing Then PreviousSocket.Close()
+		' The status is raised after ActiveSocket is assigned, so a StatusChanged handler that
+		' calls Send here reaches the new socket.
+		Status = ConnectionStatus.Connected
 		' The socket is passed as state so the callback ends the receive on the socket it began
 		' on.
 		ConnectedSocket.BeginReceive(ReceiveBuffer, 0, ReceiveBuffer.Length, SocketFlags.None, AddressOf ReceiveCallback, ConnectedSocket)
