@@ -64,7 +64,7 @@ Public MustInherit Class CALVIZOServerBase
         GenerateSerializers()
 
         'Get a List of reflection cached methods
-        AvailableMethods = Me.GetType.GetMethods(System.Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
+        AvailableMethods = Me.GetType.GetMethods(System.Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public)
 
         'Set my payload mode
         MinimumPayloadMode = NewPayloadMode
