@@ -271,7 +271,10 @@ Public Class CALVIZOClientBase
 
 		Dim EventThread As New Thread(Sub()
 										  For Each Handler In Handlers.GetInvocationList()
-											  Handler.DynamicInvoke(Arguments)
+											  Try
+												  Handler.DynamicInvoke(Arguments)
+											  Catch ex As Exception
+											  End Try
 										  Next
 									  End Sub) With {.Name = "CALVIZO Event Thread", .IsBackground = True}
 		EventThread.Start()

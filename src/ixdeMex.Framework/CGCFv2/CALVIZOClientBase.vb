@@ -570,7 +570,10 @@ Namespace CGCFv2
             Dim invokeObjects As Object() = args.Arguments
             If Not InvokeList Is Nothing Then
                 For Each d In InvokeList.GetInvocationList()
-                    d.Method.Invoke(d.Target, invokeObjects)
+                    Try
+                        d.Method.Invoke(d.Target, invokeObjects)
+                    Catch ex As Exception
+                    End Try
                 Next
             End If
         End Sub
