@@ -21,8 +21,11 @@ Namespace CommsV2
             Set(ByVal value As ComDelimiters)
                 If value IsNot Nothing Then
                     ' Setting non-null delimiters replaces any custom search with
-                    ' ParseSimpleSentence. Setting Nothing leaves the current search in place.
+                    ' ParseSimpleSentence. Setting Nothing removes ParseSimpleSentence and leaves
+                    ' any other search in place.
                     ActiveCustomSentenceSearch = New Parsing.CustomSencenceSearch(AddressOf ParseSimpleSentence)
+                ElseIf New Parsing.CustomSencenceSearch(AddressOf ParseSimpleSentence).Equals(ActiveCustomSentenceSearch) Then
+                    ActiveCustomSentenceSearch = Nothing
                 End If
                 _MessageDelimiters = value
             End Set

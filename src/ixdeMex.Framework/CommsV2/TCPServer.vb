@@ -52,9 +52,11 @@ Public Class TCPServer
         End Get
         Set(ByVal value As ComDelimiters)
             ' Only a non-Nothing value installs ParseSimpleSentence, replacing any custom search.
-            ' Setting Nothing leaves the previous search in place.
+            ' Setting Nothing removes ParseSimpleSentence and leaves any other search in place.
             If value IsNot Nothing Then
                 ActiveCustomSentenceSearch = New Parsing.CustomSencenceSearch(AddressOf ParseSimpleSentence)
+            ElseIf New Parsing.CustomSencenceSearch(AddressOf ParseSimpleSentence).Equals(ActiveCustomSentenceSearch) Then
+                ActiveCustomSentenceSearch = Nothing
             End If
             _MessageDelimiters = value
         End Set
