@@ -58,6 +58,7 @@ Public Class CustomParsing
 				End If
 			End If
 		Next
+		If FoundStartByes = False AndAlso FoundEndBytes Then Buffer.RemoveRange(0, CheckEndByte + 1)
 		If FoundStartByes = False Or FoundEndBytes = False Then Return Nothing 'If we don't have at least one start and one end bytes then lets just exit
 
 		'Now find all potential start locations (if we need to in our information buffer

@@ -47,6 +47,7 @@ Public Class CustomParsing
             StartIsPresent = True
         End If
 
+        Dim LastEndIndex As Integer = -1
         For Index = Buffer.Count - 1 To 0 Step -1
 
             'The start-present condition is not needed here, the start bytes are checked before the end bytes anyway.
@@ -61,11 +62,13 @@ Public Class CustomParsing
 
                 If EndBytesCount = True Then
                     EndIsPresent = True
+                    LastEndIndex = Index
                     Exit For
                 End If
             End If
         Next
 
+        If StartIsPresent = False AndAlso EndIsPresent Then Buffer.RemoveRange(0, LastEndIndex + 1)
         If StartIsPresent = False Or EndIsPresent = False Then
             Return Nothing
         End If
