@@ -84,8 +84,8 @@ Public Class CustomParsing
 
 		'Match precisely our potential start locations with end locations. Start at the beginning of the way from the head of the buffer until you find a start, then find the next fully accepted end location based on that.
 		Dim AcceptedMatches As New List(Of AcceptedMatchLocation)
-		' Each start pairs with the first end marker after it. Starts inside an earlier match are
-		' not skipped, so two matches can end at the same marker.
+		' Each start pairs with the first end marker after it. A start inside an earlier match
+		' replaces it, so the start nearest the end marker wins and no two matches share a marker.
 		For Each CheckStart In PotentialStartLocations
 			Dim CheckCharPosition As Integer = 0
 			For CheckCharPosition = CheckStart + StartBytes.Length To Buffer.Count - 1
@@ -99,7 +99,13 @@ Public Class CustomParsing
 						Dim MatchFound As New AcceptedMatchLocation
 						MatchFound.StartIndex = CheckStart
 						MatchFound.EndIndex = CheckCharPosition
-						AcceptedMatches.Add(MatchFound)
+						If AcceptedMatches.Count > 0 AndAlso CheckStart < AcceptedMatches(AcceptedMatches.Count - 1).EndIndex + EndBytes.Length + TrailingBytesToRetrieve Then
+							If CheckStart < AcceptedMatches(AcceptedMatches.Count - 1).EndIndex Then
+								AcceptedMatches(AcceptedMatches.Count - 1) = MatchFound
+							End If
+						Else
+							AcceptedMatches.Add(MatchFound)
+						End If
 						Exit For 'If we have a match then lets break and move on to the next start char
 					End If
 				End If
