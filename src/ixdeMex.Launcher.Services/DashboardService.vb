@@ -31,8 +31,13 @@ Implements IDisposable,
         ' gets this same cache and sees the items once they are added.
         If Me._Dashboards Is Nothing Then
             Me._Dashboards = New SourceCache(Of Dashboard, Long)(Function(x) x.ID)
-            Dim theItems = Await GetItemsAsync(Of Dashboard)()
-            Me._Dashboards.AddOrUpdate(theItems)
+            Try
+                Dim theItems = Await GetItemsAsync(Of Dashboard)()
+                Me._Dashboards.AddOrUpdate(theItems)
+            Catch
+                Me._Dashboards = Nothing
+                Throw
+            End Try
         End If
         Return _Dashboards
     End Function
@@ -73,8 +78,13 @@ Implements IDisposable,
     Async Function GetTilesAsync() As Task(Of IObservableCache(Of DashboardTile, Long)) Implements IDashboardService.GetTilesAsync
         If Me._Tiles Is Nothing Then
             Me._Tiles = New SourceCache(Of DashboardTile, Long)(Function(x) x.ID)
-            Dim theItems = Await GetItemsAsync(Of DashboardTile)()
-            Me._Tiles.AddOrUpdate(theItems)
+            Try
+                Dim theItems = Await GetItemsAsync(Of DashboardTile)()
+                Me._Tiles.AddOrUpdate(theItems)
+            Catch
+                Me._Tiles = Nothing
+                Throw
+            End Try
         End If
         Return _Tiles
     End Function
@@ -97,12 +107,17 @@ Implements IDisposable,
     Async Function GetSmartSearchesAsync() As Task(Of IObservableCache(Of DashboardSmartSearch, Long)) Implements IDashboardService.GetSmartSearchesAsync
         If Me._SmartSearches Is Nothing Then
             Me._SmartSearches = New SourceCache(Of DashboardSmartSearch, Long)(Function(x) x.ID)
-            Using theSession As ISession = _SessionFactory.Create
-                ' ToListAsync reads every row before the session is disposed, so the cache never
-                ' holds entities that are waiting on an open session.
-                Dim theItems As List(Of DashboardSmartSearch) = Await theSession.Query(Of DashboardSmartSearch).ToListAsync()
-                Me._SmartSearches.AddOrUpdate(theItems)
-            End Using
+            Try
+                Using theSession As ISession = _SessionFactory.Create
+                    ' ToListAsync reads every row before the session is disposed, so the cache never
+                    ' holds entities that are waiting on an open session.
+                    Dim theItems As List(Of DashboardSmartSearch) = Await theSession.Query(Of DashboardSmartSearch).ToListAsync()
+                    Me._SmartSearches.AddOrUpdate(theItems)
+                End Using
+            Catch
+                Me._SmartSearches = Nothing
+                Throw
+            End Try
         End If
         Return _SmartSearches
     End Function

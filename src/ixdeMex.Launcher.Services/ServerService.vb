@@ -33,10 +33,15 @@ Public Class ServerService
             ' Keyed by ID, so AddOrUpdate replaces a server already held instead of adding a
             ' second copy.
             _Servers = New SourceCache(Of Server, Long)(Function(x) x.ID)
-            Using session = _SessionFactory.Create
-                Dim serversToCache = Await session.Query(Of Server)().Where(Function(x) x.Application = source).ToListAsync
-                _Servers.AddOrUpdate(serversToCache)
-            End Using
+            Try
+                Using session = _SessionFactory.Create
+                    Dim serversToCache = Await session.Query(Of Server)().Where(Function(x) x.Application = source).ToListAsync
+                    _Servers.AddOrUpdate(serversToCache)
+                End Using
+            Catch
+                _Servers = Nothing
+                Throw
+            End Try
         End If
         ' Callers get a read-only view; only this service adds or removes entries.
         Return _Servers.AsObservableCache
