@@ -280,6 +280,7 @@ Public MustInherit Class PageViewModel
 				current.IsLoading = True
 				Await current.OnNavigate()
 				current.IsLoaded = True
+				current.IsActive = True
 			Catch ex As Exception
 				current.Notification = New NotificationMessage(ex.Message)
 				current.IsLoaded = False
