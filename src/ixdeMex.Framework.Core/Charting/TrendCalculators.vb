@@ -236,13 +236,18 @@ Namespace Charting
         Public Shared Iterator Function STDEV(sequence As IEnumerable(Of Double), period As Integer) As IEnumerable(Of Double)
             ' The sequence is enumerated twice, here and below, so it must yield the same values
             ' on each pass.
-            Dim avg = TrendCalculators.SMA(sequence, period).GetEnumerator
-            Dim arr = sequence.GetEnumerator
+            Using avg = TrendCalculators.SMA(sequence, period).GetEnumerator, arr = sequence.GetEnumerator
             Dim buffer As Double() = New Double(period - 1) {}
             Dim index = 0
+            Dim last = Double.NaN
 
             While arr.MoveNext AndAlso avg.MoveNext
                 Dim result As Double
+
+                If Double.IsNaN(arr.Current) Then
+                    Yield last
+                    Continue While
+                End If
 
                 buffer(index Mod period) = arr.Current
                 index += 1
@@ -258,7 +263,8 @@ Namespace Charting
                     Next
                     ' Population deviation: divides by the count of values seen, not count - 1,
                     ' and measures from the moving average at the same point.
-                    Yield Math.Sqrt(result / Convert.ToDouble(icount))
+                    last = Math.Sqrt(result / Convert.ToDouble(icount))
+                    Yield last
                 Else
                     Dim ideviation As Double
 
@@ -266,9 +272,11 @@ Namespace Charting
                         ideviation = avg.Current - buffer(i)
                         result += ideviation * ideviation
                     Next
-                    Yield Math.Sqrt(result / Convert.ToDouble(period))
+                    last = Math.Sqrt(result / Convert.ToDouble(period))
+                    Yield last
                 End If
             End While
+            End Using
         End Function
 
 
