@@ -63,7 +63,7 @@ Public Structure DateRange
     End Function
 
     Public Overrides Function GetHashCode() As Integer
-        Return StartDate.GetHashCode Xor EndDate.GetHashCode
+        Return StartDate.Date.GetHashCode Xor EndDate.Date.GetHashCode
     End Function
 
     Public Shared Operator =(x As DateRange, y As DateRange) As Boolean
