@@ -73,19 +73,26 @@ Public Class TripleDES
         FS = New MemoryStream
 
         CS = New CryptoStream(FS, DESDecrypt, CryptoStreamMode.Write)
-        CS.Write(InputBytes, 0, InputBytes.Length)
+        Try
+            CS.Write(InputBytes, 0, InputBytes.Length)
 
-        'Flush the data through the crypto stream into the memory stream
-        CS.FlushFinalBlock()
+            'Flush the data through the crypto stream into the memory stream
+            CS.FlushFinalBlock()
 
-        'Get the decrypted data from the memory stream
-        FS.Position = 0
+            'Get the decrypted data from the memory stream
+            FS.Position = 0
 
-        ReDim Output(FS.Length - 1)
-        FS.Read(Output, 0, CInt(FS.Length))
-
-        'Close the streams
-        CS.Close()
+            ReDim Output(FS.Length - 1)
+            FS.Read(Output, 0, CInt(FS.Length))
+        Finally
+            'Close the streams; after a failed final block Close throws again, so the rest is disposed in its own Finally
+            Try
+                CS.Close()
+            Finally
+                DESDecrypt.Dispose()
+                DESDecrypter.Dispose()
+            End Try
+        End Try
 
         Return Output
 
