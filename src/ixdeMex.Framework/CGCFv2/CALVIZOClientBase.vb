@@ -194,7 +194,7 @@ Namespace CGCFv2
 
             ' Serialize and process paramers
             Dim CallParamsSerialized As New List(Of Byte)
-            CallParamsSerialized.Add(ParentName.Length)
+            CallParamsSerialized.Add(Encoding.UTF8.GetByteCount(ParentName))
             CallParamsSerialized.AddRange(Encoding.UTF8.GetBytes(ParentName))
             If Params IsNot Nothing Then
                 CallParamsSerialized.Add(CType(Params.Length, Byte))

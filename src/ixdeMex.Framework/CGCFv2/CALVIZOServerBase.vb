@@ -569,7 +569,7 @@ Public MustInherit Class CALVIZOServerBase
         Message.Add(MinimumPayloadMode)
 
         Dim Payload As New List(Of Byte)
-        Payload.Add(EventName.Length)
+        Payload.Add(System.Text.Encoding.UTF8.GetByteCount(EventName))
         Payload.AddRange(System.Text.Encoding.UTF8.GetBytes(EventName))
 
         If Params Is Nothing = False Then
