@@ -307,6 +307,7 @@ Namespace CGCFv2
                         Throw New CALVIZOConfigurationException(DirectCast(NewInfo.StateObject, CALVIZOException).Message)
                     End If
                     NewInfo.FunctionName = Nothing
+                    NewInfo.ResetEvent.Close()
                     NewInfo.ResetEvent = Nothing
                     FunctionReturn = DirectCast(NewInfo.StateObject, T)
                 Else
