@@ -1,5 +1,15 @@
 Imports Xunit
 
+Public Class CountResponse
+	Inherits Response
+	Public Shared ReadOnly DefaultLabel As String = "count"
+	Public Property Count As Integer
+End Class
+
+Public Class CountRequest
+	Inherits Request(Of CountResponse)
+End Class
+
 Public Class CALVIZOPacketTests
 
 	<Fact>
@@ -36,6 +46,14 @@ Public Class CALVIZOPacketTests
 
 		Assert.Empty(result.FoundStrings)
 		Assert.True(result.RemainingBuffer.Count < 3)
+	End Sub
+
+	<Fact>
+	Public Sub UnhandledRequestWhoseResponseHasSharedFieldsComesBackAsErrorResponse()
+		Dim router As New RequestRouter(New AssemblyRequestToTypedHandlerMap(GetType(CALVIZOPacketTests).Assembly), New ActivatorRequestHandlerFactory, New RequestResponseHandlerInvoker)
+		Dim response = router.Route(New CountRequest, Nothing)
+		Assert.IsType(Of CountResponse)(response)
+		Assert.Contains("RequestHandlerNotRegisteredException", response.Exception.ExceptionType)
 	End Sub
 
 End Class

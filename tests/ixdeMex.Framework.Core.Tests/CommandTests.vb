@@ -1,3 +1,4 @@
+Imports System.Threading
 Imports System.Reactive.Linq
 Imports System.Reactive.Subjects
 Imports ixdeMex.Framework.Core.MVVM
@@ -68,6 +69,29 @@ Public Class CommandTests
         fail = False
         Await command.ExecuteAsync(Nothing)
         Assert.Null(vm.Notification)
+    End Function
+
+    <Fact>
+    Public Async Function Cancel_ReachesTheRunStillInProgressAfterAnEarlierRunEnds() As Task
+        Dim first As New TaskCompletionSource(Of Boolean)
+        Dim runs = 0
+        Dim secondToken As CancellationToken
+        Dim command = ObservableCommand.Create(Function(ct As CancellationToken)
+                                                   runs += 1
+                                                   If runs = 1 Then Return first.Task
+                                                   secondToken = ct
+                                                   Return Task.Delay(Timeout.Infinite, ct)
+                                               End Function)
+        Dim firstRun = command.ExecuteAsync(Nothing)
+        Dim secondRun = command.ExecuteAsync(Nothing)
+        first.SetResult(True)
+        Await firstRun
+
+        command.Cancel()
+
+        Assert.True(secondToken.IsCancellationRequested)
+        Await secondRun
+        Assert.False(command.IsExecuting)
     End Function
 
 End Class

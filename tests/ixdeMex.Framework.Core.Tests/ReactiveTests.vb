@@ -96,4 +96,36 @@ Public Class ReactiveTests
         Await emptyLoaded.FirstAsync().ToTask()
     End Function
 
+    Private Class Flag
+        Inherits ixdeMex.Framework.Core.MVVM.NotificationObject
+
+        Public Property Name As String
+
+        Private _Visible As Boolean
+        Public Property Visible As Boolean
+            Get
+                Return _Visible
+            End Get
+            Set(value As Boolean)
+                SetValue(_Visible, value)
+            End Set
+        End Property
+    End Class
+
+    <Fact>
+    Public Sub DerivedCollection_LiveFilterStillFollowsTheSourceAfterAnItemIsLetIn()
+        Dim a As New Flag With {.Name = "a", .Visible = True}
+        Dim b As New Flag With {.Name = "b"}
+        Dim c As New Flag With {.Name = "c", .Visible = True}
+        Dim source As New BindableCollection(Of Flag)({a, b, c})
+
+        Using view As New DerivedCollection(Of Flag, String)(source, Function(x) x.Name, Function(x) x.Visible, {"Visible"})
+            b.Visible = True
+            Assert.Equal({"a", "b", "c"}, view)
+
+            c.Visible = False
+            Assert.Equal({"a", "b"}, view)
+        End Using
+    End Sub
+
 End Class

@@ -65,3 +65,30 @@ Public Class CGCFv2Tests
         Server.Shutdown()
     End Sub
 End Class
+
+Public Class CommsV2LoopbackTests
+
+    <Fact>
+    Public Sub TCPMiniClient_SingleByteEndDelimiter_DeliversTheMessage()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port = CType(listener.LocalEndpoint, IPEndPoint).Port
+        Dim client As New TCPMiniClient With {.RemoteHost = "127.0.0.1", .RemotePort = port,
+                                              .MessageDelimiters = New ComDelimiters("$", vbLf, 0)}
+        Dim received As New Concurrent.BlockingCollection(Of String)
+        AddHandler client.NewDataReceived, Sub(s, data) received.Add(Text.Encoding.ASCII.GetString(data))
+        client.Start()
+        Try
+            Using peer As Socket = listener.AcceptSocket()
+                peer.Send(Text.Encoding.ASCII.GetBytes("$AB" & vbLf))
+                Dim msg As String = Nothing
+                Assert.True(received.TryTake(msg, 5000))
+                Assert.Contains("AB", msg)
+                Assert.Equal(ConnectionStatus.Connected, client.Status)
+            End Using
+        Finally
+            client.Shutdown()
+            listener.Stop()
+        End Try
+    End Sub
+End Class

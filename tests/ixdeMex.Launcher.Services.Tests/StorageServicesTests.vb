@@ -1,3 +1,5 @@
+Imports System.Globalization
+Imports System.Threading
 Imports System.IO
 Imports Xunit
 
@@ -57,6 +59,25 @@ Public Class StorageServicesTests
       Assert.Equal(WindowState.Maximized, stored.WindowState)
       Assert.Equal(600, stored.WindowHeight)
     End Using
+  End Sub
+
+  <Fact>
+  Public Sub ClientArguments_RoundTrip_KeepsFractionalWindowValues_InACommaDecimalCulture()
+    Dim saved = Thread.CurrentThread.CurrentCulture
+    Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
+    Try
+      Dim args As New ClientArguments With {.SessionVersion = 2, .SessionID = 42, .Username = "user", .Host = "h",
+                                            .WindowState = WindowState.Maximized, .WindowLeft = 10.5, .WindowTop = 20.25,
+                                            .WindowWidth = 800, .WindowHeight = 600, .DisableAnimation = True}
+      Dim parsed = ClientArguments.Parse(args.ToString().Split(" "c))
+      Assert.Equal(10.5, parsed.WindowLeft)
+      Assert.Equal(20.25, parsed.WindowTop)
+      Assert.Equal(800.0, parsed.WindowWidth)
+      Assert.Equal(600.0, parsed.WindowHeight)
+      Assert.True(parsed.DisableAnimation)
+    Finally
+      Thread.CurrentThread.CurrentCulture = saved
+    End Try
   End Sub
 
 End Class
