@@ -21,8 +21,8 @@ Public Class GreetingClient
 
     Public Overrides Property DefaultRPCTimeout As Integer = 5000
 
-    Public Function Ask(functionName As String, name As String) As String
-        Return GetResponse(Of String)(functionName, name)
+    Public Function Ask(functionName As String, ParamArray args() As Object) As String
+        Return GetResponse(Of String)(functionName, args)
     End Function
 End Class
 
@@ -58,6 +58,10 @@ Public Class CGCFv2Tests
 
         Dim unknown = Assert.Throws(Of CALVIZOConfigurationException)(Sub() Client.Ask("NoSuchMethod", "Bob"))
         Assert.Contains("NoSuchMethod", unknown.Message)
+
+        ' The server's own shutdown is not served to clients, and the server goes on answering
+        Assert.Throws(Of CALVIZOConfigurationException)(Sub() Client.Ask("Shutdown"))
+        Assert.Equal("Hello World", Client.Ask("Greet", "World"))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -63,8 +63,9 @@ Public MustInherit Class CALVIZOServerBase
 
         GenerateSerializers()
 
-        'Get a List of reflection cached methods
-        AvailableMethods = Me.GetType.GetMethods(System.Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public)
+        'Get a List of reflection cached methods, leaving out the server's own startup and shutdown, accessors and Object's methods
+        AvailableMethods = (From x In Me.GetType.GetMethods(System.Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public)
+                            Where x.GetBaseDefinition.DeclaringType IsNot GetType(Object) AndAlso Not x.IsSpecialName AndAlso x.Name <> NameOf(Start) AndAlso x.Name <> NameOf(Shutdown)).ToArray
 
         'Set my payload mode
         MinimumPayloadMode = NewPayloadMode
