@@ -58,6 +58,7 @@ Namespace CALVIZO
                         If SentenceComponents(Index) <> "" Then
                             Dim FullTypeComponents() As String = Split(SentenceComponents(Index), "|$$|")
                             Dim ParamType As Type = Type.GetType(FullTypeComponents(0))
+                            If ParamType IsNot Nothing AndAlso Not IsDeclaredParameterType(SentenceComponents(0), ParamType) Then ParamType = Nothing
                             If ParamType Is Nothing Then
                                 Throw New Exception("A parameter was passed from a CALVIZO Client whose type could not be resolved. The passed type name is: " & FullTypeComponents(0))
                             Else
@@ -78,7 +79,7 @@ Namespace CALVIZO
 
                 'Check if this function actually exists in the memory space of this class
                 Dim LocalMethod As MethodInfo = Me.GetType.GetMethod(MethodName, BindingFlags.Public Or BindingFlags.Instance)
-                If LocalMethod Is Nothing Then
+                If LocalMethod Is Nothing OrElse Not LocalMethod.DeclaringType.IsSubclassOf(GetType(CGCFMTCPServer)) Then
                     Throw New Exception("A local (server side) method could not be found for the remotely called method. Method name: " & MethodName)
                 End If
 
@@ -167,6 +168,10 @@ Namespace CALVIZO
             End Try
 
         End Sub
+
+        Private Function IsDeclaredParameterType(ByVal MethodName As String, ByVal ParamType As Type) As Boolean
+            Return Me.GetType.GetMethods(BindingFlags.Public Or BindingFlags.Instance).Any(Function(m) m.Name = MethodName AndAlso m.GetParameters.Any(Function(p) p.ParameterType.IsAssignableFrom(ParamType)))
+        End Function
 
         ''' <summary>
         ''' This method allows clients to subscribe to optional events by their unique name. This locally tags the connection with a list of strings to indicate its subscriptions.
