@@ -82,7 +82,8 @@ Public Class CALVIZOReflectionMessageRouter
         _target = target
         _targetType = target.GetType()
 
-        Dim methods = _targetType.GetMethods(BindingFlags.Instance Or BindingFlags.Public)
+        ' A server routing to itself serves no remote call to its own start and shutdown
+        Dim methods = _targetType.GetMethods(BindingFlags.Instance Or BindingFlags.Public).Where(Function(x) Not (TypeOf target Is CALVIZOServerBase AndAlso (x.Name = "Start" OrElse x.Name = NameOf(CALVIZOServerBase.Shutdown))))
         _availableMethods = methods.GroupBy(Function(x) x.Name).ToDictionary(Function(x) x.Key, Function(x) x.Select(Function(y) New MethodDescriptor(y)).ToList())
 
         Dim fields = _targetType.GetFields(BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)

@@ -124,6 +124,9 @@ Public Class CALVIZOClientServerTests
 		Assert.Throws(Of CALVIZOConfigurationException)(Function() _Client.Invoke(Of String)("FailThrown"))
 		Dim missing = Assert.Throws(Of CALVIZOConfigurationException)(Function() _Client.Invoke(Of String)("NoSuchMethod", 1))
 		Assert.Contains("NoSuchMethod", missing.Message)
+		' The server's own shutdown is not served to clients, and the server goes on answering
+		Assert.Throws(Of CALVIZOConfigurationException)(Function() _Client.Invoke(Of String)("Shutdown"))
+		Assert.Equal("Hello Ann", _Client.Invoke(Of String)("Greet", "Ann", 1))
 	End Sub
 
 	<Fact>
