@@ -163,4 +163,15 @@ Public Class NavigationTests
         Assert.False(page.IsLoaded)
     End Function
 
+    <Fact>
+    Public Sub PropagateNotifications_StillReachesTheParentAfterThePageIsNavigatedFromAndBack()
+        Dim parent As New SettingsPage()
+        Dim child As New SettingsPage() With {.Parent = parent, .PropagateNotificationsToParent = True}
+
+        child.OnNavigatedFrom()
+        child.Notification = New Data.NotificationMessage("server lost")
+
+        Assert.Equal("server lost", parent.Notification?.Message)
+    End Sub
+
 End Class

@@ -330,7 +330,7 @@ Public MustInherit Class PageViewModel
 		Me.WhenPropertyChanged(Function(x) x.Notification).Where(Function(x) Parent IsNot Nothing AndAlso PropagateNotificationsToParent) _
 															.Select(Function(x) Notification) _
 															.Subscribe(Sub(x) Parent.Notification = x) _
-															.DisposeWith(OnCloseDisposables)
+															.DisposeWith(Me)
 
 		' Requests are dropped while Parent is Nothing. This subscription is not put in
 		' OnCloseDisposables, so it outlives a close.
@@ -340,7 +340,7 @@ Public MustInherit Class PageViewModel
 																									_IsActiveDisposables?.Dispose()
 																									_IsActiveDisposables = Nothing
 																								End Sub) _
-			   .DisposeWith(OnCloseDisposables)
+			   .DisposeWith(Me)
 	End Sub
 End Class
 End Namespace
