@@ -128,4 +128,14 @@ Public Class ReactiveTests
         End Using
     End Sub
 
+    <Fact>
+    Public Async Function TakeFirstAndSample_PassesOnTheSourceCompletionAndError() As Task
+        Dim values = Await Observable.Return(1).TakeFirstAndSample(TimeSpan.FromMilliseconds(10)).ToList().Timeout(TimeSpan.FromSeconds(5))
+        Assert.Equal({1}, values)
+
+        Dim err As Exception = Nothing
+        Observable.Throw(Of Integer)(New InvalidOperationException("lost")).TakeFirstAndSample(TimeSpan.FromSeconds(1)).Subscribe(Sub(x) Exit Sub, Sub(ex) err = ex)
+        Assert.IsType(Of InvalidOperationException)(err)
+    End Function
+
 End Class

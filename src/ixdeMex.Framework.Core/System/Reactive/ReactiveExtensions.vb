@@ -233,13 +233,12 @@ Public Module ReactiveExtensions
     <Runtime.CompilerServices.Extension()>
     Public Function TakeFirstAndSample(Of TSource)(ByVal source As IObservable(Of TSource), ByVal dueTime As TimeSpan) As IObservable(Of TSource)
         ' The source is subscribed twice. Take(1) emits the first item, and Sample subscribes only
-        ' after that completes. Only OnNext is forwarded, so completion and errors from the source
-        ' do not reach the subscriber.
+        ' after that completes. Completion and errors from the source reach the subscriber.
         Return Observable.Create(Of TSource)(Function(o)
                                                  ' DistinctUntilChanged drops a sampled value that
                                                  ' equals the value emitted just before it, for
                                                  ' example the first item sampled again.
-                                                 Return source.Take(1).Concat(source.Sample(dueTime)).Subscribe(AddressOf o.OnNext)
+                                                 Return source.Take(1).Concat(source.Sample(dueTime)).Subscribe(o)
                                              End Function).DistinctUntilChanged()
     End Function
 
