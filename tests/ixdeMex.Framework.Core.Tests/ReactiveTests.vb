@@ -138,4 +138,21 @@ Public Class ReactiveTests
         Assert.IsType(Of InvalidOperationException)(err)
     End Function
 
+    <Fact>
+    Public Sub SelectedItemsAdaptor_SelectionFollowsAReplacedItemAfterARangeAdd()
+        Dim source As New SourceList(Of Item)
+        Dim items As New ObservableCollectionExtended(Of Item)
+        Dim selected As New ObservableCollectionExtended(Of Item)
+        Dim alpha As New Item With {.Id = 1, .Name = "alpha"}
+        Dim renamed As New Item With {.Id = 1, .Name = "renamed"}
+        source.Connect().Adapt(New SelectedItemsObservableCollectionAdaptor(Of Item)(items, selected)).Subscribe()
+
+        source.AddRange({alpha, New Item With {.Id = 2, .Name = "beta"}})
+        selected.Add(alpha)
+        source.Replace(alpha, renamed)
+
+        Assert.Same(renamed, items(0))
+        Assert.Same(renamed, Assert.Single(selected))
+    End Sub
+
 End Class
