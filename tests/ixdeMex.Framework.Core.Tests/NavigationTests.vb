@@ -174,4 +174,17 @@ Public Class NavigationTests
         Assert.Equal("server lost", parent.Notification?.Message)
     End Sub
 
+    <Fact>
+    Public Sub HistoryPage_ClearDropsTheDisposedPagesFromItems()
+        Dim host As New HistoryPageViewModel(Dialog)
+        Dim first As New SettingsPage()
+        host.View(first)
+        host.View(New SettingsPage())
+
+        host.Clear()
+
+        Assert.True(first.IsDisposed)
+        Assert.Empty(host.Items)
+    End Sub
+
 End Class
