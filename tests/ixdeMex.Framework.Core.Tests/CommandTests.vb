@@ -94,4 +94,25 @@ Public Class CommandTests
         Assert.False(command.IsExecuting)
     End Function
 
+    Private Class ServerPages
+        Inherits PaginationManagerViewModel(Of Integer)
+
+        Public Loaded As Integer
+
+        Protected Overrides Function LoadPageOverrideAsync(subscription As SharedSubscription(Of Integer)) As Task
+            Loaded = Pagination.CurrentPage
+            Return Task.CompletedTask
+        End Function
+    End Class
+
+    <Fact>
+    Public Async Function SearchCommand_LoadsTheFirstPageOnItsFirstRun() As Task
+        Dim pages As New ServerPages()
+
+        Await pages.SearchCommand.ExecuteAsync(Nothing)
+
+        Assert.Equal(1, pages.Loaded)
+        Assert.Null(pages.Notification)
+    End Function
+
 End Class
