@@ -32,6 +32,15 @@ Public Class HitTestTests
     End Sub
 
     <Fact>
+    Public Sub Transform_RotatedBoxSpansAllItsCorners()
+        Dim quarterTurnAboutZ As New Matrix3D(0, 1, 0, 0, -1, 0, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1)
+        Dim box = New BoundingBox3D(New Point3D(0, 0, 0), New Point3D(2, 1, 1)).Transform(quarterTurnAboutZ)
+
+        Assert.Equal(New Point3D(-1, 0, 0), box.Minimum)
+        Assert.Equal(New Point3D(0, 2, 1), box.Maximum)
+    End Sub
+
+    <Fact>
     Public Sub Model_IsTestedAgainstItsWorldBounds()
         Dim model As New Model3D() With {.World = New Matrix3D(1, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1, 0, 10, 0, 0, 1)}
         model.Bounds = New BoundingBox3D(New Point3D(-1, -1, -1), New Point3D(1, 1, 1))

@@ -37,12 +37,19 @@ Namespace Spatial
         End Property
 
         Public Function Transform(ByRef matrix As Matrix3D) As BoundingBox3D
-            ' Identity leaves the corners unchanged, so skip the two point transforms.
+            ' Identity leaves the corners unchanged, so skip the eight corner transforms.
             If matrix.IsIdentity Then Return Me
 
-            Return New BoundingBox3D(
+            ' All eight corners, so a rotated or mirrored box still spans its real bounds.
+            Return FromPoints({
                 Minimum.TransformCoordinate(matrix),
-                Maximum.TransformCoordinate(matrix))
+                New Point3D(Maximum.X, Minimum.Y, Minimum.Z).TransformCoordinate(matrix),
+                New Point3D(Minimum.X, Maximum.Y, Minimum.Z).TransformCoordinate(matrix),
+                New Point3D(Minimum.X, Minimum.Y, Maximum.Z).TransformCoordinate(matrix),
+                New Point3D(Maximum.X, Maximum.Y, Minimum.Z).TransformCoordinate(matrix),
+                New Point3D(Maximum.X, Minimum.Y, Maximum.Z).TransformCoordinate(matrix),
+                New Point3D(Minimum.X, Maximum.Y, Maximum.Z).TransformCoordinate(matrix),
+                Maximum.TransformCoordinate(matrix)})
         End Function
 
         Public Shared Function FromPoints(points As IEnumerable(Of Point3D)) As BoundingBox3D
