@@ -47,6 +47,13 @@ Public Class ValidationTests
     End Sub
 
     <Fact>
+    Public Sub DelegateRule_PassesAMissingItemWhenNullItemsAreAllowed()
+        Dim rule As New DelegateValidationRule(New ServerPage(), Function(x) Nothing, True)
+
+        Assert.True(rule.Validate().IsValid)
+    End Sub
+
+    <Fact>
     Public Async Function SaveCommand_DoesNotSaveInvalidInputAndShowsTheValidationMessage() As Task
         Dim page As New ServerPage()
 

@@ -25,12 +25,12 @@ Public Class DelegateValidationRule : Implements IValidationRule
 
         ' The item is resolved again on every Validate call, so it can change between calls.
         Dim item = _ItemProvider.Invoke(_Source)
-        ' A null item is rejected here unless AllowNullItem is set.
+        ' A null item is rejected here unless AllowNullItem is set; an allowed null item passes.
         If Not Me.AllowNullItem AndAlso item Is Nothing Then
             Throw New ArgumentNullException("item")
         End If
 
-        Return New AggregateValidationRuleResult(item.Validator.Validate())
+        Return New AggregateValidationRuleResult(item?.Validator.Validate())
 
     End Function
 
