@@ -72,6 +72,16 @@ Public Class CommandTests
     End Function
 
     <Fact>
+    Public Async Function CreateCommand_TheNotificationDetailsNameTheInnerCause() As Task
+        Dim vm As New NotifyingViewModel()
+        Dim command = vm.CreateCommand(Function() Task.FromException(New InvalidOperationException("save failed", New TimeoutException("link down"))))
+
+        Await command.ExecuteAsync(Nothing)
+
+        Assert.Contains("link down", vm.Notification.Details)
+    End Function
+
+    <Fact>
     Public Async Function Cancel_ReachesTheRunStillInProgressAfterAnEarlierRunEnds() As Task
         Dim first As New TaskCompletionSource(Of Boolean)
         Dim runs = 0

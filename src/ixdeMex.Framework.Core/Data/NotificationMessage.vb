@@ -83,9 +83,10 @@ Public Class NotificationMessage
                                               ex.StackTrace,
                                               vbCrLf)
 
-        ' Each pass appends the current level's message, source, target site and stack trace, then
-        ' steps one level inward; an exception with no inner one gets only the opening block.
+        ' Each pass steps one level inward, then appends that level's message, source, target site
+        ' and stack trace; an exception with no inner one gets only the opening block.
         While ex.InnerException IsNot Nothing
+            ex = ex.InnerException
             details &= String.Format("{0}{1}Source: {2}, Target Site: {3}{4}{5}{6}",
                                      ex.Message,
                                      vbCrLf,
@@ -94,7 +95,6 @@ Public Class NotificationMessage
                                      vbCrLf,
                                      ex.StackTrace,
                                      vbCrLf)
-            ex = ex.InnerException
         End While
 
         Return details
