@@ -37,4 +37,16 @@ Public Class ProjectionsTests
         Assert.Equal(zone, New GeoPosition(lat, lon, 0).ToUTM().GridZone)
     End Sub
 
+    <Fact>
+    Public Sub Helmert_DropsAPairOverTheXThresholdWhenALargerYResidualIsAllowed()
+        Dim arbitrary = {New LocalPosition(0, 0, 0), New LocalPosition(0, 100, 0), New LocalPosition(100, 0, 0), New LocalPosition(100, 100, 0), New LocalPosition(50, 50, 0)}
+        Dim pairs = arbitrary.Select(Function(p) New HelmertsTransformation.HelmertPair With {.ArbitraryPosition = p, .KnownPosition = New LocalPosition(p.Northing, p.Easting, 0)}).ToList()
+        pairs(0).KnownPosition.Easting += 0.6
+        pairs(4).KnownPosition.Northing += 2
+
+        Dim residuals = New HelmertsTransformation().ComputeTransformation(pairs, False, 0.25, 100)
+
+        Assert.False(residuals(0).UsedInTransformation)
+    End Sub
+
 End Class

@@ -189,21 +189,21 @@ Namespace Core.Coordinates
                     Dim FoundInvalidPoint As Boolean = False
                     Dim LargestOutlier As HelmertResidual = Nothing
                     Dim LargestOutlierVal As Double = 0
-                    ' Only the pair holding the single largest absolute component, whether X, Y or
-                    ' Z, is tested against the thresholds in this pass. At most one pair is
+                    ' Only components over their own threshold count; the pair holding the largest
+                    ' of them, whether X, Y or Z, is the outlier in this pass. At most one pair is
                     ' dropped per fit, and the remaining pairs are then refitted.
                     For Each Residual In TransformationResiduals
-                        If Math.Abs(Residual.ResidX) > LargestOutlierVal Then
+                        If Math.Abs(Residual.ResidX) > RejectXResidualThreshold AndAlso Math.Abs(Residual.ResidX) > LargestOutlierVal Then
                             LargestOutlier = Residual
                             LargestOutlierVal = Math.Abs(Residual.ResidX)
                         End If
 
-                        If Math.Abs(Residual.ResidY) > LargestOutlierVal Then
+                        If Math.Abs(Residual.ResidY) > RejectYResidualThreshold AndAlso Math.Abs(Residual.ResidY) > LargestOutlierVal Then
                             LargestOutlier = Residual
                             LargestOutlierVal = Math.Abs(Residual.ResidY)
                         End If
 
-                        If Math.Abs(Residual.ResidZ) > LargestOutlierVal Then
+                        If Math.Abs(Residual.ResidZ) > RejectZResidualThreshold AndAlso Math.Abs(Residual.ResidZ) > LargestOutlierVal Then
                             LargestOutlier = Residual
                             LargestOutlierVal = Math.Abs(Residual.ResidZ)
                         End If
