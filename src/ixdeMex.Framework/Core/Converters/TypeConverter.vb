@@ -89,8 +89,9 @@ Public Module TypeConverter
                 Dim value As Object = sourceProperty.GetValue(source, Nothing)
 
                 ' A Nothing value is not a collection and is copied as Nothing. Strings are copied
-                ' directly.
-                If IsCollection(value) Then
+                ' directly, and so are collections going to an array or interface property of a
+                ' generic collection type, as those types cannot be created here.
+                If IsCollection(value) AndAlso Not ((destinationProperty.PropertyType.IsArray OrElse destinationProperty.PropertyType.IsInterface) AndAlso ImplementsGenericInterface(destinationProperty.PropertyType, GetType(ICollection(Of )))) Then
                     'Check for ICollection<> interface
                     Dim collectionTypeInterface As Type = GetType(ICollection(Of ))
                     'Check for implementing ICollection<> interface
