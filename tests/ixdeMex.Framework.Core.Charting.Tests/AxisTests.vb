@@ -36,6 +36,20 @@ Public Class AxisTests
     End Sub
 
     <Fact>
+    Public Sub RadialAxis_ExtentsFollowNewData()
+        Dim context = Threading.SynchronizationContext.Current
+        Threading.SynchronizationContext.SetSynchronizationContext(New Threading.SynchronizationContext())
+        Try
+            Dim axis As New RadialAxis()
+            axis.DataRange = New DataRange(0, 37)
+
+            Assert.True(Threading.SpinWait.SpinUntil(Function() axis.CurrentExtents.Max >= 37, 5000))
+        Finally
+            Threading.SynchronizationContext.SetSynchronizationContext(context)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ExplicitBounds_AreKeptAndZoomReturnsToThem()
         Dim xAxis As LinearAxis = Nothing, yAxis As LinearAxis = Nothing
         Dim chart = CreateChart(xAxis, yAxis)

@@ -84,8 +84,8 @@ Namespace Charting
             ' updates CurrentExtents and CalculatedIntervals. SynchronizationContext.Current is
             ' captured when the constructor runs, so updates are posted to the constructing
             ' thread's context.
-            Me.WhenPropertyChanged(Function(o) o.Bounds).
-                Merge(Me.WhenPropertyChanged(Function(o) o.AutoBounds)).ObserveOn(SynchronizationContext.Current).
+            Me.WhenPropertyChanged(Function(o) o.Bounds).ToUnit().
+                Merge(Me.WhenPropertyChanged(Function(o) o.AutoBounds).ToUnit()).ObserveOn(SynchronizationContext.Current).
                 Subscribe(Sub() ActualBounds = ComputeActualBounds())
 
             Me.WhenPropertyChanged(Function(o) o.ActualBounds).ObserveOn(SynchronizationContext.Current).

@@ -100,16 +100,16 @@ Namespace Charting
 
             ' Intervals is read in ComputeActualBounds but does not trigger it. Changing Intervals
             ' alone takes effect on the next Bounds or AutoBounds change.
-            Me.WhenPropertyChanged(Function(o) o.Bounds).
-                Merge(Me.WhenPropertyChanged(Function(o) o.AutoBounds)).ObserveOn(SynchronizationContext.Current).
+            Me.WhenPropertyChanged(Function(o) o.Bounds).ToUnit().
+                Merge(Me.WhenPropertyChanged(Function(o) o.AutoBounds).ToUnit()).ObserveOn(SynchronizationContext.Current).
                 Subscribe(Sub() ActualBounds = ComputeActualBounds())
 
             Me.WhenPropertyChanged(Function(o) o.ActualBounds).ObserveOn(SynchronizationContext.Current).
                 Subscribe(Sub(__) CurrentExtents = ActualBounds.ToDataRange())
 
             'CalculatedIntervals is changed when ActualBounds or Intervals change.
-            Me.WhenPropertyChanged(Function(o) o.ActualBounds) _
-                   .Merge(Me.WhenPropertyChanged(Function(o) o.Intervals)) _
+            Me.WhenPropertyChanged(Function(o) o.ActualBounds).ToUnit() _
+                   .Merge(Me.WhenPropertyChanged(Function(o) o.Intervals).ToUnit()) _
                     .ObserveOn(SynchronizationContext.Current).
                 Subscribe(Sub(__) CalculatedIntervals = ComputeCalculatedIntervals())
 
