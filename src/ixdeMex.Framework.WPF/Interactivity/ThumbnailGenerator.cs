@@ -165,9 +165,10 @@ namespace ixdeMex.Framework.WPF.Interactivity
 
                 image.BeginInit();
                 // A width of 120.5 rounds to 120 (even); values beyond the int range throw
-                // OverflowException instead of wrapping.
-                image.DecodePixelWidth = checked((int)Math.Round(width));
-                image.DecodePixelHeight = checked((int)Math.Round(height));
+                // OverflowException instead of wrapping. An unset (NaN) size stays 0, which
+                // decodes that side at its natural or aspect-kept size.
+                image.DecodePixelWidth = double.IsNaN(width) ? 0 : checked((int)Math.Round(width));
+                image.DecodePixelHeight = double.IsNaN(height) ? 0 : checked((int)Math.Round(height));
                 image.UriSource = new Uri(filePath);
                 // OnLoad reads the whole file during EndInit, so the file is not kept open
                 // afterwards.
