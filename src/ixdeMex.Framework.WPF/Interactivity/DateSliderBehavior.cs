@@ -195,9 +195,10 @@ namespace ixdeMex.Framework.WPF.Interactivity
             var converter = new DateIndexConverter(this);
 
             // Minimum 1 matches the 1-based indexing; with an empty or null Dates, Maximum becomes
-            // 0 or unset and no date maps.
+            // 0 or unset and no date maps. Count() counts any sequence, arrays and queries too,
+            // but a later change inside the same collection does not update Maximum.
             AssociatedObject.Minimum = 1.0;
-            AssociatedObject.SetBinding(global::System.Windows.Controls.Primitives.RangeBase.MaximumProperty, new global::System.Windows.Data.Binding("Dates.Count") { Source = this });
+            AssociatedObject.SetBinding(global::System.Windows.Controls.Primitives.RangeBase.MaximumProperty, new global::System.Windows.Data.Binding("Dates") { Source = this, Converter = new ixdeMex.Framework.WPF.Converters.DelegateConverter<IEnumerable<DateTime>>(x => (double)x.Count()) });
             AssociatedObject.SetBinding(Slider.FinalValueProperty, new global::System.Windows.Data.Binding("SelectedDate") { Source = this, Mode = global::System.Windows.Data.BindingMode.TwoWay, Converter = converter });
             // The label follows the slider's live Value rather than the final value, so it shows
             // the date under the thumb while dragging.
