@@ -72,25 +72,34 @@ namespace ixdeMex.Launcher.Desktop
             // Unique name for the decorator registration
             string uniqueId = Guid.NewGuid().ToString();
 
+            // Unity 5 keeps a lifetime on the registration, not on the mapped type, and the default
+            // registration is replaced below; so it is kept under uniqueId with a lifetime of its
+            // kind. An earlier Decorate left its chain under a name of its own, resolved as it is.
+            string innerName = existingRegistrations.Name ?? uniqueId;
+            if (existingRegistrations.Name == null)
+                container.RegisterType(typeof(TInterface), existing, uniqueId, (ITypeLifetimeManager)((ITypeLifetimeManager)existingRegistrations.LifetimeManager).CreateLifetimePolicy());
+
             // Register decorated type as intended
             if (lifetimeManager != null)
             {
                 // The lifetime manager, when given, applies to the named decorator registration.
                 // The default mapping below is a factory that resolves it.
-                container.RegisterType<TInterface, TDecorator>(uniqueId, lifetimeManager, injectionMembers);
+                container.RegisterType<TDecorator>(uniqueId, lifetimeManager, injectionMembers);
             }
             else
             {
-                container.RegisterType<TInterface, TDecorator>(uniqueId, injectionMembers);
+                container.RegisterType<TDecorator>(uniqueId, injectionMembers);
             }
 
             // Redirect the original to the decorated type using a factory.
-            // Note we now have a new default registration and named registration (for uniqueId)
-            // Resolving TInterface will use the factory method to resolve the named registration
-            container.RegisterFactory<TInterface>((c, t, sName) =>
+            // Note we now have a new default registration that resolves the chain, registered last
+            // under chainId so that a later Decorate wraps it, and named registrations (for uniqueId)
+            string chainId = Guid.NewGuid().ToString();
+            container.RegisterFactory<TInterface>((c, t, sName) => c.Resolve<TInterface>(chainId));
+            container.RegisterFactory<TInterface>(chainId, (c, t, sName) =>
             {
                 // Resolve the existing TInterface
-                object inner = container.Resolve(existing);
+                object inner = container.Resolve<TInterface>(innerName);
 
                 // Resolve the decorated type, injecting the existing TInterface
                 return c.Resolve<TDecorator>(uniqueId, new DependencyOverride<TInterface>(inner));
