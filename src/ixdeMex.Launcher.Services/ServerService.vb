@@ -9,8 +9,8 @@ Public Class ServerService
     Implements IServerService
 
     ''' <summary>
-    ''' Filled on the first GetServersAsync call and kept for the life of the service. It is keyed
-    ''' by server ID.
+    ''' Filled on the first GetServersAsync call with the servers of every application and kept for
+    ''' the life of the service. It is keyed by server ID.
     ''' </summary>
     Private _Servers As SourceCache(Of Server, Long)
     Private ReadOnly _SessionFactory As ILegacySettingsSessionFactory
@@ -35,7 +35,7 @@ Public Class ServerService
             _Servers = New SourceCache(Of Server, Long)(Function(x) x.ID)
             Try
                 Using session = _SessionFactory.Create
-                    Dim serversToCache = Await session.Query(Of Server)().Where(Function(x) x.Application = source).ToListAsync
+                    Dim serversToCache = Await session.Query(Of Server)().ToListAsync
                     _Servers.AddOrUpdate(serversToCache)
                 End Using
             Catch
@@ -43,8 +43,9 @@ Public Class ServerService
                 Throw
             End Try
         End If
-        ' Callers get a read-only view; only this service adds or removes entries.
-        Return _Servers.AsObservableCache
+        ' Callers get a read-only view of their application's servers; only this service adds or
+        ' removes entries.
+        Return _Servers.Connect().Filter(Function(x) x.Application = source).AsObservableCache
     End Function
 
     Public Async Function SaveServerAsync(server As Server) As Task Implements IServerService.SaveServerAsync

@@ -94,6 +94,15 @@ Public Class ServerServiceTests
   End Function
 
   <Fact>
+  Public Async Function GetServersAsync_ForASecondApplication_ListsThatApplicationsServers() As Task
+    Await AddAsync("launcher", ApplicationSource.Launcher)
+    Dim explorer = Await AddAsync("explorer", ApplicationSource.Explorer)
+    Await _Service.GetServersAsync(ApplicationSource.Launcher)
+
+    Assert.Equal(New Long() {explorer.ID}, (Await _Service.GetServersAsync(ApplicationSource.Explorer)).Keys)
+  End Function
+
+  <Fact>
   Public Async Function ARowWrittenBeforeTheAuthenticationColumn_ReadsAsCredentials() As Task
     Dim server As New Server With {.Name = "old", .Application = ApplicationSource.Launcher,
                                    .Authentication = CredentialsAuthenticationMode.ActiveDirectory}
