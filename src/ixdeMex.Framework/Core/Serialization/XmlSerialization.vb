@@ -62,14 +62,14 @@ Public Class XMLSerialization
   End Sub
 
   ''' <summary>
-  '''   Gets an ASCII encoding of an object from XML.
+  '''   Gets a UTF-8 encoding of an object from XML.
   ''' </summary>
   ''' <typeparam name="ObjectType">The type of Object to turn into XML</typeparam>
   ''' <param name="ObjectToSerialize">The Object to serialize</param>
   Public Shared Function GetXMLBytes(Of ObjectType)(ByVal ObjectToSerialize As ObjectType) As Byte()
 
     Dim StringToEncode As String = GetXMLString(Of ObjectType)(ObjectToSerialize)
-    Return Encoding.ASCII.GetBytes(StringToEncode)
+    Return Encoding.UTF8.GetBytes(StringToEncode)
 
   End Function
 
@@ -91,13 +91,13 @@ Public Class XMLSerialization
   '''   Builds an object from Marshaled XML bytes
   ''' </summary>
   ''' <typeparam name="ObjectType">The type of Object you want.</typeparam>
-  ''' <param name="data">byte array of Marshaled ascii encoded XML</param>
+  ''' <param name="data">byte array of Marshaled UTF-8 encoded XML</param>
   ''' <returns>New Object of XML/class being used and type of obtType(of)</returns>
   ''' <remarks></remarks>
   Public Shared Function LoadFromXMLBytes(Of ObjectType)(ByVal data() As Byte) As ObjectType
 
     If data Is Nothing Then Return Nothing
-    Dim StringToDeserialize As String = Encoding.ASCII.GetString(data)
+    Dim StringToDeserialize As String = Encoding.UTF8.GetString(data)
 
     Dim serializer As New XmlSerializer(GetType(ObjectType))
     Dim reader As New StringReader(StringToDeserialize)
