@@ -1,3 +1,4 @@
+Imports System.Reactive.Disposables
 Imports ixdeMex.Framework.Core.MVVM
 Imports ixdeMex.Framework.Core.Navigation
 Imports Xunit
@@ -28,6 +29,10 @@ Public Class NavigationTests
             Received = "id " & id
             Return Task.CompletedTask
         End Function
+
+        Public Sub HoldWhileActive(resource As IDisposable)
+            IsActiveDisposables.Add(resource)
+        End Sub
     End Class
 
     Private Class Server
@@ -172,6 +177,19 @@ Public Class NavigationTests
         child.Notification = New Data.NotificationMessage("server lost")
 
         Assert.Equal("server lost", parent.Notification?.Message)
+    End Sub
+
+    <Fact>
+    Public Sub IsActiveDisposables_AreReleasedOnDeactivationAfterThePageIsNavigatedFromAndBack()
+        Dim page As New SettingsPage() With {.IsActive = True}
+        page.OnNavigatedFrom()
+        page.IsActive = True
+        Dim released = False
+        page.HoldWhileActive(Disposable.Create(Sub() released = True))
+
+        page.IsActive = False
+
+        Assert.True(released)
     End Sub
 
     <Fact>
