@@ -28,7 +28,7 @@ namespace ixdeMex.Framework.WPF.Controls
         {
             // Only an update action re-runs the hit test, keeping the count and picked points in
             // step with changed data while the box stays put.
-            if(e.Action == SeriesUpdatedAction.Update && HasSelection)
+            if(e.Action == SeriesAction.Update && HasSelection)
             {
                 SelectDataFromViewport(Panel.Selection.StartPosition, Panel.Selection.EndPosition);
             }

@@ -68,7 +68,7 @@ public class SeriesPresenter : ItemsControl
     private void OnSeriesUpdated(object sender, SeriesUpdatedRoutedEventArgs e)
     {
         // Only the end of an update recounts, so HasData changes once per update batch.
-        if (e.Action == SeriesUpdatedAction.EndUpdating)
+        if (e.Action == SeriesAction.EndUpdating)
         {
             UpdateHasData();
         }
